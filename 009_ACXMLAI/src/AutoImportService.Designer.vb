@@ -1,0 +1,28 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class AutoImportService
+    Inherits ServiceProcess.ServiceBase
+
+    'Disposes the form that this service controls.
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If Not m_oAscView Is Nothing Then
+            m_oAscView.Dispose()
+        End If
+    End Sub
+
+    'Required by the Component Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Component Designer
+    'It can be modified using the Component Designer.  Do not modify it
+    'using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        '
+        'AutoImportService
+        '
+        Me.CanPauseAndContinue = True
+        Me.ServiceName = My.Resources.ApplicationName
+
+    End Sub
+
+End Class

@@ -1,0 +1,7 @@
+''' <summary>
+''' Exposes only error logging; ValPluginSetupData implements it with the same method it uses for
+''' the setup interface.
+''' </summary>
+Public Interface IValPluginData
+    Sub LogError(Err1 As Integer, Err2 As Integer, Err3 As Integer, ErrorMessage As String, CodeModule As String, LineNumber As Integer)
+End Interface
