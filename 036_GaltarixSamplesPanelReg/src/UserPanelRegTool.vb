@@ -230,7 +230,7 @@ Partial Friend Class UserPanelRegTool
                 Return CreateKeys
             End If
 
-            SetDWORDValue(regKey, "Visible", Convert.ToString(chkVisible.CheckState))
+            SetDWORDValue(regKey, "Visible", Convert.ToString(CInt(chkVisible.CheckState)))
             AddMenus(strAppKey)
 
         Catch ex As Exception
@@ -249,8 +249,7 @@ Partial Friend Class UserPanelRegTool
     End Function
 
     ''' <summary>
-    ''' Removes the whole module key and everything below it, not only this panel's key. The panel
-    ''' name is not part of the path.
+    ''' Removes this panel's key and everything below it from the module's User Panels.
     ''' </summary>
     Private Function DeleteKeys(ByRef strKey As String) As Boolean
         DeleteKeys = True
@@ -258,7 +257,7 @@ Partial Friend Class UserPanelRegTool
         Try
 
             Dim strAppKey As String = "Software\Galtarix Image Products\Ascent Capture\3.0\" & _
-               strKey & "\"
+               strKey & "\User Panels\" & txtPanelName.Text
 
             ' This overload throws when the key does not exist. The catch turns that into a
             ' message and a False result, which stops the remaining modules.
