@@ -203,8 +203,8 @@ namespace Galtarix.SeparatorSheet.Forms
                 using (Brush drawBrush = new SolidBrush(this.ForeColor))
                 {
                     int patch = (int)patchCode;
-                    float x = this.Padding.Left * graphics.DpiX / 100;
-                    float y = this.Padding.Top * graphics.DpiY / 100;
+                    float x = this.Padding.Left * 100 / graphics.DpiX;
+                    float y = this.Padding.Top * 100 / graphics.DpiY;
 
                     for (int i = 0; i < 4; i++)
                     {
@@ -215,7 +215,7 @@ namespace Galtarix.SeparatorSheet.Forms
                         if (Orientation.Horizontal == orientation)
                         {
                             graphics.FillRectangle(drawBrush, x, y,
-                                (this.Width - this.Padding.Horizontal) * graphics.DpiX / 100, width);
+                                (this.Width - this.Padding.Horizontal) * 100 / graphics.DpiX, width);
                             // Horizontal orientation stacks full-width bars downward. Vertical
                             // orientation places full-height bars side by side.
                             y += width + thinBarWidth;
@@ -223,7 +223,7 @@ namespace Galtarix.SeparatorSheet.Forms
                         else
                         {
                             graphics.FillRectangle(drawBrush, x, y, width,
-                                (this.Height - this.Padding.Vertical) * graphics.DpiY / 100);
+                                (this.Height - this.Padding.Vertical) * 100 / graphics.DpiY);
                             x += width + thinBarWidth;
                         }
                         patch >>= 1;
