@@ -1270,25 +1270,25 @@ namespace Galtarix.SAL.Server
 			}
 		} //Execute
 
-		internal string GetHostDescription ()
+		internal string GetUrl ()
 		{
 			if (m_Host != null)
 				return m_Host.ToString () ;
 			else
 				return String.Empty ;
-		} //GetHostDescription
+		} //GetUrl
 
 		internal SALicSession GetSession ()
 		{
 			return m_Session ;
 		} //GetSession
 
-		internal int GetFeatureCount ()
+		internal int GetActiveSeats ()
 		{
 			// This is read without the lock, so the count may be stale while another thread
 			// changes the table.
 			return m_htbFeatures.Keys.Count ;
-		} //GetFeatureCount
+		} //GetActiveSeats
 
 		protected void ReleaseAllFeatures ()
 		{
@@ -1308,6 +1308,11 @@ namespace Galtarix.SAL.Server
 			// After disposal, m_Imp is null here.
 			SALicInterface.ThrowLicSrvException (this, e, m_Imp) ;
 		} //ThrowLicSrvException
+
+		internal static byte[] SerializeException(Exception e)
+		{
+			return SerializeToBytes(e);
+		} //SerializeException
 
 		internal static byte[] SerializeToBytes(object o)
 		{

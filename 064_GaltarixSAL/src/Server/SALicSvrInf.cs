@@ -115,7 +115,7 @@ namespace Galtarix.SAL.Server
             if (null != m_Imp)
             {
                 m_Imp.Dispose();
-                Marshal.ReleaseComObject(m_Imp);
+                if (Marshal.IsComObject(m_Imp)) Marshal.ReleaseComObject(m_Imp);
                 m_Imp = null;
             }
         }
