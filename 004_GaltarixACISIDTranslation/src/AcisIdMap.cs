@@ -97,13 +97,8 @@ namespace Galtarix.ACIS.IDTranslation
 				// failed to save.
 				oDatabase.CommitTransaction();
 
-				// The cache is replaced only when it holds a different setup. Saving more pairs
-				// for the already cached setup leaves the cached collection unchanged.
-				if (!m_AcisBCIdMaps.IsSameBatchDefGuid(strBatchDefGuid))
-				{
-					m_AcisBCIdMaps.AcisMapInfoCollection = oAcisMapInfoCollection;
-					m_AcisBCIdMaps.BatchDefGuid = strBatchDefGuid;
-				}
+				// The cache becomes the setup as saved: its rows read back, earlier ones included.
+				m_AcisBCIdMaps = GetAcisIdMapsFromDb(strBatchDefGuid);
 			}
 			catch (Exception oe)
 			{
@@ -274,7 +269,8 @@ namespace Galtarix.ACIS.IDTranslation
 					catch (Exception) {}
 				}
 
-				Marshal.ReleaseComObject(oDatabase);
+				if (Marshal.IsComObject(oDatabase))
+					Marshal.ReleaseComObject(oDatabase);
 				oDatabase = null;
 			}
 		}
@@ -284,7 +280,8 @@ namespace Galtarix.ACIS.IDTranslation
 			if (oRecordset != null)
 			{
 				oRecordset.Close();
-				Marshal.ReleaseComObject(oRecordset);
+				if (Marshal.IsComObject(oRecordset))
+					Marshal.ReleaseComObject(oRecordset);
 				oRecordset = null;
 			}
 		}

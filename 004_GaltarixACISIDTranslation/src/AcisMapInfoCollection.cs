@@ -98,9 +98,9 @@ namespace Galtarix.ACIS.IDTranslation
 
 
 		/// <summary>
-		/// All parts are lowered invariantly, so keys match case-insensitively. For example "{ab}",
-		/// "Doc", "Id", 7 gives "{ab}:doc:id:OriginalID=7". A null name throws
-		/// NullReferenceException.
+		/// The GUID is taken in its braced form and all parts are lowered invariantly, so keys match
+		/// whatever the GUID's form or the case. For example "AB...", "Doc", "Id", 7 gives
+		/// "{ab...}:doc:id:OriginalID=7". A null name throws NullReferenceException.
 		/// </summary>
 		private static String GenerateKeyForAcisMapInfo(String strBatchDefGuid,
 														String strTableName,
@@ -108,7 +108,7 @@ namespace Galtarix.ACIS.IDTranslation
 														int nOriginalID)
 		{
 			return String.Format("{0}:{1}:{2}:OriginalID={3}",
-				strBatchDefGuid.ToLowerInvariant(),
+				new Guid(strBatchDefGuid).ToString("B"),
 				strTableName.ToLowerInvariant(),
 				strColumnName.ToLowerInvariant(),
 				nOriginalID);
@@ -129,8 +129,7 @@ namespace Galtarix.ACIS.IDTranslation
 		{
 			foreach (IAcisIdMapInfo oMapInfo in this)
 			{
-				if(String.Compare(oMapInfo.BatchDefGUID, strBatchDefGuid, 
-					                StringComparison.OrdinalIgnoreCase) == 0  &&
+				if(new Guid(oMapInfo.BatchDefGUID) == new Guid(strBatchDefGuid) &&
 					String.Compare(oMapInfo.TableName, strTable, 
 					StringComparison.OrdinalIgnoreCase) == 0  &&
 					String.Compare(oMapInfo.ColumnName, strColumn, 
@@ -148,8 +147,6 @@ namespace Galtarix.ACIS.IDTranslation
 													   string strColumn,
 													   int nOriginalId)
 		{
-			// The GUID must be in the same text form that was stored. "{x}" and "x" build
-			// different keys even though IsSameBatchDefGuid treats them as equal.
 			String strKey = GenerateKeyForAcisMapInfo(strBatchDefGuid, strTable,
 				strColumn, nOriginalId);
 			// The Hashtable indexer yields null for a missing key, so a miss returns null and does

@@ -29,7 +29,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
 
 		public void Dispose()
 		{
-			if (comObject != null)
+			if (comObject != null && Marshal.IsComObject(comObject))
 			{
 				Marshal.ReleaseComObject(comObject);
 			}

@@ -48,7 +48,7 @@ namespace Galtarix.AscentCapture.FolderUtility
 
 		private void ReleaseComObject(object wrapper)
 		{
-			if(wrapper != null)
+			if(wrapper != null && Marshal.IsComObject(wrapper))
 			{
 				Marshal.ReleaseComObject(wrapper);
 			}

@@ -167,7 +167,8 @@ namespace Galtarix.ConvertEngine
 
         protected virtual void CleanupDatabase()
         {
-            Marshal.ReleaseComObject(m_oDatabase);
+            if (Marshal.IsComObject(m_oDatabase))
+                Marshal.ReleaseComObject(m_oDatabase);
         }
 
         protected string LookupBackupFolder()

@@ -1,0 +1,1 @@
+DELETE FROM AcisIdMap WHERE lower(trim(BatchDefGUID, '{}')) = lower(trim(@strBatchDefGUID, '{}'))

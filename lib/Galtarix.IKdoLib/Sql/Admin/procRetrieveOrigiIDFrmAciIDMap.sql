@@ -1,0 +1,5 @@
+SELECT OriginalID FROM AcisIdMap
+WHERE lower(trim(BatchDefGUID, '{}')) = lower(trim(@strBatchDefGUID, '{}'))
+  AND TableName = @strTableName COLLATE NOCASE AND ColumnName = @strColumnName COLLATE NOCASE
+  AND NewID = @nInputID
+ORDER BY AcisIdMapID DESC

@@ -1,0 +1,2 @@
+--Index IndexFieldID, FolderID, IndexFieldID
+SELECT FolderID, IndexFieldID, Value, ConfidenceVal, AutoIndexed FROM FolderField ORDER BY FolderID, IndexFieldID

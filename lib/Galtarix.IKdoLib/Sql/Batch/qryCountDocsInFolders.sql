@@ -1,0 +1,1 @@
+SELECT FolderID, COUNT(*) AS DocCount FROM BatchDocument WHERE IFNULL(FolderID, 0) <> 0 GROUP BY FolderID
