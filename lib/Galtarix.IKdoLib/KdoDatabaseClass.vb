@@ -13,7 +13,8 @@ Imports Galtarix.RENLETEC.Configuration
 Public Class KdoDatabaseClass
     Implements KdoDatabase
 
-    Private Shared ReadOnly sm_strSqlRoot As String = Path.Combine(Path.GetDirectoryName(GetType(KdoDatabaseClass).Assembly.Location), "Sql")
+    ' The assembly's own folder (CodeBase), also when a test runner runs a shadow copy of it.
+    Private Shared ReadOnly sm_strSqlRoot As String = Path.Combine(Path.GetDirectoryName(New Uri(GetType(KdoDatabaseClass).Assembly.CodeBase).LocalPath), "Sql")
 
     Private m_oConnection As SqliteConnection
     Private m_oTransaction As SqliteTransaction

@@ -7,7 +7,7 @@ using Galtarix.VBA.Interop;
 namespace Galtarix.PrivateProfileData
 {
     /// <summary>
-    /// User profiles, groups and their rights in the admin database (tables of ProfileSchema.sql),
+    /// User profiles, groups and their rights in the admin database (tables of Sql/Admin/Schema/100_Profiles.sql),
     /// and the login of one session. A right is an item ID (RightID) of a rights table (TableType);
     /// a user has it when it is given to the user, to a group the user belongs to or to Everyone.
     /// A user with the Administration right (module "1") has every right. With user profiles
@@ -17,7 +17,7 @@ namespace Galtarix.PrivateProfileData
     {
         private const int kModuleTable = 1;
         private const string kAdministration = "1";
-        private const int kAdminProfile = 1, kEveryOneGroup = GroupInfo.EveryOne, kNoneGroup = GroupInfo.None;
+        private const int kAdminProfile = 1, kNoneGroup = GroupInfo.None;
         private const string cm_strProfileCols = "ProfileKey, UserID, Name, Description, Password, ReadOnly, Linked, DomainID, SID, Connected, IsTemp, Special";
 
         // The profiles a user's rights come from: the user, its groups and Everyone.
@@ -33,7 +33,7 @@ namespace Galtarix.PrivateProfileData
         /// <summary>True when the user logged in with a profile's own password, not through single sign-on.</summary>
         public bool IsLocalLogin { get; private set; }
 
-        /// <summary>Opens the admin database and creates the profile tables, with the administrator, when they are absent.</summary>
+        /// <summary>Opens the admin database (the database layer gives a new one the profile tables, with the administrator).</summary>
         public void InitProfileData()
         {
             if (m_oDb == null)
@@ -66,24 +66,24 @@ namespace Galtarix.PrivateProfileData
         /// </summary>
         public bool ValidateUser(string sUserID, string sPwd)
         {
-            object[] oRow;
+            UserInfo oUser;
             bool bLocal = true;
             if (!EnableUserProfiles)
-                oRow = m_oDb.Row("SELECT " + cm_strProfileCols + " FROM Profile WHERE Special = @s", "@s", kAdminProfile);
+                oUser = First(Users("Special = @s", "@s", kAdminProfile));
             else if (string.IsNullOrEmpty(sUserID) && EnableSingleSignOn)
             {
-                oRow = m_oDb.Row("SELECT " + cm_strProfileCols + " FROM Profile WHERE IsGroup = 0 AND Linked = 1 AND UserID = @id", "@id", Environment.UserName);
+                oUser = First(Users("IsGroup = 0 AND Linked = 1 AND UserID = @id", "@id", Environment.UserName));
                 bLocal = false;
             }
             else
             {
-                oRow = m_oDb.Row("SELECT " + cm_strProfileCols + " FROM Profile WHERE IsGroup = 0 AND Linked = 0 AND UserID = @id", "@id", sUserID ?? "");
-                if (oRow != null && !PasswordMatches(sPwd, oRow[4] as string))
-                    oRow = null;
+                oUser = First(Users("IsGroup = 0 AND Linked = 0 AND UserID = @id", "@id", sUserID ?? ""));
+                if (oUser != null && !PasswordMatches(sPwd, oUser.UserPwd))
+                    oUser = null;
             }
-            if (oRow == null)
+            if (oUser == null)
                 return false;
-            Load((string)oRow[2], oRow[3] as string, Convert.ToInt32(oRow[0]), (string)oRow[1]);
+            Load(oUser.Name, oUser.Description, oUser.PrimaryKey, oUser.UserID);
             IsLocalLogin = bLocal;
             return true;
         }
@@ -109,10 +109,10 @@ namespace Galtarix.PrivateProfileData
         /// <summary>Sets a new password when the old one is right.</summary>
         public bool ChangePassword(string sUserID, string sOldPwd, string sNewPwd)
         {
-            object[] oRow = m_oDb.Row("SELECT ProfileKey, Password FROM Profile WHERE IsGroup = 0 AND Linked = 0 AND UserID = @id", "@id", sUserID ?? "");
-            if (oRow == null || !PasswordMatches(sOldPwd, oRow[1] as string))
+            UserInfo oUser = First(Users("IsGroup = 0 AND Linked = 0 AND UserID = @id", "@id", sUserID ?? ""));
+            if (oUser == null || !PasswordMatches(sOldPwd, oUser.UserPwd))
                 return false;
-            m_oDb.Exec("UPDATE Profile SET Password = @p WHERE ProfileKey = @k", "@p", HashPassword(sNewPwd), "@k", oRow[0]);
+            m_oDb.Exec("UPDATE Profile SET Password = @p WHERE ProfileKey = @k", "@p", HashPassword(sNewPwd), "@k", oUser.PrimaryKey);
             return true;
         }
 
@@ -127,7 +127,7 @@ namespace Galtarix.PrivateProfileData
         /// <summary>Whether the profile has the right itself, through its groups or Everyone, or is an administrator.</summary>
         public bool DoesProfileHaveRight(int lProfKey, int lTableType, string strRightID)
         {
-            return m_oDb.Row("SELECT 1 FROM ProfileRights WHERE ProfileKey IN " + cm_strProfilesOf +
+            return m_oDb.Value("SELECT 1 FROM ProfileRights WHERE ProfileKey IN " + cm_strProfilesOf +
                 " AND ((TableType = @t AND RightID = @r) OR (TableType = @mt AND RightID = @adm))",
                 "@k", lProfKey, "@t", lTableType, "@r", strRightID ?? "", "@mt", kModuleTable, "@adm", kAdministration) != null;
         }
@@ -137,13 +137,13 @@ namespace Galtarix.PrivateProfileData
         /// <summary>True when no user is given the right (itself, through a group or Everyone).</summary>
         public bool NoUsersAssignedToItem(int lTableType, string strItemID)
         {
-            return m_oDb.Row(string.Format(cm_strUsersWithRight, "@t", "@r"), "@t", lTableType, "@r", strItemID ?? "") == null;
+            return m_oDb.Value(string.Format(cm_strUsersWithRight, "@t", "@r"), "@t", lTableType, "@r", strItemID ?? "") == null;
         }
 
         /// <summary>True when no user is given both rights.</summary>
         public bool NoUsersWithTwoRights(int lTbType1, string strItemID1, int lTbType2, string strItemID2)
         {
-            return m_oDb.Row(string.Format(cm_strUsersWithRight, "@t1", "@r1") + " INTERSECT " + string.Format(cm_strUsersWithRight, "@t2", "@r2"),
+            return m_oDb.Value(string.Format(cm_strUsersWithRight, "@t1", "@r1") + " INTERSECT " + string.Format(cm_strUsersWithRight, "@t2", "@r2"),
                 "@t1", lTbType1, "@r1", strItemID1 ?? "", "@t2", lTbType2, "@r2", strItemID2 ?? "") == null;
         }
 
@@ -160,7 +160,7 @@ namespace Galtarix.PrivateProfileData
         /// <summary>Registers a new item of the table and gives its right to the table's default group.</summary>
         public void LinkToDefaultGroupForNewItem(int lTableType, string strRightID)
         {
-            m_oDb.Proc("procLinkToDefaultGroup", "@lTableType", lTableType, "@strRightID", strRightID, "@bDeleteRelationships", 1);
+            m_oDb.Exec("procLinkToDefaultGroup", "@lTableType", lTableType, "@strRightID", strRightID, "@bDeleteRelationships", 1);
         }
 
         /// <summary>The profiles the right is given to directly.</summary>
@@ -192,20 +192,19 @@ namespace Galtarix.PrivateProfileData
 
         public int GetDefaultGroupID(int lTbType)
         {
-            object[] oRow = m_oDb.Row("SELECT GroupKey FROM ProfileDefaultGroup WHERE TableType = @t", "@t", lTbType)
-                ?? m_oDb.Row("SELECT ProfileKey FROM Profile WHERE Special = @s", "@s", kNoneGroup);
-            return Convert.ToInt32(oRow[0]);
+            return Convert.ToInt32(m_oDb.Value("SELECT GroupKey FROM ProfileDefaultGroup WHERE TableType = @t", "@t", lTbType)
+                ?? m_oDb.Value("SELECT ProfileKey FROM Profile WHERE Special = @s", "@s", kNoneGroup));
         }
 
         /// <summary>Sets the default group by name; sName comes back as the group's stored name.</summary>
         public void SetDefaultGroup(int lTbType, ref string sName)
         {
-            object[] oRow = m_oDb.Row("SELECT ProfileKey, Name FROM Profile WHERE IsGroup = 1 AND Name = @n", "@n", sName ?? "");
-            if (oRow == null)
+            GroupInfo oGroup = First(Groups("IsGroup = 1 AND Name = @n", "@n", sName ?? ""));
+            if (oGroup == null)
                 throw new ArgumentException("No group is named " + sName + ".", "sName");
-            int lKey = Convert.ToInt32(oRow[0]);
+            int lKey = oGroup.PrimaryKey;
             SetDefaultGroupID(lTbType, ref lKey);
-            sName = (string)oRow[1];
+            sName = oGroup.Name;
         }
 
         public void SetDefaultGroupID(int lTbType, ref int lGroupPrimaryKey)
@@ -317,7 +316,7 @@ namespace Galtarix.PrivateProfileData
         /// <summary>The user ID of the built-in administrator.</summary>
         public string GetAdminID()
         {
-            return (string)m_oDb.Row("SELECT UserID FROM Profile WHERE Special = @s", "@s", kAdminProfile)[0];
+            return (string)m_oDb.Value("SELECT UserID FROM Profile WHERE Special = @s", "@s", kAdminProfile);
         }
 
         /// <summary>The user IDs of the users with the Administration right, keyed by user ID.</summary>
@@ -336,9 +335,9 @@ namespace Galtarix.PrivateProfileData
 
         // ---- Transactions ----
 
-        /// <summary>Starts a transaction on the admin database; returns its nesting depth.</summary>
-        public int BeginTrans() { return m_oDb.BeginTrans(); }
-        public int BeginTransactionWithoutRetries() { return m_oDb.BeginTrans(); }
+        /// <summary>Starts a transaction on the admin database (one at a time); returns 0 when it started.</summary>
+        public int BeginTrans() { m_oDb.BeginTrans(); return 0; }
+        public int BeginTransactionWithoutRetries() { m_oDb.BeginTrans(); return 0; }
         public void CommitTrans() { m_oDb.CommitTrans(); }
         public void RollBackTrans() { m_oDb.RollBackTrans(); }
 
@@ -353,8 +352,7 @@ namespace Galtarix.PrivateProfileData
 
         private bool GetSetting(string strName)
         {
-            object[] oRow = m_oDb.Row("SELECT Value FROM ProfileSetting WHERE Name = @n", "@n", strName);
-            return oRow != null && Convert.ToInt32(oRow[0]) != 0;
+            return Bool(m_oDb.Value("SELECT Value FROM ProfileSetting WHERE Name = @n", "@n", strName));
         }
 
         private void SetSetting(string strName, bool bValue)
@@ -372,9 +370,9 @@ namespace Galtarix.PrivateProfileData
         private UserInfoColl Users(string strWhere, params object[] oArgs)
         {
             UserInfoColl oColl = new UserInfoColl();
-            foreach (object[] r in m_oDb.Rows("SELECT " + cm_strProfileCols + " FROM Profile WHERE " + strWhere, oArgs))
+            foreach (object[] r in m_oDb.Rows("SELECT " + cm_strProfileCols + " FROM Profile WHERE " + strWhere, Fields, oArgs))
             {
-                UserInfo o = oColl.Add(Convert.ToInt32(r[0]), (string)r[1], (string)r[2], r[3] as string, r[4] as string, Bool(r[5]), Bool(r[6]), Convert.ToInt32(r[7]), r[8] as string);
+                UserInfo o = oColl.Add((int)r[0], (string)r[1], (string)r[2], r[3] as string, r[4] as string, Bool(r[5]), Bool(r[6]), (int)r[7], r[8] as string);
                 o.Connected = Bool(r[9]);
                 o.IsTemp = Bool(r[10]);
                 o.Domain = Domain(o.DomainID);
@@ -386,11 +384,11 @@ namespace Galtarix.PrivateProfileData
         private GroupInfoColl Groups(string strWhere, params object[] oArgs)
         {
             GroupInfoColl oColl = new GroupInfoColl();
-            foreach (object[] r in m_oDb.Rows("SELECT " + cm_strProfileCols + " FROM Profile WHERE " + strWhere, oArgs))
+            foreach (object[] r in m_oDb.Rows("SELECT " + cm_strProfileCols + " FROM Profile WHERE " + strWhere, Fields, oArgs))
             {
-                GroupInfo o = oColl.Add(Convert.ToInt32(r[0]), (string)r[2], r[3] as string, Bool(r[5]), Bool(r[6]), Convert.ToInt32(r[7]), r[8] as string);
+                GroupInfo o = oColl.Add((int)r[0], (string)r[2], r[3] as string, Bool(r[5]), Bool(r[6]), (int)r[7], r[8] as string);
                 o.Connected = Bool(r[9]);
-                o.m_nSpecial = Convert.ToInt32(r[11]);
+                o.m_nSpecial = (int)r[11];
                 o.Domain = Domain(o.DomainID);
             }
             return oColl;
@@ -399,20 +397,34 @@ namespace Galtarix.PrivateProfileData
         private RightItemColl RightItems(string strSql, int lProfileKey, int lTbType)
         {
             RightItemColl oColl = new RightItemColl();
-            foreach (object[] r in m_oDb.Rows(strSql, "@k", lProfileKey, "@t", lTbType))
-                oColl.Add(new RightItem { RightID = (string)r[0], Name = r[1] as string, Description = r[2] as string, Deleted = Bool(r[3]) });
+            oColl.AddRange(m_oDb.Rows(strSql, rs => new RightItem { RightID = rs.get_FieldValueString(0), Name = rs.get_FieldValueString(1), Description = rs.get_FieldValue(2) as string, Deleted = Bool(rs.get_FieldValue(3)) },
+                "@k", lProfileKey, "@t", lTbType));
             return oColl;
         }
 
         private DomainInfo Domain(int lDomainID)
         {
-            object[] r = m_oDb.Row("SELECT DomainID, Name, SID, IsLocal FROM ProfileDomain WHERE DomainID = @d", "@d", lDomainID);
-            return r == null ? null : new DomainInfo { DomainID = lDomainID, Name = (string)r[1], SID = r[2] as string, IsLocal = Bool(r[3]), Connected = Bool(r[3]) };
+            return First(m_oDb.Rows("SELECT Name, SID, IsLocal FROM ProfileDomain WHERE DomainID = @d",
+                rs => new DomainInfo { DomainID = lDomainID, Name = rs.get_FieldValueString(0), SID = rs.get_FieldValue(1) as string, IsLocal = Bool(rs.get_FieldValue(2)), Connected = Bool(rs.get_FieldValue(2)) },
+                "@d", lDomainID));
+        }
+
+        private static T First<T>(IList<T> oList) where T : class
+        {
+            return oList.Count == 0 ? null : oList[0];
         }
 
         private static T First<T>(SortedList<string, T> oColl) where T : class
         {
-            return oColl.Count == 0 ? null : oColl.Values[0];
+            return First(oColl.Values);
+        }
+
+        private static object[] Fields(Galtarix.IKdoLib.KdoRecordset rs)
+        {
+            object[] r = new object[12];
+            for (int i = 0; i < r.Length; i++)
+                r[i] = rs.get_FieldValue(i);
+            return r;
         }
 
         private static bool Bool(object o)

@@ -1,104 +1,71 @@
 using System;
 using System.Collections.Generic;
-using System.Data;
-using System.IO;
+using Galtarix.IKdoLib;
 
 namespace Galtarix.PrivateProfileData
 {
-    /// <summary>The profile tables of the admin database: SQL with named parameters, one open connection.</summary>
+    /// <summary>
+    /// The admin database through the database layer: SQL or a named procedure, with parameters
+    /// given as pairs of name and value. The profile tables come with the layer's schema files
+    /// (Sql\Admin\Schema\100_Profiles.sql).
+    /// </summary>
     internal class ProfileDb : IDisposable
     {
-        private IDbConnection m_oConnection;
-        private readonly Stack<IDbTransaction> m_oTransactions = new Stack<IDbTransaction>();
+        private KdoDatabase m_oDb = new KdoDatabaseClass();
 
         public ProfileDb()
         {
-            m_oConnection = Open();
-            using (StreamReader oReader = new StreamReader(typeof(ProfileDb).Assembly.GetManifestResourceStream("ProfileSchema.sql")))
-                Exec(oReader.ReadToEnd());
+            m_oDb.Open();
         }
 
-        private static IDbConnection Open()
+        private KdoCommand Command(string strSql, object[] oArgs)
         {
-            string strFile = Path.Combine(Galtarix.RENLETEC.Configuration.AscentInfo.ServerPath, "AdminDB", "ACSystem.db");
-            Directory.CreateDirectory(Path.GetDirectoryName(strFile));
-            IDbConnection o = new Mono.Data.Sqlite.SqliteConnection("Data Source=" + strFile);
-            o.Open();
-            return o;
-        }
-
-        private IDbCommand Command(string strSql, object[] oArgs)
-        {
-            IDbCommand oCommand = m_oConnection.CreateCommand();
-            oCommand.CommandText = strSql;
-            if (m_oTransactions.Count > 0)
-                oCommand.Transaction = m_oTransactions.Peek();
+            KdoCommand oCommand = m_oDb.GetNewCommand(strSql, CommandType.KDO_COMMAND_DEFAULT);
             for (int i = 0; i + 1 < oArgs.Length; i += 2)
-            {
-                IDbDataParameter p = oCommand.CreateParameter();
-                p.ParameterName = (string)oArgs[i];
-                p.Value = oArgs[i + 1] ?? DBNull.Value;
-                oCommand.Parameters.Add(p);
-            }
+                oCommand.AddParameter(((string)oArgs[i]).TrimStart('@'), oArgs[i + 1]);
             return oCommand;
         }
 
-        /// <summary>Runs the SQL; oArgs are pairs of parameter name and value.</summary>
+        /// <summary>Runs the SQL or procedure; returns the number of rows it changed.</summary>
         public int Exec(string strSql, params object[] oArgs)
         {
-            using (IDbCommand c = Command(strSql, oArgs))
-                return c.ExecuteNonQuery();
+            return Command(strSql, oArgs).Execute(false);
         }
 
         /// <summary>Runs the INSERT and returns the new row's key.</summary>
         public int Insert(string strSql, params object[] oArgs)
         {
-            using (IDbCommand c = Command(strSql + "; SELECT last_insert_rowid()", oArgs))
-                return Convert.ToInt32(c.ExecuteScalar());
+            Exec(strSql, oArgs);
+            return Convert.ToInt32(Value("SELECT last_insert_rowid()"));
         }
 
-        public List<object[]> Rows(string strSql, params object[] oArgs)
+        /// <summary>Each row, as fnRead makes it from the recordset on that row.</summary>
+        public List<T> Rows<T>(string strSql, Func<KdoRecordset, T> fnRead, params object[] oArgs)
         {
-            List<object[]> oRows = new List<object[]>();
-            using (IDbCommand c = Command(strSql, oArgs))
-            using (IDataReader r = c.ExecuteReader())
-                while (r.Read())
-                {
-                    object[] oRow = new object[r.FieldCount];
-                    r.GetValues(oRow);
-                    for (int i = 0; i < oRow.Length; i++)
-                        if (oRow[i] is DBNull) oRow[i] = null;
-                    oRows.Add(oRow);
-                }
+            List<T> oRows = new List<T>();
+            KdoRecordset oRs = Command(strSql, oArgs).OpenRecordset();
+            for (; !oRs.EOF; oRs.MoveNext())
+                oRows.Add(fnRead(oRs));
+            oRs.Close();
             return oRows;
         }
 
-        /// <summary>The first row, or null.</summary>
-        public object[] Row(string strSql, params object[] oArgs)
+        /// <summary>The first field of the first row; null when there is no row.</summary>
+        public object Value(string strSql, params object[] oArgs)
         {
-            List<object[]> oRows = Rows(strSql, oArgs);
-            return oRows.Count == 0 ? null : oRows[0];
+            List<object> oValues = Rows(strSql, rs => rs.get_FieldValue(0), oArgs);
+            return oValues.Count == 0 ? null : oValues[0];
         }
 
-        public void Proc(string strName, params object[] oArgs)
-        {
-            throw new NotImplementedException(strName);
-        }
-
-        public int BeginTrans()
-        {
-            m_oTransactions.Push(m_oConnection.BeginTransaction());
-            return m_oTransactions.Count;
-        }
-
-        public void CommitTrans() { m_oTransactions.Pop().Commit(); }
-        public void RollBackTrans() { m_oTransactions.Pop().Rollback(); }
+        public void BeginTrans() { m_oDb.BeginTransaction(); }
+        public void CommitTrans() { m_oDb.CommitTransaction(); }
+        public void RollBackTrans() { m_oDb.RollbackTransaction(); }
 
         public void Dispose()
         {
-            if (m_oConnection != null)
-                m_oConnection.Dispose();
-            m_oConnection = null;
+            if (m_oDb != null)
+                m_oDb.Close();
+            m_oDb = null;
         }
     }
 }

@@ -94,6 +94,28 @@ namespace Galtarix.Tests.Profiles
         }
 
         [Fact]
+        public void FacadeGivesNewItemsToTheDefaultGroup()
+        {
+            Galtarix.PrivateProfileDataCom.ProfileData oProfile = new Galtarix.PrivateProfileDataCom.ProfileData();
+            oProfile.InitProfileData();
+            int nDefault = oProfile.GetDefaultGroupID(2);
+            Assert.Equal("Everyone", oProfile.GetDefaultGroup(2));
+            oProfile.RemoveProfileRight(nDefault, 2, "New batch class");
+            try
+            {
+                Assert.True(oProfile.ValidateUser(m_strUser, "pw"));
+                Assert.False(oProfile.HasRight(2, "New batch class"));
+                oProfile.LinkToDefaultGroupForNewItem(2, "New batch class");
+                Assert.True(oProfile.HasRight(2, "New batch class"));
+            }
+            finally
+            {
+                oProfile.RemoveProfileRight(nDefault, 2, "New batch class");
+                oProfile.Dispose();
+            }
+        }
+
+        [Fact]
         public void FacadeChangesPasswordOnlyWithTheOldOne()
         {
             Galtarix.PrivateProfileDataCom.ProfileData oProfile = new Galtarix.PrivateProfileDataCom.ProfileData();

@@ -1,5 +1,5 @@
 -- User profiles, groups and rights of Galtarix.PrivateProfileData, in the admin database.
--- Created when absent. A fresh database holds the administrator "Admin" (no password) with the
+-- A fresh database holds the administrator "Admin" (no password) with the
 -- Administration right, which gives every right, and the built-in groups Everyone and None.
 
 -- Users (IsGroup = 0) and groups (IsGroup = 1) share one key space: rights are given to either.

@@ -1,0 +1,1 @@
+DELETE FROM StatsModuleLaunch; DELETE FROM StatsBatchModule; DELETE FROM StatsBatch; DELETE FROM StatsFormType
