@@ -224,11 +224,10 @@ namespace Galtarix.ACSysInfo
             WriteLine( DorvolinResourceManager.ReplaceProductTokens( cm_strSectionSeparator ) );
 
             String version;
-            // OpenSubKey returns null if the key is missing, and then GetValue throws and ends the
-            // whole report.
+            // A missing key leaves the version blank, as a missing msxml.dll does below.
             using (RegistryKey registry = Registry.LocalMachine.OpenSubKey(cm_strMDACRegKey))
             {
-                version = (string)registry.GetValue(cm_strMDACRegValue);
+                version = registry == null ? "" : (string)registry.GetValue(cm_strMDACRegValue);
             }
 
             strComponent = m_oStrResMgr.GetString("MDACName") + "\t\t" + version;

@@ -433,12 +433,12 @@ namespace Galtarix.ACDeployUtil
                 {
                     // COM objects are released in the finally block, so an exception still lets go
                     // of the database.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(siteInfo);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(siteInfo)) System.Runtime.InteropServices.Marshal.ReleaseComObject(siteInfo);
                     siteInfo = null;
                 }
                 if (login != null)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(login);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(login)) System.Runtime.InteropServices.Marshal.ReleaseComObject(login);
                     login = null;
                 }
             }
@@ -524,25 +524,25 @@ namespace Galtarix.ACDeployUtil
                     // The recordset is closed before its database, and the site objects are
                     // released last.
                     rstQueues.Close();
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(rstQueues);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rstQueues)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rstQueues);
                     rstQueues = null;
                 }
 
                 if (kdodb != null)
                 {
                     kdodb.Close();
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(kdodb);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(kdodb)) System.Runtime.InteropServices.Marshal.ReleaseComObject(kdodb);
                     kdodb = null;
                 }
 
                 if (siteInfo != null)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(siteInfo);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(siteInfo)) System.Runtime.InteropServices.Marshal.ReleaseComObject(siteInfo);
                     siteInfo = null;
                 }
                 if (login != null)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(login);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(login)) System.Runtime.InteropServices.Marshal.ReleaseComObject(login);
                     login = null;
                 }
             }
