@@ -140,7 +140,7 @@ namespace Galtarix.ACIS.AcisCfg
    private static void LaunchInstSvc(string strOptions)
    {
       
-      string strScsName = Path.Combine(AscentInfo.ExePath, "InstSvc");
+      string strScsName = Path.Combine(AscentInfo.ExePath, "InstSvc.exe");
       // The key path is quoted because "ACI Service" contains a space. When no options are given,
       // the argument keeps a trailing space.
       string strArgument = "/k \"ACIS\\ACI Service\" " + strOptions;

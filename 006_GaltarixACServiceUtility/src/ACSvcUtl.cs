@@ -67,7 +67,7 @@ namespace Galtarix.ACService.Utility
           m_strInstallUtil = Path.Combine( System.Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), "InstallUtil.exe" );
           // ACSvc.exe is expected in the same folder as this assembly; InstallUtil comes from the
           // running framework's runtime directory.
-          m_strServicePath = Path.Combine( Assembly.GetExecutingAssembly().Location.Substring( 0, Assembly.GetExecutingAssembly().Location.LastIndexOf( "\\" ) ), "ACSvc.exe" );
+          m_strServicePath = Path.Combine( Path.GetDirectoryName( Assembly.GetExecutingAssembly().Location ), "ACSvc.exe" );
       }
 
       public string TcpPort
@@ -855,6 +855,13 @@ namespace Galtarix.ACService.Utility
           SERVICE_WIN32_SHARE_PROCESS          = 0x00000020,
           SERVICE_WIN32                        = SERVICE_WIN32_OWN_PROCESS | SERVICE_WIN32_SHARE_PROCESS
       }
+
+      // The names that WindowsService.cs uses for the same values.
+      public enum SCManagerAccess : int { SC_MANAGER_CONNECT = 0x00000001, SC_MANAGER_CREATE_SERVICE = 0x00000002 }
+      public enum ServiceAccess : int { SERVICE_QUERY_CONFIG = ServiceEnum.SERVICE_QUERY_CONFIG, SERVICE_CHANGE_CONFIG = ServiceEnum.SERVICE_CHANGE_CONFIG }
+      public enum ServiceType : int { SERVICE_WIN32_OWN_PROCESS = ServiceProcessType.SERVICE_WIN32_OWN_PROCESS }
+      public enum ServiceSeverity : int { SERVICE_ERROR_NORMAL = ServiceErrorControl.SERVICE_ERROR_NORMAL }
+      public enum InfoLevel : int { SERVICE_CONFIG_DESCRIPTION = ServiceInfoLevel.SERVICE_CONFIG_DESCRIPTION }
 
       public enum ServiceStartType : int
       {

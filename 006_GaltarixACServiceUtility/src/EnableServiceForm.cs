@@ -19,7 +19,7 @@ namespace Galtarix.ACService.Utility
 
         /// <summary>Logon User Account Type.
         /// </summary>
-        public enum eLocalOrNetworkService { Local, Network };
+        public enum eLocalOrNetworkService { Local, Network, NetworkService = Network };
 
         /// <summary>Name of Service selected.
         /// </summary>
@@ -449,7 +449,7 @@ namespace Galtarix.ACService.Utility
                     {
                         // Any error makes it an error message. Warnings alone give a warning.
                         ResourceMessageForm.MsgTypeEnum eMsgType = ex.HasErrors() ?
-                            ResourceMessageForm.MsgTypeEnum.ERR_MSG : ResourceMessageForm.MsgTypeEnum.WANING_MSG;
+                            ResourceMessageForm.MsgTypeEnum.ERR_MSG : ResourceMessageForm.MsgTypeEnum.WARNING_MSG;
                         string strMessage = ex.ValidationMessage;
 
                         MessageBox.Show(strMessage);
@@ -577,9 +577,8 @@ namespace Galtarix.ACService.Utility
             {
                 string strHelpFile = System.Reflection.Assembly.GetEntryAssembly().Location;
 
-                // Cutting at the last backslash leaves the folder, and Path.Combine then appends
-                // the file name.
-                strHelpFile = strHelpFile.Substring(0, strHelpFile.LastIndexOf("\\"));
+                // The entry assembly's folder, to which Path.Combine then appends the file name.
+                strHelpFile = System.IO.Path.GetDirectoryName(strHelpFile);
                 strHelpFile = System.IO.Path.Combine(strHelpFile, System.Reflection.Assembly.GetEntryAssembly().GetName().Name + ".chm");
 
                 obKChmHlp.ShowHelp(strHelpFile, nHelpId);
@@ -588,7 +587,8 @@ namespace Galtarix.ACService.Utility
             {
                 // The COM object is released even when locating or showing help throws. The
                 // exception still propagates.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(obKChmHlp);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(obKChmHlp))
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(obKChmHlp);
             }
         }
 

@@ -131,7 +131,10 @@ namespace Galtarix.ACService.Utility
 		public enum MsgTypeEnum
 		{
 			WARNING_MSG,
-			ERR_MSG
+			ERR_MSG,
+			// The names that 050 uses.
+			Warning = WARNING_MSG,
+			Error = ERR_MSG
 		};
 
 	}

@@ -20,5 +20,10 @@ namespace Galtarix.ACService
 		/// The Services will read and write the information contained in the ITable.
 		/// </summary>
 		ReadWrite		= 3,
+
+		// The names that 054 uses for the same access types.
+		atRead			= ReadOnly,
+		atWrite			= WriteOnly,
+		atReadWrite		= ReadWrite,
 	}
 }

@@ -23,6 +23,7 @@ namespace CustomDeploySysTray
 			m_strBaloonTitle = strBaloonTitle;
 			m_iBaloonTimeout = iBaloonTimeout;
 			ShowInTaskbar = false;
+			WindowState = FormWindowState.Minimized;
 			m_oNotifyIcon.Icon = SystemIcons.Information;
 			m_oNotifyIcon.Text = strHoverText;
 			if (iTimerInterval > 0)
@@ -33,16 +34,13 @@ namespace CustomDeploySysTray
 			}
 		}
 
-		// Application.Run shows the form: the form stays hidden, its icon and balloon show.
-		protected override void SetVisibleCore(bool value)
+		// Application.Run shows the form: it hides at once, and its icon and balloon show.
+		protected override void OnLoad(EventArgs e)
 		{
-			if (!IsHandleCreated)
-			{
-				CreateHandle();
-				m_oNotifyIcon.Visible = true;
-				ShowBaloon();
-			}
-			base.SetVisibleCore(false);
+			base.OnLoad(e);
+			BeginInvoke(new MethodInvoker(Hide));
+			m_oNotifyIcon.Visible = true;
+			ShowBaloon();
 		}
 
 		private void ShowBaloon()

@@ -89,6 +89,17 @@ namespace Galtarix.ACIS.ACISInterface
         /// <summary>
         /// v9.SP2.FP3 operation UpdateLastDownloadComplete
         /// </summary>
-		UpdateLastDownloadComplete = 805
+		UpdateLastDownloadComplete = 805,
+
+		// The same operations under the names the ACIS remote client (Galtarix.ACIS.Remote) uses.
+		GET_FILE = GetFile, GET_ADMIN_DATA = GetAdminData, GET_TID_STATUS = GetTIDStatus, ACTION = Action,
+		CONVERT_OFFLINE_ACTIVATION = UseVolumeActivations, GET_FEATURE_ACTIVATION = GetFeatureActivation,
+		CHANGE_USER = ChangeUser, GET_CENTRAL_SITE_INFO = GetCentralSiteInfo,
+		GET_NEW_TID = GetNewTIDV5, GET_TID_STATUS2 = GetTIDStatusV5, ACTION2 = ActionV5,
+		LOOKUP = Lookup, GET_BATCHES_TO_DOWNLOAD = GetBatchesToDownload, GET_BATCH_PROPERTIES = GetBatchProperties,
+		UPDATE_BATCH_DOWNLOAD_STATUS = UpdateBatchDownloadStatus, NOTIFY_BATCH_REMOTELY_DELETED = NotifyBatchRemotelyDeleted,
+		GET_FILE_FROM_PATH = GetFileFromPath, HAS_PUBLISHED_BATCH_DEF = HasPublishedBatchDef,
+		GET_SCAN_PROFILE_FILES = GetScanProfileFiles, GET_FILE_PART = GetFilePart,
+		HAS_PUBLISHED_BATCH_DEF2 = HasPublishedBatchDef2, UPDATE_LAST_DWLD_COMPLETE = UpdateLastDownloadComplete
 	};
 }

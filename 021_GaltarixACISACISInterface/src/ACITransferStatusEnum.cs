@@ -45,6 +45,13 @@ namespace Galtarix.ACIS.ACISInterface
 		/// <summary>
 		/// ACIS server replicating the batch from the database to the file system cache area.
 		/// </summary>
-		Replicating		    = 8
+		Replicating		    = 8,
+		/// <summary>
+		/// Results of the ACIS remote client (Galtarix.ACIS.Remote): the files were written, the server
+		/// sent no file data, the server does not know the TID (its error 8005).
+		/// </summary>
+		Success = 9,
+		ErrorNoFileData = 10,
+		TIDDOESNOTEXIST = 11
 	}
 }

@@ -1,0 +1,150 @@
+// Stand-in for ACSvc.exe, the capture service ("Ascent Capture Service") that hosts the service
+// components registered under HKLM\Software\Galtarix Image Products\Ascent Capture Service
+// \<Product>\<Component>. Its part here: it runs as a service (under mono-service) and answers the
+// service utilities' (006) validation at http://localhost:<HttpPort>/ACService with the errors and
+// warnings of the enabled components. Its installer (run by InstallUtil) enters the service in the
+// service control manager, as the service installers do on Windows.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Configuration.Install;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.InteropServices;
+using System.Runtime.Remoting;
+using System.Runtime.Remoting.Channels;
+using System.Runtime.Remoting.Channels.Http;
+using System.ServiceProcess;
+using Microsoft.Win32;
+
+namespace Galtarix.ACService.Host
+{
+    static class Program
+    {
+        static void Main()
+        {
+            ServiceBase.Run(new CaptureService());
+        }
+    }
+
+    public class CaptureService : ServiceBase
+    {
+        public const string Name = "Ascent Capture Service";
+        private const string cm_strRegKey = @"Software\Galtarix Image Products\Ascent Capture Service";
+        private HttpChannel m_oChannel;
+
+        public CaptureService()
+        {
+            ServiceName = Name;
+        }
+
+        protected override void OnStart(string[] args)
+        {
+            string strFolder = Path.GetDirectoryName(typeof(CaptureService).Assembly.Location);
+            List<IServiceInfo> oComponents = new List<IServiceInfo>();
+            int nHttpPort;
+            using (RegistryKey oRoot = Registry.LocalMachine.OpenSubKey(cm_strRegKey))
+            {
+                nHttpPort = Convert.ToInt32(oRoot.GetValue("HttpPort", 2424));
+                foreach (string strProduct in oRoot.GetSubKeyNames())
+                    using (RegistryKey oProduct = oRoot.OpenSubKey(strProduct))
+                        foreach (string strComponent in oProduct.GetSubKeyNames())
+                            using (RegistryKey oComponent = oProduct.OpenSubKey(strComponent))
+                                if (Convert.ToInt32(oComponent.GetValue("Enabled", 0)) == 1)
+                                    oComponents.Add((IServiceInfo)Assembly.LoadFrom(Path.Combine(strFolder, (string)oComponent.GetValue("Assembly Name")))
+                                        .CreateInstance((string)oComponent.GetValue("Class")));
+            }
+            m_oChannel = new HttpChannel(nHttpPort);
+            ChannelServices.RegisterChannel(m_oChannel, false);
+            RemotingServices.Marshal(new Validation(oComponents), "ACService");
+        }
+
+        protected override void OnStop()
+        {
+            ChannelServices.UnregisterChannel(m_oChannel);
+        }
+    }
+
+    /// <summary>The validation of the enabled components' resources.</summary>
+    public class Validation : MarshalByRefObject, IValidate
+    {
+        private readonly List<IServiceInfo> m_oComponents;
+
+        public Validation(List<IServiceInfo> oComponents)
+        {
+            m_oComponents = oComponents;
+        }
+
+        public string[] ValidateErrors()
+        {
+            return m_oComponents.SelectMany(c => c.ValidateErrorResources()).ToArray();
+        }
+
+        public string[] ValidateWarnings()
+        {
+            return m_oComponents.SelectMany(c => c.ValidateWarningResources()).ToArray();
+        }
+
+        public override object InitializeLifetimeService()
+        {
+            return null; // as long as the service runs
+        }
+    }
+
+    [RunInstaller(true)]
+    public class CaptureServiceInstaller : Installer
+    {
+        [DllImport("advapi32.dll", SetLastError = true)]
+        private static extern IntPtr OpenSCManager(string lpMachineName, string lpDatabaseName, int dwDesiredAccess);
+
+        [DllImport("advapi32.dll", SetLastError = true)]
+        private static extern IntPtr CreateService(IntPtr hSCManager, string lpServiceName, string lpDisplayName, int dwDesiredAccess, int dwServiceType,
+            int dwStartType, int dwErrorControl, string lpBinaryPathName, string lpLoadOrderGroup, IntPtr lpdwTagId, string lpDependencies, string lpServiceStartName, string lpPassword);
+
+        [DllImport("advapi32.dll", SetLastError = true)]
+        private static extern IntPtr OpenService(IntPtr hSCManager, string lpServiceName, int dwDesiredAccess);
+
+        [DllImport("advapi32.dll", SetLastError = true)]
+        private static extern bool DeleteService(IntPtr hService);
+
+        [DllImport("advapi32.dll")]
+        private static extern bool CloseServiceHandle(IntPtr hSCObject);
+
+        private const int SC_MANAGER_CREATE_SERVICE = 2, SERVICE_ALL_ACCESS = 0xF01FF, DELETE = 0x10000;
+        private const int SERVICE_WIN32_OWN_PROCESS = 0x10, SERVICE_AUTO_START = 2, SERVICE_ERROR_NORMAL = 1;
+
+        public override void Install(IDictionary stateSaver)
+        {
+            base.Install(stateSaver);
+            // The service runs as LocalSystem (no account) until the service utilities set one.
+            Manage(h => CreateService(h, CaptureService.Name, CaptureService.Name, SERVICE_ALL_ACCESS, SERVICE_WIN32_OWN_PROCESS, SERVICE_AUTO_START,
+                SERVICE_ERROR_NORMAL, typeof(CaptureService).Assembly.Location, null, IntPtr.Zero, null, null, null));
+        }
+
+        public override void Uninstall(IDictionary savedState)
+        {
+            base.Uninstall(savedState);
+            Manage(h =>
+            {
+                IntPtr hService = OpenService(h, CaptureService.Name, DELETE);
+                if (hService != IntPtr.Zero && !DeleteService(hService))
+                    hService = IntPtr.Zero;
+                return hService;
+            });
+        }
+
+        private static void Manage(Func<IntPtr, IntPtr> fnCall)
+        {
+            IntPtr hManager = OpenSCManager(null, null, SC_MANAGER_CREATE_SERVICE);
+            IntPtr hService = fnCall(hManager);
+            Win32Exception oError = hService == IntPtr.Zero ? new Win32Exception() : null;
+            if (hService != IntPtr.Zero)
+                CloseServiceHandle(hService);
+            CloseServiceHandle(hManager);
+            if (oError != null)
+                throw oError;
+        }
+    }
+}
