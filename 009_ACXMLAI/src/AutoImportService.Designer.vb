@@ -4,7 +4,7 @@ Partial Class AutoImportService
 
     'Disposes the form that this service controls.
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        If Not m_oAscView Is Nothing Then
+        If disposing AndAlso Not m_oAscView Is Nothing Then
             m_oAscView.Dispose()
         End If
     End Sub

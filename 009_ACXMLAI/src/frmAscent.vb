@@ -17,7 +17,7 @@ Friend Class frmAscent
     Private m_bRespawning As Boolean = False
     Private m_nCmdlnPollingInterval As Integer
     Private m_oImp As New CImp
-    Private m_oTimer As New Threading.Timer(AddressOf m_oTimer_Tick)
+    Private m_oTimer As New System.Threading.Timer(AddressOf m_oTimer_Tick)
     Private m_oFilesystem As DorvolinRobustFilesystem
     Private WM_THEME_CHANGED As Integer
 
@@ -283,7 +283,7 @@ Friend Class frmAscent
         End If
         ' Close is queued from a pool thread, so it runs after the current handler, such as
         ' OnFormClosing, has returned.
-        Threading.ThreadPool.QueueUserWorkItem(AddressOf Shutdown)
+        System.Threading.ThreadPool.QueueUserWorkItem(AddressOf Shutdown)
     End Sub
 
     Private Sub Shutdown(ByVal state As Object)

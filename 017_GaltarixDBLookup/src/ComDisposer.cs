@@ -16,7 +16,7 @@ namespace Galtarix.DBLookup
 		#region IDisposable implementation
 		public void Dispose()
 		{
-			if (comObject != null)
+			if (comObject != null && Marshal.IsComObject(comObject))
 				Marshal.ReleaseComObject(comObject);
 		}
 		#endregion

@@ -41,6 +41,13 @@ namespace Galtarix.DBLookup
 		/// <returns></returns>
 		public string Lookup(string strCustomStorage, string strIndexValue)
 		{
+			// The plug-in (042) sends this on unload: drop the cached lookups with their connections.
+			if (strCustomStorage == "ClearConnectionCache")
+			{
+				m_oCachedLookupHash = null;
+				return string.Empty;
+			}
+
 			bool	bInvariantValue	= false;
 			if (strCustomStorage.StartsWith("^"))
 			{

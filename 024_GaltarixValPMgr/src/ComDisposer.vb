@@ -1,7 +1,8 @@
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' Releases the wrapped COM object when a Using block ends, and does so only once.
+''' Releases the wrapped COM object when a Using block ends, and does so only once; a managed
+''' object is left alone.
 ''' </summary>
 Friend Class ComDisposer
     Implements IDisposable
@@ -13,7 +14,7 @@ Friend Class ComDisposer
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If comObject IsNot Nothing Then
+        If comObject IsNot Nothing AndAlso Marshal.IsComObject(comObject) Then
             Marshal.FinalReleaseComObject(comObject)
             comObject = Nothing
         End If

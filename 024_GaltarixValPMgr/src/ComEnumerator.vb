@@ -29,10 +29,9 @@ Friend Class ComEnumerator
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ' The wrapped enumerator must implement ICustomAdapter. Any other enumerator makes
-        ' this cast throw.
-        Dim adapter As ICustomAdapter = CType(enumerator, ICustomAdapter)
-        Marshal.FinalReleaseComObject(adapter.GetUnderlyingObject())
+        ' Only a COM collection's enumerator (an ICustomAdapter) has a COM object behind it.
+        Dim adapter As ICustomAdapter = TryCast(enumerator, ICustomAdapter)
+        If adapter IsNot Nothing Then Marshal.FinalReleaseComObject(adapter.GetUnderlyingObject())
     End Sub
 
 End Class

@@ -28,4 +28,7 @@ Public Enum DorvolinValPluginRuntimeCaller
    DorvolinValPlugRuntimeCallerUnknown = 1000
    DorvolinValPlugRuntimeCallerUnknownSequential = 1010
    DorvolinValPlugRuntimeCallerUnknownRandom = 1020
+
+   ' The name that plug-ins built against the other version of this library use (042).
+   DorvolinValPluginRuntimeCallerVerify = DorvolinValPlugRuntimeCallerVerification
 End Enum

@@ -26,6 +26,16 @@ Public Enum DorvolinValPluginRuntimeEvent
 
    DorvolinValPlugRuntimeEventUnloadBatch = 64
 
+   ' The names that plug-ins built against the other version of this library use (042).
+   DorvolinValPluginRuntimeEventLoadValidation = DorvolinValPlugRuntimeEventLoadValidation
+   DorvolinValPluginRuntimeEventDocumentPreProcess = DorvolinValPlugRuntimeEventDocPreProcess
+   DorvolinValPluginRuntimeEventFieldPreProcess = DorvolinValPlugRuntimeEventPreField
+   DorvolinValPluginRuntimeEventFieldPostProcess = DorvolinValPlugRuntimeEventPostField
+   DorvolinValPluginRuntimeEventDocumentPostProcess = DorvolinValPlugRuntimeEventDocPostProcess
+   DorvolinValPluginRuntimeEventUnloadValidation = DorvolinValPlugRuntimeEventUnloadValidation
+   DorvolinValPluginRuntimeEventHasSetupError = 128
+   DorvolinValPluginRuntimeEventScriptFunction = 256
+
    ''
    ' Unknown event, to be used for testing
    DorvolinValPlugRuntimeEventUnknown = 268435456

@@ -11,4 +11,10 @@ Public Enum DorvolinValPluginRuntimeResult
    ''
    ' Errors Validation
    DorvolinValPlugRuntimeCallerValidationError = -2
+
+   ' The names that plug-ins built against the other version of this library use (042).
+   DorvolinValPluginRuntimeResultSuccess = DorvolinValPlugRuntimeResultSuccess
+   DorvolinValPluginRuntimeResultErrorDefault = 1
+   ' Return to editing: the caller's validation error.
+   DorvolinValPluginRuntimeResultRetEdt = DorvolinValPlugRuntimeCallerValidationError
 End Enum

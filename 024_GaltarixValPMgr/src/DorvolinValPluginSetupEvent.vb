@@ -16,4 +16,9 @@ Public Enum DorvolinValPluginSetupEvent
    ''
    ' Can be fired to test a plugin
    DorvolinValPlugRuntimeEventUnknown = 268435456
+
+   ' The names that plug-ins built against the other version of this library use (042).
+   DorvolinValPluginSetupEventProperties = DorvolinValPlugSetupEventProperties
+   DorvolinValPluginSetupEventPublish = DorvolinValPlugSetupEventPublishWarnings
+   DorvolinValPluginSetupEventValidate = DorvolinValPlugSetupEventPublishErrors
 End Enum

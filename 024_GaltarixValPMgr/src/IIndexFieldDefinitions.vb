@@ -16,4 +16,7 @@ Public Interface IIndexFieldDefinitions
    ''
    ' An enumerator for use in For Each loops
    Function GetEnumerator() As System.Collections.IEnumerator
+   ''
+   ' The definition of that name (042 reads definitions through this default property)
+   Default ReadOnly Property Item(vntIndexKey As Object) As IIndexFieldDefinition
 End Interface

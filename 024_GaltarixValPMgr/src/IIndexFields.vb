@@ -19,5 +19,8 @@ Public Interface IIndexFields
    ''
    ' Whether any of the fields has changed
    Property Changed() As Boolean
+   ''
+   ' The field of that name (042 reads fields through this default property)
+   Default ReadOnly Property Item(strIndexKey As String) As IIndexField
 
 End Interface

@@ -42,7 +42,7 @@ Public Class IndexFieldDefinitions
         End Get
     End Property
 
-    Default Public ReadOnly Property Item(ByVal vntIndexKey As Object) As IIndexFieldDefinition
+    Default Public ReadOnly Property Item(ByVal vntIndexKey As Object) As IIndexFieldDefinition Implements IIndexFieldDefinitions.Item
         Get
             Return m_oCollection.Item(vntIndexKey)
         End Get

@@ -51,7 +51,7 @@ Public Class IndexFields
 
     End Sub
 
-    Public ReadOnly Property Item(ByVal strIndexKey As String) As IIndexField
+    Public ReadOnly Property Item(ByVal strIndexKey As String) As IIndexField Implements IIndexFields.Item
         Get
             ' An unknown name throws KeyNotFoundException rather than returning Nothing.
             Return m_oCollection.Item(strIndexKey)

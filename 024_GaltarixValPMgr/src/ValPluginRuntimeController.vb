@@ -198,7 +198,7 @@ Public Class ValPluginRuntimeController
                 If m_oAbsOpsSession IsNot Nothing Then
                     ' Any other reference to the same session wrapper can no longer be used
                     ' after this.
-                    Marshal.FinalReleaseComObject(m_oAbsOpsSession)
+                    Call New ComDisposer(m_oAbsOpsSession).Dispose()
                     m_oAbsOpsSession = Nothing
                 End If
             End If

@@ -57,7 +57,7 @@ Public Class ValPluginRuntimeData
         End Get
     End Property
 
-    Public ReadOnly Property CustomStorageString() As String
+    Public ReadOnly Property CustomStorageString() As String Implements IValPluginData.CustomStorageString
         Get
             Return m_strCustomStorageString
         End Get

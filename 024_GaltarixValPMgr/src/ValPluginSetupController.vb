@@ -95,10 +95,10 @@ Public Class ValPluginSetupController
         If Not m_oAssociation Is Nothing Then
             ' Releases every wrapper reference, so Session and Association objects held elsewhere
             ' can no longer be used.
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(m_oAssociation)
+            Call New ComDisposer(m_oAssociation).Dispose()
         End If
         If Not m_oAbsSession Is Nothing Then
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(m_oAbsSession)
+            Call New ComDisposer(m_oAbsSession).Dispose()
         End If
     End Sub
 End Class

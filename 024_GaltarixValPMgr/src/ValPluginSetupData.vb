@@ -1,6 +1,5 @@
 Option Explicit On
 
-Imports Galtarix.ValPMgr.IValPluginSetup
 Imports Galtarix.AbsDB
 Imports System.Runtime.InteropServices
 
@@ -107,7 +106,7 @@ Public Class ValPluginSetupData
     End Property
 
     ' Gets custom storage string for the plugin
-    Public Property CustomStorageString() As String
+    Public Property CustomStorageString() As String Implements IValPluginData.CustomStorageString
         Get
             Return m_strCustomStorageString
         End Get

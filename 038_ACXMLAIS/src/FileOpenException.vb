@@ -1,6 +1,6 @@
 Imports System.Runtime.Serialization
 
-Public Class FileOpenException
+Public Class OpenLogFileException
     Inherits System.Exception
 
     Public Sub New(ByVal message As String)

@@ -303,16 +303,16 @@ Friend Class DbValConnection : Implements IDisposable
         Catch ex As System.Runtime.InteropServices.COMException
             ' Potential odbc library error: ignore it since it is most likely due to a stored procedure alias.
         Finally
-            If Not rtsTables Is Nothing Then
+            If Not rtsTables Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(rtsTables) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(rtsTables)
             End If
-            If Not viewTables Is Nothing Then
+            If Not viewTables Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(viewTables) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(viewTables)
             End If
             If bConnectionOpen Then
                 dbADOConnection.Close()
             End If
-            Runtime.InteropServices.Marshal.ReleaseComObject(dbADOConnection)
+            If Runtime.InteropServices.Marshal.IsComObject(dbADOConnection) Then Runtime.InteropServices.Marshal.ReleaseComObject(dbADOConnection)
         End Try
     End Sub
 

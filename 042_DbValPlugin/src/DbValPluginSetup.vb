@@ -32,7 +32,7 @@ Public Class DbValPluginSetup
 
     Private Sub ShowPropertiesDialog(ByRef oSetupData As ValPluginSetupData)
         Try
-            Using frmDbvProp = New DbvProp()
+            Using frmDbvProp = New DbValPropertiesDialog()
                 frmDbvProp.FormShow(oSetupData)
             End Using
         Catch ex As Galtarix.RENLETEC.Error.DorvolinException

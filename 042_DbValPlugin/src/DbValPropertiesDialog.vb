@@ -990,7 +990,7 @@ Friend Class DbValPropertiesDialog
         dwHelpID = 156673 + tabDatabase.SelectedIndex
 
         ' show the help
-        Help.Show(dwHelpID)
+        Help.ShowAdmin(dwHelpID)
     End Sub
 
     ''' <summary>

@@ -16,6 +16,6 @@ Friend Module Help
         ' g_strHelpFile is not used here.
         hlp.ShowHelp(Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), moduleName & ".chm"), contextId)
         ' Released at once so the COM object does not wait for garbage collection.
-        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(hlp)
+        If System.Runtime.InteropServices.Marshal.IsComObject(hlp) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(hlp)
     End Sub
 End Module

@@ -32,7 +32,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 				// Lowers the runtime wrapper's reference count at once instead of waiting for
 				// finalization; the wrapped command must not be used after this, even by other
 				// holders of the same reference.
-				System.Runtime.InteropServices.Marshal.ReleaseComObject (m_oCommand);
+				if (System.Runtime.InteropServices.Marshal.IsComObject (m_oCommand)) System.Runtime.InteropServices.Marshal.ReleaseComObject (m_oCommand);
 				m_oCommand = null;
 			}
 		}

@@ -1821,7 +1821,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		private string GetInstallPath(string strNewVolume, string[] strCDDrives)
 		{
 			// Fill drives[0] with location specified in registry
-			int nDrives = strCDDrives.GetLength(0) + 1;
+			int nDrives = strCDDrives.GetLength(0) + 2;
 			string[] drives = new string[nDrives];
 			int i = 0;
 			drives[i++] = Path.Combine(AscentInfo.ServerPath, "WrkInst");
@@ -1842,6 +1842,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 					drives[i++] = strDrive;
 				}
 			}
+			Array.Resize(ref drives, i);
 
 			// Search for Reports\setup.exe
 			foreach (string strDrive in drives)

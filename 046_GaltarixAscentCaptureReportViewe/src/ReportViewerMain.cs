@@ -79,7 +79,7 @@ namespace Galtarix.AscentCapture.ReportViewer
             finally
             {
                 oBst.Cleanup();
-                System.Runtime.InteropServices.Marshal.ReleaseComObject( oBst );
+                if( System.Runtime.InteropServices.Marshal.IsComObject( oBst ) ) System.Runtime.InteropServices.Marshal.ReleaseComObject( oBst );
             }
 		}
 

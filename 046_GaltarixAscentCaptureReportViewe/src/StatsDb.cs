@@ -210,7 +210,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 					}
 					m_oDatabase.Close();
 				}
-				System.Runtime.InteropServices.Marshal.ReleaseComObject( m_oDatabase );
+				if( System.Runtime.InteropServices.Marshal.IsComObject( m_oDatabase ) ) System.Runtime.InteropServices.Marshal.ReleaseComObject( m_oDatabase );
 				m_oDatabase = null;
 			}
 		}

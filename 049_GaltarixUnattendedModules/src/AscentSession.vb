@@ -96,7 +96,7 @@ Public Class AscentSession
 
                     ' The session must not be used after this, since every wrapper reference is
                     ' dropped.
-                    Marshal.FinalReleaseComObject(m_oAscent)
+                    If Marshal.IsComObject(m_oAscent) Then Marshal.FinalReleaseComObject(m_oAscent)
                 End If
             End If
         End If

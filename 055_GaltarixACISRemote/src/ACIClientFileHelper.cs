@@ -582,7 +582,7 @@ namespace Galtarix.ACIS.Remote
 			oInArgArray[0]				= oInfo;
 			oInArgArray[1]				= strBatchGUID;
 
-			InternalExecute(ACIClientOperationsEnum.GET_BATCH_PROPERTIES, oInArgArray);
+			InternalExecute(ACIClientOperationsEnum.NOTIFY_BATCH_REMOTELY_DELETED, oInArgArray);
 		}
 
 		/// <summary>

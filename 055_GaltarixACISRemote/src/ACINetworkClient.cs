@@ -1775,6 +1775,8 @@ namespace Galtarix.ACIS.Remote
 								m_frmFileCopy.MainStatus = (new AciNetClRes()).GetString("IDS_1001");
 
 								m_frmFileCopy.ShowDialog(new ThreadStart(FileCopyPut));
+								UpdateProgressEvent -= oUpdateProgressCallback;
+								UpdateFileEvent -= oUpdateFileCallback;
 							}
                         }
                         else
@@ -1805,8 +1807,6 @@ namespace Galtarix.ACIS.Remote
 					// Delegates are generated with += to add/subscribe to events
 					// To remove/unsubscribe to events we must use -=
 					UpdateProgressEvent -= oUpdateProgressCallback;	// delegates
-					// Only the handlers from the last dialog are removed. Earlier ones stay
-					// subscribed when several folders are uploaded with the dialog.
 					UpdateFileEvent -= oUpdateFileCallback;
 				}
 			}

@@ -84,6 +84,13 @@ namespace Galtarix.RENLETEC.ACLicClnt
             nChallenge = (int)oRefArgs[0];
         }
 
+        /// <summary>Hands the licence server the activation code that the central site gave this remote site.</summary>
+        public void SetRemoteActivationCode(string strCode, int nChallenge, int nResponse)
+        {
+            object[] oRefArgs;
+            Execute(LicOperationEnum.SetRemoteActivationCode, out oRefArgs, strCode, nChallenge, nResponse);
+        }
+
         public void SetLicenseName(int nLicenseID, string strName)
         {
             object[] oRefArgs;

@@ -22,6 +22,20 @@ namespace Galtarix.RENLETEC.Xml
         {
         }
 
+        /// <summary>A new document whose root element has the name.</summary>
+        public DataElement(string strName)
+        {
+            m_oXmlDoc = NewDoc();
+            m_oXmlElement = m_oXmlDoc.CreateElement(strName);
+            m_oXmlDoc.AppendChild(m_oXmlElement);
+        }
+
+        /// <summary>The culture-independent format of dates in the suite's XML ("s": 2024-01-31T13:45:00).</summary>
+        public static string GetDateFormat()
+        {
+            return "s";
+        }
+
         private DataElement(XmlDocument oDoc, XmlElement oElement)
         {
             m_oXmlDoc = oDoc;

@@ -23,6 +23,7 @@ using System.Xml;
 using CrystalDecisions.ReportAppServer.ClientDoc;
 using CrystalDecisions.Shared;
 using Mono.Data.Sqlite;
+using PaperSize = CrystalDecisions.Shared.PaperSize;
 
 namespace CrystalDecisions.CrystalReports.Engine
 {

@@ -1,7 +1,7 @@
 // Stand-in for InstallUtil.exe of the .NET Framework: runs the installers of an assembly (the
 // public Installer classes marked [RunInstaller(true)]), giving them the command line's
 // /name=value switches as the installation's parameters. Mono's own installutil passes none.
-//   InstallUtil [/u | /uninstall] [/name[=value] ...] assembly...
+//   InstallUtil [/u | /uninstall] [/LogToConsole=false] [/name[=value] ...] assembly...
 // Install runs Install, then Commit; a failure rolls back what was installed. Exit code 1 on failure.
 using System;
 using System.Collections;
@@ -18,15 +18,16 @@ namespace Galtarix.InstallUtil
         static int Main(string[] args)
         {
             bool bUninstall = false;
-            List<string> oSwitches = new List<string>(), oAssemblies = new List<string>();
+            // As on Windows, the installers' messages go to the console unless /LogToConsole=false.
+            List<string> oSwitches = new List<string> { "LogToConsole=true" }, oAssemblies = new List<string>();
             foreach (string strArg in args)
             {
-                if (!strArg.StartsWith("/") && !strArg.StartsWith("-"))
+                if (File.Exists(strArg) || !strArg.StartsWith("/") && !strArg.StartsWith("-")) // a path here may start with '/'
                     oAssemblies.Add(strArg);
                 else if (string.Equals(strArg.Substring(1), "u", StringComparison.OrdinalIgnoreCase) || string.Equals(strArg.Substring(1), "uninstall", StringComparison.OrdinalIgnoreCase))
                     bUninstall = true;
                 else
-                    oSwitches.Add(strArg);
+                    oSwitches.Add(strArg.Substring(1)); // Mono's InstallContext takes the switches without their '/'
             }
 
             foreach (string strAssembly in oAssemblies)

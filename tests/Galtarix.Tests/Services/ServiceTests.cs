@@ -1,0 +1,436 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
+using System.Windows.Forms;
+using System.Xml.Linq;
+using Galtarix.ACService;
+using Galtarix.ACService.Installation;
+using Galtarix.ACService.Utility;
+using Galtarix.Capture.SiteMonitorService;
+using Galtarix.RENLETEC.Configuration;
+using Galtarix.SAL.Server;
+using Galtarix.Tests.Data;
+using Microsoft.Win32;
+using Xunit;
+
+namespace Galtarix.Tests.Services
+{
+    /// <summary>A capture service component as a vendor writes one.</summary>
+    public class TestComponent : IAscentCaptureService, IServiceInfo
+    {
+        public virtual string Key { get { return @"GaltarixTests\Component"; } }
+        public virtual string DisplayName { get { return "Test Component"; } }
+        public string Protocol { get { return "tcp"; } }
+        public string[] Dependencies { get { return new string[0]; } }
+        public bool RequiredLogonUser { get { return false; } }
+        public long HelpID { get { return 1; } }
+        public RequiredResource[] RequiredResources
+        {
+            get { return new[] { new RequiredResource("Images", AccessTypeEnum.ReadOnly), new RequiredResource("Batches", AccessTypeEnum.ReadWrite) }; }
+        }
+        public string[] ValidateErrorResources() { return new string[0]; }
+        public string[] ValidateWarningResources() { return new string[0]; }
+    }
+
+    public class NotAComponent
+    {
+    }
+
+    public class OtherComponent : TestComponent
+    {
+        public override string Key { get { return @"GaltarixTests2\Other"; } }
+        public override string DisplayName { get { return "Other Component"; } }
+    }
+
+    /// <summary>
+    /// Components registered under the capture service's key of this process's registry, loaded
+    /// from the tests' folder (ExePath); the shared configuration under a server path of its own.
+    /// </summary>
+    public abstract class ComponentTest : DataTest, IDisposable
+    {
+        protected const string ServiceKey = @"Software\Galtarix Image Products\Ascent Capture Service";
+        private readonly object m_oExePath = AscentInfo.GetRegistrySetting("ExePath", null, false);
+        private readonly List<string> m_oProducts = new List<string>();
+
+        protected ComponentTest()
+        {
+            AscentInfo.SetRegistrySetting("ExePath", AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/'), false);
+            Registry.LocalMachine.CreateSubKey(ServiceKey).Close();
+        }
+
+        protected void Register(string strKey, string strClass, int nEnabled, string strProtocol = "TCP")
+        {
+            m_oProducts.Add(strKey.Split('\\')[0]);
+            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(ServiceKey + "\\" + strKey))
+            {
+                oKey.SetValue("Assembly Name", "Galtarix.Tests.dll");
+                oKey.SetValue("Class", strClass);
+                oKey.SetValue("Enabled", nEnabled);
+                oKey.SetValue("Protocol", strProtocol);
+            }
+        }
+
+        protected static object Enabled(string strKey)
+        {
+            using (RegistryKey oKey = Registry.LocalMachine.OpenSubKey(ServiceKey + "\\" + strKey))
+                return oKey.GetValue("Enabled");
+        }
+
+        public new void Dispose()
+        {
+            using (RegistryKey oRoot = Registry.LocalMachine.OpenSubKey(ServiceKey, true))
+                foreach (string strProduct in m_oProducts.Distinct())
+                    oRoot.DeleteSubKeyTree(strProduct, false);
+            using (RegistryKey oKey = Registry.LocalMachine.OpenSubKey(AscentInfo.AscentHKLM, true))
+            {
+                if (m_oExePath == null) oKey.DeleteValue("ExePath", false);
+                else oKey.SetValue("ExePath", m_oExePath);
+            }
+            base.Dispose();
+        }
+    }
+
+    public class ServiceControllerTests : ComponentTest
+    {
+        [Fact]
+        public void ComponentIsFoundByKeyInAnyCase_WithThePortOfItsProtocol_AndARegistrationThatIsNoComponentIsRefused()
+        {
+            Register(@"GaltarixTests\Component", typeof(TestComponent).FullName, 1);
+            ACServiceController oController = new ACServiceController();
+
+            ServiceInfoItem oItem = oController.FindServiceComponent(@"galtarixTESTS\component", false);
+            Assert.Equal("Test Component", oItem.ServiceInfo.DisplayName);
+            Assert.False(oItem.Enabled);   // the caller's state, not the registry's
+            Assert.Equal(oController.TcpPort, oItem.Port);
+            Assert.True(oController.IsServiceComponentEnabled(@"GaltarixTests\Component"));
+            Assert.Throws<InvalidServiceKeyException>(() => oController.FindServiceComponent(@"GaltarixTests\Missing", true));
+
+            Register(@"GaltarixTests\Component", "Galtarix.Tests.NoSuchClass", 1);
+            Assert.Contains("Galtarix.Tests.NoSuchClass", Assert.Throws<InvalidServiceComponentException>(() => oController.FindServiceComponent(@"GaltarixTests\Component", true)).Message);
+            Register(@"GaltarixTests\Component", typeof(NotAComponent).FullName, 1);
+            Assert.Contains("IAscentCaptureService", Assert.Throws<InvalidServiceComponentException>(() => oController.FindServiceComponent(@"GaltarixTests\Component", true)).Message);
+            Assert.False(oController.IsServiceComponentEnabled(@"GaltarixTests\Component"));
+        }
+
+        [Fact]
+        public void EnablingWritesTheFlagAndThisHostsEntry_DisablingRemovesOnlyThisHostsEntry()
+        {
+            Register(@"GaltarixTests\Component", typeof(TestComponent).FullName, 0);
+            WriteACConfig(@"<ACConfig><Services><GaltarixTests><Service Key='GaltarixTests\Component' Host='OTHERHOST' Protocol='tcp' Port='1' /></GaltarixTests></Services></ACConfig>");
+            ServiceInfoItem oItem = new ServiceInfoItem(new TestComponent(), true, "TCP", "3581");
+
+            oItem.Update(true);
+            Assert.Equal(1, Enabled(@"GaltarixTests\Component"));
+            Assert.Equal(new[] { "OTHERHOST|tcp|1", SystemInformation.ComputerName + "|tcp|3581" }, Entries());
+
+            oItem.Enabled = false;
+            oItem.Update(true);
+            Assert.Equal(0, Enabled(@"GaltarixTests\Component"));
+            Assert.Equal(new[] { "OTHERHOST|tcp|1" }, Entries());
+        }
+
+        private string[] Entries()
+        {
+            return XElement.Load(Path.Combine(Server, "Config", "ACConfig.xml")).Descendants("Service")
+                .Select(e => e.Attribute("Host").Value + "|" + e.Attribute("Protocol").Value + "|" + e.Attribute("Port").Value).ToArray();
+        }
+
+        [Fact]
+        public void RequirementsListTheComponentsResourcesThenThoseOfTheOtherEnabledComponents()
+        {
+            Register(@"GaltarixTests\Component", typeof(TestComponent).FullName, 0);
+            Register(@"GaltarixTests2\Other", typeof(OtherComponent).FullName, 1);
+            ACServiceController oController = new ACServiceController();
+            ServiceInfoItem oItem = oController.FindServiceComponent(@"GaltarixTests\Component", true);
+
+            string strText = (string)typeof(InstSvc).GetMethod("FormatRequirementsBuffer", BindingFlags.NonPublic | BindingFlags.Instance)
+                .Invoke(new InstSvc(), new object[] { oController, oItem });
+            Assert.StartsWith("Test Component\r\n\tImages (read)\r\n\tBatches (read and write)\r\n\r\n" +
+                "The service also runs these enabled components besides Test Component; the account needs their resources too:\r\n\r\n", strText);
+            Assert.Contains("\r\nOther Component\r\n\tImages (read)\r\n\tBatches (read and write)\r\n\r\n", strText);
+        }
+    }
+
+    public class AcisCfgTests : ComponentTest
+    {
+        private const string cm_strAciKey = ServiceKey + @"\ACIS\ACI Service";
+
+        [Fact]
+        public void RegistersTheAciServiceDisabled_AndLeavesAnExistingRegistrationAlone()
+        {
+            // The key is this test's while it runs; one that was there comes back afterwards.
+            RegistryKey oOld = Registry.LocalMachine.OpenSubKey(cm_strAciKey);
+            Dictionary<string, object> oSaved = oOld == null ? null : oOld.GetValueNames().ToDictionary(n => n, n => oOld.GetValue(n));
+            Registry.LocalMachine.DeleteSubKeyTree(cm_strAciKey, false);
+            MethodInfo oCreate = Type.GetType("Galtarix.ACIS.AcisCfg.AcisCfgApp, Galtarix.ACIS.AcisCfg")
+                .GetMethod("CreateACIServiceKeys", BindingFlags.NonPublic | BindingFlags.Static);
+            try
+            {
+                oCreate.Invoke(null, null);
+                using (RegistryKey oKey = Registry.LocalMachine.OpenSubKey(cm_strAciKey, true))
+                {
+                    Assert.Equal("ACISrvc.dll|Galtarix.ACIS.ACIService.ACIServiceImpl|0|http", string.Join("|",
+                        new[] { "Assembly Name", "Class", "Enabled", "Protocol" }.Select(n => oKey.GetValue(n))));
+                    oKey.SetValue("Enabled", 1);
+                }
+                oCreate.Invoke(null, null);
+                Assert.Equal(1, Enabled(@"ACIS\ACI Service"));
+            }
+            finally
+            {
+                Registry.LocalMachine.DeleteSubKeyTree(oSaved == null ? ServiceKey + @"\ACIS" : cm_strAciKey, false);
+                if (oSaved != null)
+                    using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strAciKey))
+                        foreach (KeyValuePair<string, object> oValue in oSaved)
+                            oKey.SetValue(oValue.Key, oValue.Value);
+            }
+        }
+    }
+
+    public class EnableServiceFormTests
+    {
+        [Fact]
+        public void OkHandsTheAccountToTheHandler_TheDomainBeingThisComputer_ThenConfirms()
+        {
+            System.Net.NetworkCredential oGiven = null;
+            using (Dialogs oDialogs = new Dialogs())
+            using (EnableServiceForm frm = new EnableServiceForm("Test Component"))
+            using (Timer tmr = new Timer { Interval = 200 })
+            {
+                frm.EnableServiceHandler = c => oGiven = c;
+                tmr.Tick += delegate
+                {
+                    tmr.Stop();
+                    Dialogs.Find<RadioButton>(frm, "optUserAccount").Checked = true;
+                    Dialogs.Find<TextBox>(frm, "txtUserName").Text = "svc";
+                    Dialogs.Find<TextBox>(frm, "txtPassword").Text = "secret";
+                    Dialogs.Find<Button>(frm, "cmdOK").PerformClick();
+                };
+                tmr.Start();
+                Assert.Equal(DialogResult.OK, frm.ShowDialog());
+                Assert.Equal(new[] { "Test Component is enabled." }, oDialogs.Messages);
+                Assert.Equal("svc|secret|" + SystemInformation.ComputerName, oGiven.UserName + "|" + oGiven.Password + "|" + oGiven.Domain);
+            }
+        }
+
+        [Fact]
+        public void AccountWithoutNameOrWithTheShownPasswordForAnotherUserIsRefused_AndAFailureShowsItsHeading()
+        {
+            List<string> oHeadings = new List<string>();
+            int nCalls = 0;
+            bool bStillOpen = false;
+            using (Dialogs oDialogs = new Dialogs())
+            using (EnableServiceForm frm = new EnableServiceForm("Test Component"))
+            using (Timer tmrSteps = new Timer { Interval = 200 })
+            using (Timer tmrResult = new Timer { Interval = 50 })
+            {
+                // The service's current account, as InstSvc gives it: its password is not known.
+                frm.Credential = new System.Net.NetworkCredential("svc", ACServiceController.cm_strDummyPassword, "HOST");
+                frm.EnableServiceHandler = c => { nCalls++; throw new EnableServiceException(new string[0], new[] { "Images is missing" }); };
+                tmrResult.Tick += delegate
+                {
+                    ResourceMessageForm oResult = Application.OpenForms.OfType<ResourceMessageForm>().FirstOrDefault();
+                    if (oResult == null) return;
+                    oHeadings.Add(Dialogs.Find<Label>(oResult, "lblHeading").Text);
+                    oResult.Close();
+                };
+                tmrSteps.Tick += delegate
+                {
+                    tmrSteps.Stop();
+                    TextBox txtUser = Dialogs.Find<TextBox>(frm, "txtUserName");
+                    Button cmdOK = Dialogs.Find<Button>(frm, "cmdOK");
+                    txtUser.Text = "";
+                    cmdOK.PerformClick();
+                    txtUser.Text = "other";
+                    cmdOK.PerformClick();
+                    Dialogs.Find<TextBox>(frm, "txtPassword").Text = "pw";
+                    cmdOK.PerformClick();
+                    bStillOpen = frm.Visible;   // a failure leaves the dialog open
+                    frm.Close();
+                };
+                tmrResult.Start();
+                tmrSteps.Start();
+                frm.ShowDialog();
+                Assert.Equal(new[] { "Enter the user name of the account.", "Enter the password of the account." }, oDialogs.Messages.Take(2));
+                Assert.Equal(1, nCalls);
+                Assert.True(bStillOpen);
+                Assert.Equal(new[] { "The service component reported warnings:" }, oHeadings);
+            }
+        }
+    }
+
+    /// <summary>
+    /// The programs of bin/ as processes on an installation of their own: a registry whose product
+    /// key points at the test's server path, and beside it the service database of the service
+    /// control manager's stand-in.
+    /// </summary>
+    public class InstallationTests : DataTest
+    {
+        private const string ComponentKey = ServiceKeyName + @"\ACIS\ACI Service";
+        private const string ServiceKeyName = @"Software\Galtarix Image Products\Ascent Capture Service";
+        private static readonly string Bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."));
+        private readonly string m_strRegistry;
+        private string m_strOutput;
+
+        public InstallationTests()
+        {
+            m_strRegistry = Path.Combine(Server, "registry");
+            Set(@"Software\Galtarix Image Products\Ascent Capture\3.0", "ServerPath", Server);
+            Set(@"Software\Galtarix Image Products\Ascent Capture\3.0", "LocalPath", Path.Combine(Server, "local"));
+            Set(@"Software\Galtarix Image Products\Ascent Capture\3.0", "ExePath", Bin);
+        }
+
+        private static int FreePort()
+        {
+            TcpListener oFree = new TcpListener(IPAddress.Loopback, 0);
+            oFree.Start();
+            int nPort = ((IPEndPoint)oFree.LocalEndpoint).Port;
+            oFree.Stop();
+            return nPort;
+        }
+
+        // Mono keeps a key as a folder (its path in lower case) holding values.xml.
+        private string ValuesFile(string strKey)
+        {
+            return Path.Combine(m_strRegistry, "LocalMachine", strKey.Replace('\\', '/').ToLowerInvariant(), "values.xml");
+        }
+
+        private void Set(string strKey, string strName, object oValue)
+        {
+            string strFile = ValuesFile(strKey);
+            Directory.CreateDirectory(Path.GetDirectoryName(strFile));
+            XElement oValues = File.Exists(strFile) ? XElement.Load(strFile) : new XElement("values");
+            oValues.Add(new XElement("value", new XAttribute("name", strName), new XAttribute("type", oValue is int ? "int" : "string"), oValue));
+            File.WriteAllText(strFile, oValues.ToString());
+        }
+
+        private string Get(string strKey, string strName)
+        {
+            return XElement.Load(ValuesFile(strKey)).Elements().Single(v => (string)v.Attribute("name") == strName).Value;
+        }
+
+        /// <summary>Runs bin/&lt;program&gt;.exe; its exit code as the system keeps it (the low byte).</summary>
+        private int Run(string strProgram, params string[] astrArgs)
+        {
+            ProcessStartInfo oStart = new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, strProgram + ".exe") + "\" " +
+                string.Join(" ", astrArgs.Select(a => "\"" + a + "\"")))
+            { UseShellExecute = false, RedirectStandardOutput = true };
+            oStart.EnvironmentVariables["MONO_REGISTRY_PATH"] = m_strRegistry;
+            oStart.EnvironmentVariables["MONO_IOMAP"] = "all";
+            using (Process oProcess = Process.Start(oStart))
+            {
+                m_strOutput = oProcess.StandardOutput.ReadToEnd();
+                oProcess.WaitForExit();
+                return oProcess.ExitCode;
+            }
+        }
+
+        /// <summary>The process id of the capture service's mono-service while it runs, else 0.</summary>
+        private int ServiceProcess()
+        {
+            string strLock = Path.Combine(Server, "services", "Ascent Capture Service", "lock");
+            if (!File.Exists(strLock)) return 0;
+            int nPid = int.Parse(File.ReadAllText(strLock).Trim());
+            return Directory.Exists("/proc/" + nPid) ? nPid : 0;
+        }
+
+        [Fact]
+        public void InstSvcEnablesTheAciServiceAndStartsTheService_RestartsIt_AndAcisCfgDisablesIt()
+        {
+            // As 003 registers the component; the service's remoting port is a free one.
+            Set(ServiceKeyName, "HttpPort", FreePort().ToString());
+            Set(ComponentKey, "Assembly Name", "ACISrvc.dll");
+            Set(ComponentKey, "Class", "Galtarix.ACIS.ACIService.ACIServiceImpl");
+            Set(ComponentKey, "Enabled", 0);
+            Set(ComponentKey, "Protocol", "http");
+            Assert.Equal(0, Run("InstallUtil", Path.Combine(Bin, "ACSvc.exe")));
+            try
+            {
+                Assert.Equal(0, Run("InstSvc", "/k", @"ACIS\ACI Service", "/s"));   // validated by the running service
+                Assert.Equal("1", Get(ComponentKey, "Enabled"));
+                XElement oEntry = XElement.Load(Path.Combine(Server, "Config", "ACConfig.xml")).Descendants("Service").Single();
+                Assert.Equal(@"ACIS\ACI Service|http|" + Get(ServiceKeyName, "HttpPort"), oEntry.Attribute("Key").Value + "|" + oEntry.Attribute("Protocol").Value + "|" + oEntry.Attribute("Port").Value);
+                int nService = ServiceProcess();
+                Assert.NotEqual(0, nService);
+
+                Assert.Equal(0, Run("InstSvc", "/r"));
+                for (DateTime dtmEnd = DateTime.Now.AddSeconds(10); ServiceProcess() == 0 && DateTime.Now < dtmEnd; )
+                    System.Threading.Thread.Sleep(100);   // the service starts in the background
+                Assert.NotEqual(0, ServiceProcess());
+                Assert.NotEqual(nService, ServiceProcess());
+
+                // The last component disabled, the service is stopped; its uninstall then stops
+                // where InstallUtil is not in Mono's framework folder.
+                Assert.Equal(0, Run("Galtarix.ACIS.AcisCfg", "/d", "/s"));
+                Assert.Equal("0", Get(ComponentKey, "Enabled"));
+                Assert.Empty(XElement.Load(Path.Combine(Server, "Config", "ACConfig.xml")).Descendants("Service"));
+                Assert.Equal(0, ServiceProcess());
+            }
+            finally
+            {
+                if (ServiceProcess() != 0)
+                    Process.GetProcessById(ServiceProcess()).Kill();
+            }
+        }
+
+        [Fact]
+        public void SiteMonitorInstallsUnattendedWithTheMissingLicenceLogged()
+        {
+            SALicSvrOptions oOptions = new SALicSvrOptions { LegacyServerPort = FreePort() };
+            Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oOptions.LegacyServerPort.ToString());
+            using (new SALicServerHost(oOptions))
+                Assert.Equal(0, Run("InstallUtil", "/unattended", @"/username=CORP\svc", "/password=pw", Path.Combine(Bin, "Galtarix.Capture.SiteMonitorService.exe")));
+            Assert.StartsWith("No Enterprise license is available for Galtarix Capture Site Monitor Service.", m_strOutput);
+        }
+    }
+
+    public class SiteMonitorServiceTests : IDisposable
+    {
+        private const string cm_strClientKey = @"SOFTWARE\Galtarix\SALicClient";
+        private readonly object m_oOldPort;
+        private readonly SALicServerHost m_oHost;
+
+        private class Service : SiteMonitorService
+        {
+            public void Start() { OnStart(new string[0]); }
+        }
+
+        public SiteMonitorServiceTests()
+        {
+            TcpListener oFree = new TcpListener(IPAddress.Loopback, 0);
+            oFree.Start();
+            SALicSvrOptions oOptions = new SALicSvrOptions { LegacyServerPort = ((IPEndPoint)oFree.LocalEndpoint).Port };
+            oFree.Stop();
+            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
+            {
+                m_oOldPort = oKey.GetValue("ServerPort");
+                oKey.SetValue("ServerPort", oOptions.LegacyServerPort);
+            }
+            m_oHost = new SALicServerHost(oOptions);
+        }
+
+        public void Dispose()
+        {
+            m_oHost.Dispose();
+            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
+            {
+                if (m_oOldPort == null) oKey.DeleteValue("ServerPort");
+                else oKey.SetValue("ServerPort", m_oOldPort);
+            }
+        }
+
+        [Fact]
+        public void StartsIdle_PublishingNoSite_AsTheLicenceServerRefusesEnterprise()
+        {
+            Service oService = new Service();
+            oService.Start();
+            Assert.Null(typeof(SiteMonitorService).GetField("captureSite", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(oService));
+            Assert.False(ProjectInstaller.HasEnterpriseLicense());
+        }
+    }
+}
