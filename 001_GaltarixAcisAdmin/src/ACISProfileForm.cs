@@ -2882,7 +2882,7 @@ public class ACISProfileForm : System.Windows.Forms.Form
         // ConvertTime splits a stored interval into a count and a unit index for the combo box.
         // Setting these controls raises change handlers, and InitStatus resets the flag
         // afterwards.
-        updPollEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSAPollingInterval, out nType );
+        updPollEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSAPollingInterval, ref nType );
         cboTimeType1.SelectedIndex = nType;
         if (PollingUtility.IsNeverPoll(oPolling.RSAPollingInterval) ) 
         {
@@ -2901,10 +2901,10 @@ public class ACISProfileForm : System.Windows.Forms.Form
 
         
         nType = -1;
-        updRetryEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSARetryInterval, out nType );
+        updRetryEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSARetryInterval, ref nType );
         cboTimeType2.SelectedIndex = nType;
         nType = -1;
-        updUpto.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSARetryUpto, out nType );
+        updUpto.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSARetryUpto, ref nType );
         cboTimeType3.SelectedIndex = nType;
 
         if (PollingUtility.IsNeverRetry(oPolling.RSARetryInterval) ) 
@@ -2919,7 +2919,7 @@ public class ACISProfileForm : System.Windows.Forms.Form
         }
 
         nType = -1;
-        updCheckEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSAStatusPollingInterval, out nType );
+        updCheckEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSAStatusPollingInterval, ref nType );
         cboTimeType4.SelectedIndex = nType;
 
         if (oPolling.CentralControl)
@@ -3021,7 +3021,7 @@ public class ACISProfileForm : System.Windows.Forms.Form
                                                                 cboTimeType1.SelectedIndex );
             // The controls are reset from the stored value, so they show the count and unit that
             // ConvertTime chooses.
-            updPollEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSAPollingInterval, out nType );
+            updPollEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSAPollingInterval, ref nType );
             cboTimeType1.SelectedIndex = nType;
             oPolling.RSAPollingStart = ctlStartDate.Value.Date.Add(ctlStartTime.Value.TimeOfDay);
 
@@ -3038,10 +3038,10 @@ public class ACISProfileForm : System.Windows.Forms.Form
             oPolling.RSARetryUpto     = PollingUtility.ConvertTime( (int)updUpto.Value, 
                                                                     cboTimeType3.SelectedIndex );
             nType = -1;
-            updRetryEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSARetryInterval, out nType );
+            updRetryEvery.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSARetryInterval, ref nType );
             cboTimeType2.SelectedIndex = nType;
             nType = -1;
-            updUpto.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSARetryUpto, out nType );
+            updUpto.Value = (decimal)PollingUtility.ConvertTime( oPolling.RSARetryUpto, ref nType );
             cboTimeType3.SelectedIndex = nType;
         }
         else if( this.optNeverRetry.Checked )
@@ -3056,7 +3056,7 @@ public class ACISProfileForm : System.Windows.Forms.Form
             oPolling.RSAStatusPollingInterval = PollingUtility.ConvertTime( (int)updCheckEvery.Value, 
                                                                     cboTimeType4.SelectedIndex);     
             nType = -1;
-            updCheckEvery.Value = ( decimal )PollingUtility.ConvertTime( oPolling.RSAStatusPollingInterval, out nType );
+            updCheckEvery.Value = ( decimal )PollingUtility.ConvertTime( oPolling.RSAStatusPollingInterval, ref nType );
             cboTimeType4.SelectedIndex = nType;
         }
     }

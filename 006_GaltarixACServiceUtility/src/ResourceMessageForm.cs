@@ -134,7 +134,10 @@ namespace Galtarix.ACService.Utility
 			ERR_MSG,
 			// The names that 050 uses.
 			Warning = WARNING_MSG,
-			Error = ERR_MSG
+			Error = ERR_MSG,
+			// The names that 068 uses.
+			msgTypeWarning = WARNING_MSG,
+			msgTypeError = ERR_MSG
 		};
 
 	}

@@ -99,7 +99,7 @@ Module Application
                     End If
                     ' Releases the runtime wrapper now, so the database connection does not stay
                     ' alive until finalization.
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oOldDatabase)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(oOldDatabase) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oOldDatabase)
                 End If
             End Try
         Catch e As TimeoutException
@@ -337,7 +337,7 @@ Module Application
                 End If
             Finally
                 rs.Close()
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(rs)
+                If System.Runtime.InteropServices.Marshal.IsComObject(rs) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(rs)
             End Try
 
             ' Declared WithEvents, so Status and Warning events reach the handlers below while
@@ -619,7 +619,7 @@ Module Application
         Finally
             If Not rs Is Nothing Then
                 rs.Close()
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(rs)
+                If System.Runtime.InteropServices.Marshal.IsComObject(rs) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(rs)
             End If
         End Try
     End Sub

@@ -191,10 +191,10 @@ Class BatchesConvert
             ' oBatchCatalogRs is opened before the Try, so it is never Nothing here.
             ' oCustomStringRs can be, if its own open failed.
             oBatchCatalogRs.Close()
-            Marshal.ReleaseComObject(oBatchCatalogRs)
+            If Marshal.IsComObject(oBatchCatalogRs) Then Marshal.ReleaseComObject(oBatchCatalogRs)
             If oCustomStringRs IsNot Nothing Then
                 oCustomStringRs.Close()
-                Marshal.ReleaseComObject(oCustomStringRs)
+                If Marshal.IsComObject(oCustomStringRs) Then Marshal.ReleaseComObject(oCustomStringRs)
             End If
         End Try
     End Sub
@@ -259,7 +259,7 @@ Class BatchesConvert
             If m_oOldBatchDatabaseFactory.IsCloseDatabaseAfterConvert() Then
                 oKdoDb.Close()
             End If
-            Marshal.ReleaseComObject(oKdoDb)
+            If Marshal.IsComObject(oKdoDb) Then Marshal.ReleaseComObject(oKdoDb)
         End Try
 
         Return bRetVal
@@ -347,7 +347,7 @@ Class BatchesConvert
                         End If
                     Finally
                         oRs.Close()
-                        Marshal.ReleaseComObject(oRs)
+                        If Marshal.IsComObject(oRs) Then Marshal.ReleaseComObject(oRs)
                     End Try
                 End If
             End If
@@ -370,7 +370,7 @@ Class BatchesConvert
                     oDestination.Close()
                 End If
 
-                Marshal.ReleaseComObject(oDestination)
+                If Marshal.IsComObject(oDestination) Then Marshal.ReleaseComObject(oDestination)
             End If
             ' This rollback discards every uncommitted change in the system database, not only
             ' this batch's, and the exception is then rethrown to ConvertBatch.
@@ -398,7 +398,7 @@ Class BatchesConvert
         Finally
             oQueueRs.Close()
 
-            Marshal.ReleaseComObject(oQueueRs)
+            If Marshal.IsComObject(oQueueRs) Then Marshal.ReleaseComObject(oQueueRs)
         End Try
 
         If bNeedsACISQueueRec Then
@@ -418,7 +418,7 @@ Class BatchesConvert
             Finally
                 oQueueRs.Close()
 
-                Marshal.ReleaseComObject(oQueueRs)
+                If Marshal.IsComObject(oQueueRs) Then Marshal.ReleaseComObject(oQueueRs)
             End Try
         End If
         oQueueRs = oKdoDb.OpenTable(cm_strBatch)
@@ -437,13 +437,13 @@ Class BatchesConvert
                 Finally
                     oRs.Close()
 
-                    Marshal.ReleaseComObject(oRs)
+                    If Marshal.IsComObject(oRs) Then Marshal.ReleaseComObject(oRs)
                 End Try
             End If
         Finally
             oQueueRs.Close()
 
-            Marshal.ReleaseComObject(oQueueRs)
+            If Marshal.IsComObject(oQueueRs) Then Marshal.ReleaseComObject(oQueueRs)
         End Try
     End Sub
 
@@ -461,7 +461,7 @@ Class BatchesConvert
         Try
             oBatchRs = oKdoDb.OpenCommandRecordset(oCommand)
         Finally
-            Marshal.ReleaseComObject(oCommand)
+            If Marshal.IsComObject(oCommand) Then Marshal.ReleaseComObject(oCommand)
         End Try
 
         Try
@@ -476,7 +476,7 @@ Class BatchesConvert
 
             oBatchRs.Update()
         Finally
-            Marshal.ReleaseComObject(oBatchRs)
+            If Marshal.IsComObject(oBatchRs) Then Marshal.ReleaseComObject(oBatchRs)
         End Try
         oBatchPageRS = oKdoDb.OpenRecordset("SELECT * FROM BatchPage WHERE BatchID=" & lBatchID)
 
@@ -491,7 +491,7 @@ Class BatchesConvert
         Finally
             oBatchPageRS.Close()
 
-            Marshal.ReleaseComObject(oBatchPageRS)
+            If Marshal.IsComObject(oBatchPageRS) Then Marshal.ReleaseComObject(oBatchPageRS)
         End Try
     End Sub
 
@@ -529,7 +529,7 @@ Class BatchesConvert
 
             oBatchDB.DeleteBatch(lBatchID)
         Finally
-            Marshal.ReleaseComObject(oBatchDB)
+            If Marshal.IsComObject(oBatchDB) Then Marshal.ReleaseComObject(oBatchDB)
         End Try
 
     End Sub

@@ -1,7 +1,11 @@
 // Stands in for the ACI client component (COM class Client of the type library above), the
-// remote site's internet client, whose native code is not here. It does what its callers need
-// (ACIRsa.exe: ActivateRSA) through the remote-site network client of Galtarix.ACIS.Remote.
+// remote site's internet client, whose native code is not here. It does what its callers need:
+// ACIRsa.exe's ActivateRSA, through the remote-site network client of Galtarix.ACIS.Remote, and
+// the administration dialogs' (001) GetPollingSettings and SetPollingSettings, kept in the system
+// database; AppInit's (012) SetUserCredentials, CentralSiteChangeCheck and Activate, which make a
+// central site this remote site's primary one.
 using System;
+using Galtarix.ACIS.ACISInterface;
 using Galtarix.ACIS.Remote;
 using Galtarix.AbsDB;
 using Galtarix.IKdoLib;
@@ -62,6 +66,146 @@ namespace Galtarix.ACIClient
 			{
 				oDatabase.Close();
 			}
+		}
+
+		/// <summary>
+		/// This site's polling settings (table AcisPollingSettings of the system database);
+		/// PollingSettingsPresent is false while the central site has given it none.
+		/// </summary>
+		public clsPollingSettings GetPollingSettings()
+		{
+			clsPollingSettingsClass oSettings = new clsPollingSettingsClass();
+			KdoDatabase oDatabase = new KdoDatabase();
+			oDatabase.Open();
+			try
+			{
+				KdoRecordset oRs = oDatabase.OpenRecordset("SELECT * FROM AcisPollingSettings");
+				if (!oRs.EOF)
+				{
+					oSettings.InteractivePollingInterval = oRs.get_FieldValueLong("InteractivePollingInterval");
+					oSettings.PollingSettingsPresent = oRs.get_FieldValue("RSAPollingInterval") != null;
+				}
+				if (oSettings.PollingSettingsPresent)
+				{
+					oSettings.CentralControl = oRs.get_FieldValueLong("CentralControl") != 0;
+					oSettings.RSAPollingStart = Convert.ToDateTime(oRs.get_FieldValue("RSAPollingStart"));
+					oSettings.RSAPollingInterval = oRs.get_FieldValueLong("RSAPollingInterval");
+					oSettings.RSARetryInterval = oRs.get_FieldValueLong("RSARetryInterval");
+					oSettings.RSARetryMax = oRs.get_FieldValueLong("RSARetryMax");
+					oSettings.RSAStatusPollingInterval = oRs.get_FieldValueLong("RSAStatusPollingInterval");
+				}
+			}
+			finally
+			{
+				oDatabase.Close();
+			}
+			return oSettings;
+		}
+
+		/// <summary>Keeps the settings as this site's polling settings.</summary>
+		public void SetPollingSettings(ref clsPollingSettings oSettings)
+		{
+			KdoDatabase oDatabase = new KdoDatabase();
+			oDatabase.Open();
+			try
+			{
+				KdoCommand oCommand = oDatabase.GetNewCommand("INSERT OR REPLACE INTO AcisPollingSettings (AcisPollingSettingsID, CentralControl, " +
+					"RSAPollingStart, RSAPollingInterval, RSARetryInterval, RSARetryMax, RSAStatusPollingInterval, InteractivePollingInterval) " +
+					"VALUES (1, @Central, @Start, @Poll, @Retry, @RetryMax, @Status, @Interactive)");
+				bool bPresent = oSettings.PollingSettingsPresent;
+				oCommand.AddParameter("Central", bPresent ? (object)oSettings.CentralControl : null);
+				oCommand.AddParameter("Start", bPresent ? (object)oSettings.RSAPollingStart : null);
+				oCommand.AddParameter("Poll", bPresent ? (object)oSettings.RSAPollingInterval : null);
+				oCommand.AddParameter("Retry", bPresent ? (object)oSettings.RSARetryInterval : null);
+				oCommand.AddParameter("RetryMax", bPresent ? (object)oSettings.RSARetryMax : null);
+				oCommand.AddParameter("Status", bPresent ? (object)oSettings.RSAStatusPollingInterval : null);
+				oCommand.AddParameter("Interactive", oSettings.InteractivePollingInterval);
+				oCommand.Execute(false);
+			}
+			finally
+			{
+				oDatabase.Close();
+			}
+		}
+
+		private string m_strUserName = "";
+		private string m_strPassword = "";
+
+		/// <summary>
+		/// The web server account of the calls to a central site; the password as the network client
+		/// keeps it (encrypted). An empty name: no account.
+		/// </summary>
+		public void SetUserCredentials(string strUserName, string strPassword)
+		{
+			m_strUserName = strUserName;
+			m_strPassword = strPassword;
+		}
+
+		/// <summary>
+		/// Checks a change to the central site at strNewUrl, which must answer with its site
+		/// information: gives its name when it is another site than the primary central site, empty
+		/// when it is the same one or there is none yet.
+		/// </summary>
+		public string CentralSiteChangeCheck(string strNewUrl)
+		{
+			try
+			{
+				IACIRemoteInfo oSite = GetCentralSiteInfo(strNewUrl);
+				KdoDatabase oDatabase = new KdoDatabase();
+				oDatabase.Open();
+				try
+				{
+					KdoRecordset oRs = oDatabase.GetNewCommand("procGetPrimaryCentralSite", CommandType.ctStoredProcedure).OpenRecordset();
+					return oRs.EOF || new Guid(oRs.get_FieldValueString("SiteGUID")) == oSite.SiteGuid ? "" : oSite.SiteName;
+				}
+				finally
+				{
+					oDatabase.Close();
+				}
+			}
+			catch (Exception e)
+			{
+				DorvolinException.RethrowAsCOMException(e, cm_strModule);
+				return null;
+			}
+		}
+
+		/// <summary>
+		/// Activates this remote site at the central site at strUrl: that site becomes the primary
+		/// central site (table AcisCentralSite) in place of any other, the one ActivateRSA asks.
+		/// </summary>
+		public void Activate(string strUrl)
+		{
+			try
+			{
+				IACIRemoteInfo oSite = GetCentralSiteInfo(strUrl);
+				KdoDatabase oDatabase = new KdoDatabase();
+				oDatabase.Open();
+				try
+				{
+					KdoCommand oCommand = oDatabase.GetNewCommand("DELETE FROM AcisCentralSite WHERE IsPrimary = 1 OR SiteGUID = @SiteGUID; " +
+						"INSERT INTO AcisCentralSite (SiteGUID, SiteName, SiteURL, IsPrimary) VALUES (@SiteGUID, @SiteName, @SiteURL, 1)");
+					oCommand.AddParameter("SiteGUID", oSite.SiteGuid.ToString("B").ToUpperInvariant());
+					oCommand.AddParameter("SiteName", oSite.SiteName);
+					oCommand.AddParameter("SiteURL", strUrl);
+					oCommand.Execute(false);
+				}
+				finally
+				{
+					oDatabase.Close();
+				}
+			}
+			catch (Exception e)
+			{
+				DorvolinException.RethrowAsCOMException(e, cm_strModule);
+			}
+		}
+
+		private IACIRemoteInfo GetCentralSiteInfo(string strUrl)
+		{
+			ACINetworkClient oNetwork = new ACINetworkClient();
+			oNetwork.UserAccountInfo(m_strUserName, m_strPassword);
+			return oNetwork.GetCentralSiteInfo(strUrl);
 		}
 
 		/// <summary>The component holds nothing between calls.</summary>

@@ -25,51 +25,24 @@ namespace Galtarix.ACIClient
 	public interface _clsPollingSettings
 	{
 		/// <summary>
-		/// Setters take the value by ref because the server declares the parameter ByRef. The
-		/// server may write back to it, so callers must pass a variable, not a literal.
+		/// The settings are properties, as the administration dialogs (001) read and write them.
+		/// PollingSettingsPresent: the client has polling settings from its central site.
 		/// </summary>
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027078), SpecialName]
-		void set_CentralControl([In, Out] ref bool p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027078), SpecialName]
-		bool get_CentralControl();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027077), SpecialName]
-		void set_RSAPollingStart([In, Out] ref DateTime p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027077), SpecialName]
-		DateTime get_RSAPollingStart();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027076), SpecialName]
-		void set_RSAPollingInterval([In, Out] ref int p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027076), SpecialName]
-		int get_RSAPollingInterval();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[SpecialName, DispId(1745027075)]
-		void set_RSARetryInterval([In, Out] ref int p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[SpecialName, DispId(1745027075)]
-		int get_RSARetryInterval();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[SpecialName, DispId(1745027074)]
-		void set_RSARetryMax([In, Out] ref int p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[SpecialName, DispId(1745027074)]
-		int get_RSARetryMax();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027073), SpecialName]
-		void set_RSAStatusPollingInterval([In, Out] ref int p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[SpecialName, DispId(1745027073)]
-		int get_RSAStatusPollingInterval();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027072), SpecialName]
-		void set_InteractivePollingInterval([In, Out] ref int p0);
-		[DispId(1745027072), SpecialName]
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		int get_InteractivePollingInterval();
+		[DispId(1745027078)]
+		bool CentralControl { get; set; }
+		[DispId(1745027077)]
+		DateTime RSAPollingStart { get; set; }
+		[DispId(1745027076)]
+		int RSAPollingInterval { get; set; }
+		[DispId(1745027075)]
+		int RSARetryInterval { get; set; }
+		[DispId(1745027074)]
+		int RSARetryMax { get; set; }
+		[DispId(1745027073)]
+		int RSAStatusPollingInterval { get; set; }
+		[DispId(1745027072)]
+		int InteractivePollingInterval { get; set; }
+		bool PollingSettingsPresent { get; }
 	}
 	/// <summary>
 	/// The URL object holds a single address split into parts. Setting the whole URL and setting
@@ -142,57 +115,22 @@ namespace Galtarix.ACIClient
 	}
 	/// <summary>
 	/// The coclass is reached as "new clsPollingSettings()" through the CoClass attribute on that
-	/// interface. The extern members here must list the same DispIds as _clsPollingSettings.
+	/// interface. There is no COM here: a plain managed class, which Client.GetPollingSettings fills.
 	/// </summary>
-	[ComImport, Guid("F225E579-4321-4E83-8020-6968FC58D3E6"), ClassInterface(ClassInterfaceType.None)]
+	[Guid("F225E579-4321-4E83-8020-6968FC58D3E6"), ClassInterface(ClassInterfaceType.None)]
 	public class clsPollingSettingsClass : _clsPollingSettings, clsPollingSettings
 	{
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027078), SpecialName]
-		public virtual extern void set_CentralControl([In, Out] ref bool p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027078), SpecialName]
-		public virtual extern bool get_CentralControl();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027077), SpecialName]
-		public virtual extern void set_RSAPollingStart([In, Out] ref DateTime p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027077), SpecialName]
-		public virtual extern DateTime get_RSAPollingStart();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027076), SpecialName]
-		public virtual extern void set_RSAPollingInterval([In, Out] ref int p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027076), SpecialName]
-		public virtual extern int get_RSAPollingInterval();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027075), SpecialName]
-		public virtual extern void set_RSARetryInterval([In, Out] ref int p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027075), SpecialName]
-		public virtual extern int get_RSARetryInterval();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027074), SpecialName]
-		public virtual extern void set_RSARetryMax([In, Out] ref int p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027074), SpecialName]
-		public virtual extern int get_RSARetryMax();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027073), SpecialName]
-		public virtual extern void set_RSAStatusPollingInterval([In, Out] ref int p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027073), SpecialName]
-		public virtual extern int get_RSAStatusPollingInterval();
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027072), SpecialName]
-		public virtual extern void set_InteractivePollingInterval([In, Out] ref int p0);
-		[MethodImpl(MethodImplOptions.InternalCall, MethodCodeType = MethodCodeType.Runtime)]
-		[DispId(1745027072), SpecialName]
-		public virtual extern int get_InteractivePollingInterval();
+		public virtual bool CentralControl { get; set; }
+		public virtual DateTime RSAPollingStart { get; set; }
+		public virtual int RSAPollingInterval { get; set; }
+		public virtual int RSARetryInterval { get; set; }
+		public virtual int RSARetryMax { get; set; }
+		public virtual int RSAStatusPollingInterval { get; set; }
+		public virtual int InteractivePollingInterval { get; set; }
+		public virtual bool PollingSettingsPresent { get; set; }
 	}
 	/// <summary>
-	/// Creating this interface with new makes an instance of clsPollingSettingsClass. The class's
-	/// Guid must be registered on the machine, or creation fails with a COMException.
+	/// Creating this interface with new makes an instance of clsPollingSettingsClass.
 	/// </summary>
 	[ComImport, CoClass(typeof(clsPollingSettingsClass)), Guid("C99880D2-7FFE-414B-8AAD-4CB797F028D9")]
 	public interface clsPollingSettings : _clsPollingSettings

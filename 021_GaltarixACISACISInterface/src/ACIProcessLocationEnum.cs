@@ -22,6 +22,22 @@ namespace Galtarix.ACIS.ACISInterface
 		/// <summary>
 		/// Perform processing on the specified site: BatchLicense
 		/// </summary>
-		SpecifiedSite			= 2
+		SpecifiedSite			= 2,
+
+		// The names the administration dialogs (001) use: module routing (batch creation site,
+		// central site, a site chosen by the user) and rescan location (batch creation site,
+		// central site, the site where the error was found).
+		ACIProcessLocationRAC = OriginalSite,
+		ACI_PROCESS_LOCATION_BATCH_CREATION_SITE = OriginalSite,
+		ACIS_PROCESS_LOCATION_ORIGINATING_SITE = OriginalSite,
+		ACIS_LOCATION_EXPORT = OriginalSite,
+		ACIProcessLocationECM = CentralSite,
+		ACI_PROCESS_LOCATION_CENTRAL_SITE = CentralSite,
+		ACIS_PROCESS_LOCATION_CENTRAL_SITE = CentralSite,
+		ACIS_LOCATION_CENTRAL = CentralSite,
+		ACIProcessLocationUser = SpecifiedSite,
+		ACI_PROCESS_LOCATION_ERROR_SITE = SpecifiedSite,
+		ACIS_PROCESS_LOCATION_ERROR_SITE = SpecifiedSite,
+		ACIS_LOCATION_ERROR = SpecifiedSite
 	}
 }

@@ -185,7 +185,7 @@ Public Class ServicesMonitorForm
             Dim strValue As String
             ' Workstations without a Host attribute are skipped, and each host is listed once.
             For Each xn In xnl
-                xa = xn.Attributes.Item("Host")
+                xa = xn.Attributes.ItemOf("Host")
                 If xa IsNot Nothing Then
                     strValue = xa.Value
                     'create an item for this entry

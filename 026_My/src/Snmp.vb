@@ -284,7 +284,7 @@ Public Class Snmp
             Marshal.StructureToPtr(newVarBind, pNewVarBind, False)
             ' Bindings are packed back to back, so the next slot is one marshalled SnmpVarBind
             ' further on.
-            pNewVarBind = New IntPtr(pNewVarBind.ToInt32() + Marshal.SizeOf(GetType(SnmpVarBind)))
+            pNewVarBind = New IntPtr(pNewVarBind.ToInt64() + Marshal.SizeOf(GetType(SnmpVarBind)))
         Next
         Return pVarBindList
     End Function
@@ -299,7 +299,7 @@ Public Class Snmp
     Private Function GetResults(variableBindings As SnmpVarBindList, strObjectIds As List(Of String)) As List(Of KeyValuePair(Of String, Object))
         Dim outList As New List(Of KeyValuePair(Of String, Object))
         For i As Integer = 0 To variableBindings.len - 1
-            Dim pNext As New IntPtr(variableBindings.list.ToInt32() + i * Marshal.SizeOf(GetType(SnmpVarBind)))
+            Dim pNext As New IntPtr(variableBindings.list.ToInt64() + i * Marshal.SizeOf(GetType(SnmpVarBind)))
             Dim varBind As SnmpVarBind = CType(Marshal.PtrToStructure(pNext, GetType(SnmpVarBind)), SnmpVarBind)
             Dim oOid As AsnObjectIdentifier
             Dim bNewOid As Boolean

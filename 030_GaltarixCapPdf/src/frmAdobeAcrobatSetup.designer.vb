@@ -5,10 +5,10 @@
             If Not components Is Nothing Then
                 components.Dispose()
             End If
-            If m_Notifier IsNot Nothing Then
+            If m_Notifier IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(m_Notifier) Then
                 System.Runtime.InteropServices.Marshal.FinalReleaseComObject(m_Notifier)
             End If
-            If m_oPdfFront IsNot Nothing Then
+            If m_oPdfFront IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(m_oPdfFront) Then
                 System.Runtime.InteropServices.Marshal.FinalReleaseComObject(m_oPdfFront)
             End If
         End If

@@ -30,7 +30,7 @@ Public Class frmAscent
      Private Shared Sub PostMessage(ByVal hWnd As Integer, ByVal msg As Integer, ByVal wp As Integer, ByVal lp As Integer)
     End Sub
 
-    Private Declare Ansi Function RegisterWindowMessage Lib "user32" Alias "RegisterWindowMessageA" (ByRef lpString As String) As Integer
+    Private Declare Ansi Function RegisterWindowMessage Lib "user32" Alias "RegisterWindowMessageA" (ByVal lpString As String) As Integer
 
     Private WithEvents m_oBatchNotifier As BatchNotifier
 #End Region

@@ -229,7 +229,7 @@ Public Class Work
                     rs.MoveNext()
                 End While
                 rs.Close()
-                Marshal.ReleaseComObject(rs)
+                If Marshal.IsComObject(rs) Then Marshal.ReleaseComObject(rs)
 
             End If
         End If
@@ -789,7 +789,7 @@ Cleanup:
                 m_bOpenedMdbSrc = False
             End If
 
-            Marshal.ReleaseComObject(dbSrc)
+            If Marshal.IsComObject(dbSrc) Then Marshal.ReleaseComObject(dbSrc)
             dbSrc = Nothing
         End If
 
@@ -904,6 +904,16 @@ Cleanup:
             Return (-1)
         End If
     End Function
+
+    ''' <summary>
+    ''' The old names that the latest transfer mapped (see GetNewBatchDefIDFromOldName).
+    ''' </summary>
+    Public ReadOnly Property OldNameCollection() As Galtarix.VBA.Interop.Collection
+        Get
+            If m_oOldNameCollection Is Nothing Then Return New CollectionAdapter()
+            Return New CollectionAdapter(New List(Of String)(m_oOldNameCollection.Keys))
+        End Get
+    End Property
 
     Public ReadOnly Property HaveKCNSProfiles() As Boolean
         Get

@@ -23,7 +23,7 @@
                 txtBatchClasses.Text = txtBatchClasses.Text & objBatchClass.Name & Chr(13) & Chr(10)
                 ' Release each item as soon as its name is read, so the COM object is not held
                 ' until garbage collection.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objBatchClass)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objBatchClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objBatchClass)
                 ' Clearing the variable marks the item released, so the Finally block does not
                 ' release it a second time.
                 objBatchClass = Nothing
@@ -34,11 +34,11 @@
             ' This is still set only when an error hit after the item was fetched and before its
             ' release in the loop.
             If objBatchClass Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objBatchClass)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objBatchClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objBatchClass)
                 objBatchClass = Nothing
             End If
             If objBatchClasses Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objBatchClasses)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objBatchClasses) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objBatchClasses)
                 objBatchClasses = Nothing
             End If
         End Try
@@ -58,18 +58,18 @@
             objDocumentClasses = m_oApp.DocumentClasses
             For Each objDocumentClass In objDocumentClasses
                 txtDocumentClasses.Text = txtDocumentClasses.Text & objDocumentClass.Name & Chr(13) & Chr(10)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objDocumentClass)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objDocumentClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objDocumentClass)
                 objDocumentClass = Nothing
             Next objDocumentClass
         Catch ex As System.Exception
             HandleException(ex)
         Finally
             If objDocumentClass Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objDocumentClass)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objDocumentClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objDocumentClass)
                 objDocumentClass = Nothing
             End If
             If objDocumentClasses Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objDocumentClasses)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objDocumentClasses) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objDocumentClasses)
                 objDocumentClasses = Nothing
             End If
         End Try
@@ -90,18 +90,18 @@
             objFieldTypes = m_oApp.FieldTypes
             For Each objFieldType In objFieldTypes
                 txtFieldTypes.Text = txtFieldTypes.Text & objFieldType.Name & Chr(13) & Chr(10)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objFieldType)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objFieldType) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFieldType)
                 objFieldType = Nothing
             Next objFieldType
         Catch ex As System.Exception
             HandleException(ex)
         Finally
             If objFieldType Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objFieldType)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objFieldType) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFieldType)
                 objFieldType = Nothing
             End If
             If objFieldTypes Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objFieldTypes)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objFieldTypes) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFieldTypes)
                 objFieldTypes = Nothing
             End If
         End Try
@@ -121,18 +121,18 @@
             objFolderClasses = m_oApp.FolderClasses
             For Each objFolderClass In objFolderClasses
                 txtFolderClasses.Text = txtFolderClasses.Text & objFolderClass.Name & Chr(13) & Chr(10)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objFolderClass)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objFolderClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFolderClass)
                 objFolderClass = Nothing
             Next objFolderClass
         Catch ex As System.Exception
             HandleException(ex)
         Finally
             If objFolderClass Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objFolderClass)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objFolderClass) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFolderClass)
                 objFolderClass = Nothing
             End If
             If objFolderClasses Is Nothing = False Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objFolderClasses)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objFolderClasses) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFolderClasses)
                 objFolderClasses = Nothing
             End If
         End Try

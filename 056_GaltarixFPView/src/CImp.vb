@@ -311,11 +311,11 @@ Class CImp
 			If disposing Then
 				If Not formsProcessor Is Nothing Then
 					' release event sink
-					Marshal.FinalReleaseComObject(formsProcessor)
+					If Marshal.IsComObject(formsProcessor) Then Marshal.FinalReleaseComObject(formsProcessor)
 				End If
 				
 				If Not aSession Is Nothing Then
-					Marshal.FinalReleaseComObject(aSession)
+					If Marshal.IsComObject(aSession) Then Marshal.FinalReleaseComObject(aSession)
 				End If
 			End If
 		End If

@@ -75,13 +75,13 @@ namespace Galtarix.AscentCapture.ImportExportCom
 
 		public TransferMode TransferMode
 		{
-			get { return work.TransferMode; }
-			set { work.TransferMode = value; }
+			get { return (TransferMode)work.TransferMode; }
+			set { work.TransferMode = (Galtarix.AscentCapture.ImportExport.Work.TransferModes)value; }
 		}
 
 		public TransferDirection TransferType
 		{
-			set { work.TransferType = value; }
+			set { work.TransferType = (Galtarix.AscentCapture.ImportExport.Work.TransferDirection)value; }
 		}
 
 		public void Transfer (String packFile)

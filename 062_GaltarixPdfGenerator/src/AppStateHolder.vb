@@ -78,7 +78,7 @@ Public Class AppStateHolder
             Dim match As Match = Regex.Match(CmdLine, "[/-]instance:(?<id>\d+)", RegexOptions.IgnoreCase)
             Dim instID As String = match.Groups("id").Value
             Dim id As Integer = AscentInfo.InstanceID
-            Int32.TryParse(instID, id)
+            If match.Success Then Int32.TryParse(instID, id)
             AscentInfo.InstanceID = id
 
             Dim NoBoost As Boolean = False

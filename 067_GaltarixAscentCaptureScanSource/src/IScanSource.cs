@@ -1,9 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
-using GaltarixIKdoLib;
-using GaltarixVRSInfo;
-using Galtarix.AscentCapture.ACLog;
 
 namespace Galtarix.AscentCapture.ScanSource
 {

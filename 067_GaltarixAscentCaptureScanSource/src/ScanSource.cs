@@ -616,6 +616,7 @@ namespace Galtarix.AscentCapture.ScanSource
                                         oRobustFS.MoveFile( m_strSharedProfileXML, m_strSharedProfileXML + cm_strSaveExt );
                                         oRobustFS.MoveFile( m_strSharedProfileXML + cm_strUpdateExt, m_strSharedProfileXML );
                                         oRobustFS.DeleteFile( m_strSharedProfileXML + cm_strSaveExt, true );
+                                        bProfileWorked = true;
                                     }
                                 }
                             }
@@ -769,7 +770,8 @@ namespace Galtarix.AscentCapture.ScanSource
             {
                 if( scanProf != null )
                 {
-                    Marshal.ReleaseComObject( scanProf );
+                    if( Marshal.IsComObject( scanProf ) )
+                        Marshal.ReleaseComObject( scanProf );
                     scanProf = null;
                 }
             }
@@ -820,7 +822,7 @@ namespace Galtarix.AscentCapture.ScanSource
                 // return value is still true.
                 if( false == bSetWorked )
                 {
-                    using( RegistryKey rkUserVRSSettings = Registry.CurrentUser.OpenSubKey( @"Software\Galtarix\Condor\1.0\Settings" ) )
+                    using( RegistryKey rkUserVRSSettings = Registry.CurrentUser.OpenSubKey( @"Software\Galtarix\Condor\1.0\Settings", true ) )
                     {
                         rkUserVRSSettings.SetValue( "Active profile name", this.ProfileName );
                     }
@@ -830,7 +832,8 @@ namespace Galtarix.AscentCapture.ScanSource
             {
                 if( scanProf != null )
                 {
-                    Marshal.ReleaseComObject( scanProf );
+                    if( Marshal.IsComObject( scanProf ) )
+                        Marshal.ReleaseComObject( scanProf );
                     scanProf = null;
                 }
             }
@@ -1422,9 +1425,9 @@ namespace Galtarix.AscentCapture.ScanSource
 
             InitializeLocalFolder();
 
-            // The buffer is sized to the long path, since a short name is no longer than the long
-            // path it comes from.
-            StringBuilder localProfileShortPath = new StringBuilder(m_strLocalProfilePath.Length);
+            // The buffer is sized to the long path and its terminating zero, since a short name is
+            // no longer than the long path it comes from.
+            StringBuilder localProfileShortPath = new StringBuilder(m_strLocalProfilePath.Length + 1);
             GetShortPathName(m_strLocalProfilePath, localProfileShortPath, localProfileShortPath.Capacity);
             m_strLocalProfilePathShort = localProfileShortPath.ToString();
 
@@ -1976,7 +1979,8 @@ namespace Galtarix.AscentCapture.ScanSource
                     m_oSharedFolderLock.Relinquish();
                 }
 
-                Marshal.ReleaseComObject( m_oSharedFolderLock );
+                if( Marshal.IsComObject( m_oSharedFolderLock ) )
+                    Marshal.ReleaseComObject( m_oSharedFolderLock );
                 m_oSharedFolderLock = null;
             }
 
@@ -2010,7 +2014,8 @@ namespace Galtarix.AscentCapture.ScanSource
                     }
                 }
 
-                Marshal.ReleaseComObject( m_oDatabase );
+                if( Marshal.IsComObject( m_oDatabase ) )
+                    Marshal.ReleaseComObject( m_oDatabase );
                 m_oDatabase = null;
             }
         }

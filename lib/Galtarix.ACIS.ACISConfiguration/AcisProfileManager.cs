@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using Galtarix.IKdoLib;
 
 namespace Galtarix.ACIS.ACISConfiguration
@@ -12,18 +13,57 @@ namespace Galtarix.ACIS.ACISConfiguration
         string SiteName { get; }
     }
 
-    public interface IAcisProfileManager
+    public interface IAcisProfileManager : IDisposable
     {
         void InitAdminExtensions();
         ICollection GetAlternateSites();
         void RemoveAlternateSite(Guid oSiteGuid);
+        void AddAlternateSite(Guid oSiteGuid, string strName, string strURL);
+        void UpdateAlternateSite(Guid oSiteGuid, string strName, string strURL);
+        string GetCentralSiteGUID();
+        string GetCentralSiteName();
+        void Refresh();
+        void BroadcastChangeNotification();
+        ICollection GetProfiles();
+        ICollection GetProfileNames();
+        IAcisSiteProfile GetProfileByName(string strName);
+        IAcisSiteProfile GetSystemProfile(ProfileEnum eSystemProfile);
+        void AddProfile(AcisSiteProfile oProfile);
+        void UpdateProfile(AcisSiteProfile oProfile, bool bLicenseChanged);
+        void RemoveProfile(string strName);
+        ICollection GetSites();
+        IAcisRemoteSiteInfo GetSiteByID(string strSiteGUID);
+        IAcisRemoteSiteInfo GetSiteByName(string strSiteName);
+        void RemoveSite(string strSiteGUID);
+        ArrayList GetAssignedSites(IAcisSiteProfile oProfile);
+        void AssignProfileToSites(IAcisSiteProfile oProfile, ArrayList oSites);
+        IEnumerable<string> GetProfilesWithBatchRoutingsToSite(string strSiteGUID);
+        AcisOption GetOption();
+        void SaveOption(AcisOption eOption);
+        ICollection GetACBatchClassList();
+        ICollection GetACModuleList();
+        bool HasEnterpriseLicense();
+        void LoadLicenseFromServer();
+        ICollection GetAvailableFeatureLicenses();
+        ICollection GetAvailableVolumeLicenses();
+        int GetLicenseRemainingCountByID(int nLicenseID);
+        string GetSystemLicenseName(int nLicenseID);
+        int CheckForSufficientLicensing(ArrayList oSites, IAcisSiteProfile oProfile);
+        int CheckForSufficientACISRemoteSiteLicensing(AcisSiteProfile oProfile, int nSites);
+        int CheckProfileForSufficientLicensing(AcisSiteProfile oProfile, Hashtable oChanges, int nSites);
     }
 
     /// <summary>
     /// The ACIS configuration in the system database (table AcisCentralSite): the alternate central
-    /// sites, which are the central sites other than the primary one.
+    /// sites, which are the central sites other than the primary one. At a central site also its
+    /// ACIS profiles, its remote sites and the profile each has (Sql/Admin/Schema/021_AcisProfiles.sql),
+    /// and the licences its remote sites take: the licence server holds them (read when first
+    /// needed, again after Refresh or LoadLicenseFromServer), and each licensed remote site takes
+    /// its profile's feature licences, and a remote-site licence when its profile holds a licence
+    /// other than the capture-site and scan-station ones. The profile members' database errors come as
+    /// AcisConfigException.
     /// </summary>
-    public class AcisProfileManager : IAcisProfileManager
+    public partial class AcisProfileManager : IAcisProfileManager
     {
         private class CentralSiteInfo : ICentralSiteInfo
         {

@@ -41,3 +41,8 @@ Public Enum SemaphoreType
     SemaphoreTypeLogical = 0
     SemaphoreTypePhysical = 1
 End Enum
+
+''' <summary>The rights tables of the user profiles (ProfileRights.TableType), as the data layer names them.</summary>
+Public Enum DorvolinTableType
+    DORVOLIN_BATCH_DEF_TYPE = 2
+End Enum

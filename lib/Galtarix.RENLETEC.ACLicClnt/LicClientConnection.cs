@@ -97,6 +97,21 @@ namespace Galtarix.RENLETEC.ACLicClnt
             Execute(LicOperationEnum.SetLicenseName, out oRefArgs, nLicenseID, strName);
         }
 
+        /// <summary>How many licences the server holds.</summary>
+        public int GetLicenseCount()
+        {
+            object[] oRefArgs;
+            return (int)Execute(LicOperationEnum.GetLicenseCount, out oRefArgs);
+        }
+
+        /// <summary>One of the server's licences (0 to GetLicenseCount() - 1).</summary>
+        public SALicenseInfo GetLicenseInfoFromIndex(int nIndex)
+        {
+            object[] oRefArgs;
+            byte[] abInfo = (byte[])Execute(LicOperationEnum.GetLicenseInfoFromIndex, out oRefArgs, nIndex);
+            return (SALicenseInfo)new SoapFormatter().Deserialize(new MemoryStream(abInfo));
+        }
+
         /// <summary>The hosts of the clients that hold licences.</summary>
         public string[] GetHosts()
         {

@@ -6,10 +6,15 @@ namespace Galtarix.RENLETEC.Forms
     /// <summary>Puts the product's name in place of {ProductName} and {ProductAbbreviation} in the texts of a window.</summary>
     public class DorvolinFormResourceManager
     {
-        /// <summary>A control, its children and its menus and tool strips.</summary>
+        /// <summary>
+        /// A control, its children and its menus and tool strips. Only a text with a token is set
+        /// (setting the text of a date picker or a spinner sets its value).
+        /// </summary>
         public static void ReplaceProductTokens(Control oControl)
         {
-            oControl.Text = DorvolinResourceManager.ReplaceProductTokens(oControl.Text);
+            string strText = DorvolinResourceManager.ReplaceProductTokens(oControl.Text);
+            if (strText != oControl.Text)
+                oControl.Text = strText;
             if (oControl is ToolStrip)
                 ReplaceProductTokens(((ToolStrip)oControl).Items);
             Form oForm = oControl as Form;

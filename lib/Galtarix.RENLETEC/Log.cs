@@ -7,7 +7,8 @@ namespace Galtarix.RENLETEC.Log
 {
     public enum LogLevel
     {
-        SEVERE
+        SEVERE,
+        LogLevelBasic
     }
 
     /// <summary>

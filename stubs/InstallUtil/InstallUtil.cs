@@ -3,6 +3,8 @@
 // /name=value switches as the installation's parameters. Mono's own installutil passes none.
 //   InstallUtil [/u | /uninstall] [/LogToConsole=false] [/name[=value] ...] assembly...
 // Install runs Install, then Commit; a failure rolls back what was installed. Exit code 1 on failure.
+// The installers' saved state is kept, as by InstallUtil, in <assembly>.InstallState beside the
+// assembly, and given back to them when they uninstall.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -10,6 +12,7 @@ using System.ComponentModel;
 using System.Configuration.Install;
 using System.IO;
 using System.Reflection;
+using System.Runtime.Serialization.Formatters.Binary;
 
 namespace Galtarix.InstallUtil
 {
@@ -32,6 +35,11 @@ namespace Galtarix.InstallUtil
 
             foreach (string strAssembly in oAssemblies)
             {
+                string strStateFile = Path.ChangeExtension(Path.GetFullPath(strAssembly), ".InstallState");
+                Hashtable oStates = new Hashtable();
+                if (File.Exists(strStateFile))
+                    using (Stream oFile = File.OpenRead(strStateFile))
+                        oStates = (Hashtable)new BinaryFormatter().Deserialize(oFile);
                 foreach (Type oType in Assembly.LoadFrom(Path.GetFullPath(strAssembly)).GetExportedTypes())
                 {
                     RunInstallerAttribute oRun = (RunInstallerAttribute)Attribute.GetCustomAttribute(oType, typeof(RunInstallerAttribute));
@@ -39,7 +47,7 @@ namespace Galtarix.InstallUtil
                         continue;
                     Installer oInstaller = (Installer)Activator.CreateInstance(oType);
                     oInstaller.Context = new InstallContext(null, oSwitches.ToArray());
-                    IDictionary oState = new Hashtable();
+                    IDictionary oState = bUninstall && oStates[oType.FullName] != null ? (IDictionary)oStates[oType.FullName] : new Hashtable();
                     try
                     {
                         if (bUninstall)
@@ -63,7 +71,10 @@ namespace Galtarix.InstallUtil
                         return 1;
                     }
                     Console.WriteLine("{0}: {1}", oType.FullName, bUninstall ? "uninstalled" : "installed");
+                    oStates[oType.FullName] = bUninstall ? null : oState;
                 }
+                using (Stream oFile = File.Create(strStateFile))
+                    new BinaryFormatter().Serialize(oFile, oStates);
             }
             return 0;
         }

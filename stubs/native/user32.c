@@ -1,7 +1,7 @@
 /*
  * Stands in for user32.dll: RegisterWindowMessageA (009's window, for the theme-change message)
  * and PostMessage (009 tells the program that started it, by the window it named, that it has
- * ended). A registered message's number is the same in every process for the same name, in any
+ * ended; 048 calls it by its ANSI name, PostMessageA). A registered message's number is the same in every process for the same name, in any
  * case, within the range 0xC000-0xFFFF, as Windows gives it. No window of another program can be
  * reached here: posting fails with "invalid window handle".
  */
@@ -26,4 +26,9 @@ int PostMessage(intptr_t window, unsigned int message, intptr_t wparam, intptr_t
 {
     errno = ERROR_INVALID_WINDOW_HANDLE;
     return 0;
+}
+
+int PostMessageA(intptr_t window, unsigned int message, intptr_t wparam, intptr_t lparam)
+{
+    return PostMessage(window, message, wparam, lparam);
 }

@@ -12,6 +12,8 @@ namespace Galtarix.Tests
     public sealed class Dialogs : IDisposable
     {
         public readonly List<string> Messages = new List<string>();
+        /// <summary>The buttons (by their text) to answer the next message boxes with, in order; then they are closed.</summary>
+        public readonly Queue<DialogResult> Answers = new Queue<DialogResult>();
         private readonly Timer m_timer = new Timer { Interval = 50 };
 
         public Dialogs()
@@ -27,7 +29,15 @@ namespace Galtarix.Tests
                 if (f.GetType().Name == "MessageBoxForm")
                 {
                     Messages.Add((string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f));
-                    f.Close();
+                    DialogResult eAnswer = Answers.Count > 0 ? Answers.Dequeue() : DialogResult.None;
+                    Button oAnswer = null;
+                    foreach (Control c in f.Controls)
+                        if (c is Button && eAnswer != DialogResult.None && c.Text.Replace("&", "") == eAnswer.ToString())
+                            oAnswer = (Button)c;
+                    if (oAnswer != null)
+                        oAnswer.PerformClick();
+                    else
+                        f.Close();
                     break;
                 }
             }

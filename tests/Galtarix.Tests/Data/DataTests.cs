@@ -125,7 +125,7 @@ namespace Galtarix.Tests.Data
                 "<Replace Old='\\\\old\\images' New='" + m_strImages + "'/><Replace Old='\\\\old\\release' New='" + m_strRelease + "'/>" +
                 "<Replace Old='DSN=Old' New='DSN=New'/><Replace Old='\\\\old\\gone' New='" + Path.Combine(Server, "gone") + "'/>" +
                 "<Replace Old='ignored' New=''/></AdminDataSubstitution></ACConfig>");
-            OpenSystem(@"INSERT INTO BatchDef VALUES (1, 'Invoices', '\\OLD\Images'), (2, 'Other', '\\old\images');
+            OpenSystem(@"INSERT INTO BatchDef (BatchDefID, Name, ImageDir) VALUES (1, 'Invoices', '\\OLD\Images'), (2, 'Other', '\\old\images');
                 INSERT INTO ReleaseSetup VALUES (1, 1, 'Text', 'DSN=Old', '\\old\release', '', '" + Server + @"');
                 INSERT INTO CustomProperty (ReleaseSetupID, Name, Value, PathSubstitution)
                 VALUES (1, 'Target', '\\Old\Release', 1), (1, 'Other', 'ignored', 0)").Close();

@@ -99,7 +99,7 @@ namespace Galtarix.Tests.Support
             foreach (string strExpected in new[] { "Network adapters", "lo", "Windows services", "Server\t\t", "Workstation\t",
                                                    "System components", "MDAC", ".NET runtime", "Galtarix Capture connections",
                                                    "The server path can be accessed.", "Connected to the license server.",
-                                                   "Data providers", "Oracle data provider", "DB2 data provider" })
+                                                   "Data providers", "Oracle data provider", "IBM.Data.DB2, Version=" })
             {
                 while (nLine < astrLines.Length && !astrLines[nLine].StartsWith(strExpected)) nLine++;
                 Assert.True(nLine < astrLines.Length, "missing or out of order: " + strExpected + "\n" + Output);
