@@ -34,5 +34,14 @@ namespace Galtarix.SeparatorSheet.Forms
         /// <summary>Patch code VI.</summary>
         [Description("Patch VI")]
         Patch6 = 1 << 3 | 1 << 2,
+
+        // The names that the separator-sheet program (047) uses for the same codes.
+        pcNone = None,
+        pcPatchI = Patch1,
+        pcPatchII = Patch2,
+        pcPatchIII = Patch3,
+        pcPatchIV = Patch4,
+        pcPatchVI = Patch6,
+        pcPatchT = PatchT,
     }
 }
