@@ -1,17 +1,14 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using System.Net;
-using System.Net.Sockets;
 using System.Reflection;
 using System.Windows.Forms;
 using Galtarix.Acis.Admin;
 using Galtarix.ACIS.ACISConfiguration;
 using Galtarix.ACIS.ACISInterface;
 using Galtarix.IKdoLib;
-using Galtarix.SAL.Server;
 using Galtarix.Tests.Data;
-using Microsoft.Win32;
+using Galtarix.Tests.Licensing;
 using Xunit;
 
 namespace Galtarix.Tests.AcisAdmin
@@ -22,24 +19,12 @@ namespace Galtarix.Tests.AcisAdmin
     /// </summary>
     public abstract class AcisAdminTest : DataTest, IDisposable
     {
-        private const string cm_strClientKey = @"SOFTWARE\Galtarix\SALicClient";
-        private readonly SALicServerHost m_oLicenseServer;
-        private readonly object m_oOldPort;
+        private readonly TestLicenceServer m_oLicenseServer = new TestLicenceServer();
         protected readonly Dialogs Boxes = new Dialogs();
         protected readonly IACISAdminCom Admin = new ACISAdminCom();
 
         protected AcisAdminTest()
         {
-            TcpListener oFree = new TcpListener(IPAddress.Any, 0);
-            oFree.Start();
-            int nPort = ((IPEndPoint)oFree.LocalEndpoint).Port;
-            oFree.Stop();
-            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
-            {
-                m_oOldPort = oKey.GetValue("ServerPort");
-                oKey.SetValue("ServerPort", nPort);
-            }
-            m_oLicenseServer = new SALicServerHost(new SALicSvrOptions { LegacyServerPort = nPort });
             Sql("INSERT INTO BatchDef (BatchDefID, Name, Description) VALUES (1, 'Invoices', 'Supplier invoices'), (2, 'Orders', 'Purchase orders');" +
                 "INSERT INTO AcisProfile (ProfileID, Name) VALUES (10, 'Branch')");
         }
@@ -48,11 +33,6 @@ namespace Galtarix.Tests.AcisAdmin
         {
             Boxes.Dispose();
             m_oLicenseServer.Dispose();
-            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
-            {
-                if (m_oOldPort == null) oKey.DeleteValue("ServerPort");
-                else oKey.SetValue("ServerPort", m_oOldPort);
-            }
             base.Dispose();
         }
 

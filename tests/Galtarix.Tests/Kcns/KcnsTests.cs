@@ -1,14 +1,11 @@
 using System;
 using System.IO;
-using System.Net;
-using System.Net.Sockets;
 using Galtarix.IKdoLib;
-using Galtarix.SAL.Server;
 using Galtarix.Tests.Data;
+using Galtarix.Tests.Licensing;
 using KcnsRemoveCentralSite;
 using KcnsRestoreBatches;
 using KcnsSiteSwitch;
-using Microsoft.Win32;
 using Xunit;
 
 namespace Galtarix.Tests.Kcns
@@ -82,34 +79,12 @@ namespace Galtarix.Tests.Kcns
         [Fact]
         public void AddingIsRefusedWithoutTheEnterpriseLicence()
         {
-            const string cm_strClientKey = @"SOFTWARE\Galtarix\SALicClient";
-            TcpListener oFree = new TcpListener(IPAddress.Any, 0);
-            oFree.Start();
-            SALicSvrOptions oOptions = new SALicSvrOptions { LegacyServerPort = ((IPEndPoint)oFree.LocalEndpoint).Port };
-            oFree.Stop();
-            object oOldPort;
-            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
+            using (new TestLicenceServer())
             {
-                oOldPort = oKey.GetValue("ServerPort");
-                oKey.SetValue("ServerPort", oOptions.LegacyServerPort);
-            }
-            try
-            {
-                using (new SALicServerHost(oOptions))
-                {
-                    WriteACConfig("<ACConfig />");
-                    Assert.Equal(5, Run(KcnsSiteSwitchApp.Main, "/url", "http://c.example/acis", "Admin", ""));
-                    Assert.Contains("requires Galtarix Capture Enterprise license.", Output);
-                    Assert.Equal("<ACConfig />", ReadACConfig());
-                }
-            }
-            finally
-            {
-                using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
-                {
-                    if (oOldPort == null) oKey.DeleteValue("ServerPort");
-                    else oKey.SetValue("ServerPort", oOldPort);
-                }
+                WriteACConfig("<ACConfig />");
+                Assert.Equal(5, Run(KcnsSiteSwitchApp.Main, "/url", "http://c.example/acis", "Admin", ""));
+                Assert.Contains("requires Galtarix Capture Enterprise license.", Output);
+                Assert.Equal("<ACConfig />", ReadACConfig());
             }
         }
     }

@@ -1,6 +1,5 @@
 using System;
 using System.Net;
-using System.Net.Sockets;
 using ACLicInf;
 using Galtarix.AscentCapture.License.API;
 using Galtarix.RENLETEC.ACLicClnt;
@@ -9,7 +8,6 @@ using Galtarix.SAL.Client;
 using Galtarix.SAL.Inf;
 using Galtarix.SAL.SALicImpLib;
 using Galtarix.SAL.Server;
-using Microsoft.Win32;
 using Xunit;
 
 namespace Galtarix.Tests.Licensing
@@ -116,33 +114,11 @@ namespace Galtarix.Tests.Licensing
     /// <summary>The licence client against the server as its start publishes it, on a port of its own.</summary>
     public class LicenceClientTests : IDisposable
     {
-        private const string cm_strClientKey = @"SOFTWARE\Galtarix\SALicClient";
-        private readonly object m_oOldPort;
-        private readonly SALicSvrOptions m_oOptions = new SALicSvrOptions();
-        private SALicServerHost m_oHost;
-
-        public LicenceClientTests()
-        {
-            TcpListener oFree = new TcpListener(IPAddress.Any, 0);
-            oFree.Start();
-            m_oOptions.LegacyServerPort = ((IPEndPoint)oFree.LocalEndpoint).Port;
-            oFree.Stop();
-            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
-            {
-                m_oOldPort = oKey.GetValue("ServerPort");
-                oKey.SetValue("ServerPort", m_oOptions.LegacyServerPort);
-            }
-            m_oHost = new SALicServerHost(m_oOptions);
-        }
+        private readonly TestLicenceServer m_oServer = new TestLicenceServer();
 
         public void Dispose()
         {
-            m_oHost.Dispose();
-            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
-            {
-                if (m_oOldPort == null) oKey.DeleteValue("ServerPort");
-                else oKey.SetValue("ServerPort", m_oOldPort);
-            }
+            m_oServer.Dispose();
         }
 
         [Fact]
@@ -155,8 +131,7 @@ namespace Galtarix.Tests.Licensing
                 LicClientException oError = Assert.Throws<LicClientException>(() => oClient.CheckFeatureLicense(15, ref nChallenge));
                 Assert.Equal(CLicInterfaceImpClass.NotLicensed, oError.Error);
 
-                m_oHost.Dispose();
-                m_oHost = new SALicServerHost(m_oOptions);
+                m_oServer.Restart();
                 oError = Assert.Throws<LicClientException>(() => oClient.RequestFeatureLicense(21, ref nChallenge));
                 Assert.Equal(CLicInterfaceImpClass.NotLicensed, oError.Error);
 

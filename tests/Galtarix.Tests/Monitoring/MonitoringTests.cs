@@ -2,10 +2,8 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using System.Xml.Linq;
-using Galtarix.SAL.Server;
+using Galtarix.Tests.Licensing;
 using Xunit;
 
 namespace Galtarix.Tests.Monitoring
@@ -33,37 +31,17 @@ namespace Galtarix.Tests.Monitoring
         private const string AgentsKey = @"SYSTEM\CurrentControlSet\Services\SNMP\Parameters\ExtensionAgents";
         private const string ProductKey = @"Software\Galtarix Image Products\Ascent Capture\3.0";
         private static readonly string Bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."));
-        private readonly string m_strRegistry = Path.Combine(Path.GetTempPath(), "galtarix-snmp-" + Guid.NewGuid().ToString("N"));
+        private readonly MonoRegistryFolder m_oMachine = new MonoRegistryFolder(Path.Combine(Path.GetTempPath(), "galtarix-snmp-" + Guid.NewGuid().ToString("N")));
         private string m_strOutput;
 
         public SnmpAgentInstallerTests()
         {
-            Set(ProductKey, "ExePath", Bin);
+            m_oMachine.Set(ProductKey, "ExePath", Bin);
         }
 
         public void Dispose()
         {
-            Directory.Delete(m_strRegistry, true);
-        }
-
-        // Mono keeps a key as a folder (its path in lower case) holding values.xml.
-        private string ValuesFile(string strKey)
-        {
-            return Path.Combine(m_strRegistry, "LocalMachine", strKey.Replace('\\', '/').ToLowerInvariant(), "values.xml");
-        }
-
-        private void Set(string strKey, string strName, string strValue)
-        {
-            string strFile = ValuesFile(strKey);
-            Directory.CreateDirectory(Path.GetDirectoryName(strFile));
-            XElement oValues = File.Exists(strFile) ? XElement.Load(strFile) : new XElement("values");
-            oValues.Add(new XElement("value", new XAttribute("name", strName), new XAttribute("type", "string"), strValue));
-            File.WriteAllText(strFile, oValues.ToString());
-        }
-
-        private string[] Values(string strKey)
-        {
-            return XElement.Load(ValuesFile(strKey)).Elements().Select(v => (string)v.Attribute("name") + "=" + v.Value).OrderBy(s => s).ToArray();
+            Directory.Delete(m_oMachine.Folder, true);
         }
 
         private int InstallUtil(params string[] astrArgs)
@@ -71,7 +49,7 @@ namespace Galtarix.Tests.Monitoring
             ProcessStartInfo oStart = new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, "InstallUtil.exe") + "\" " +
                 string.Join(" ", astrArgs.Select(a => "\"" + a + "\"")) + " \"" + Path.Combine(Bin, "SnmpExtensionAgent.dll") + "\"")
             { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
-            oStart.EnvironmentVariables["MONO_REGISTRY_PATH"] = m_strRegistry;
+            oStart.EnvironmentVariables["MONO_REGISTRY_PATH"] = m_oMachine.Folder;
             oStart.EnvironmentVariables["MONO_IOMAP"] = "all";
             using (Process oProcess = Process.Start(oStart))
             {
@@ -86,26 +64,24 @@ namespace Galtarix.Tests.Monitoring
         {
             Assert.Equal(1, InstallUtil("/unattended"));
             Assert.StartsWith("The SNMP service is not installed on this computer.", m_strOutput);
-            Assert.DoesNotContain("Pathname", string.Join(" ", Values(ProductKey)));
+            Assert.DoesNotContain("Pathname", string.Join(" ", m_oMachine.Values(ProductKey)));
 
-            TcpListener oFree = new TcpListener(IPAddress.Loopback, 0);
-            oFree.Start();
-            SALicSvrOptions oOptions = new SALicSvrOptions { LegacyServerPort = ((IPEndPoint)oFree.LocalEndpoint).Port };
-            oFree.Stop();
-            Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oOptions.LegacyServerPort.ToString());
             // Three agents, their numbers not one after the other.
-            Set(AgentsKey, "1", "a");
-            Set(AgentsKey, "2", "b");
-            Set(AgentsKey, "4", "c");
-            using (new SALicServerHost(oOptions))
+            m_oMachine.Set(AgentsKey, "1", "a");
+            m_oMachine.Set(AgentsKey, "2", "b");
+            m_oMachine.Set(AgentsKey, "4", "c");
+            using (TestLicenceServer oServer = new TestLicenceServer(false))
+            {
+                m_oMachine.Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oServer.Port.ToString());
                 Assert.Equal(0, InstallUtil("/unattended"));
+            }
             Assert.StartsWith("No Enterprise license is available for the SNMP extension agent.", m_strOutput);
-            Assert.Equal(new[] { "1=a", "2=b", "4=c", "5=" + ProductKey }, Values(AgentsKey));
-            Assert.Contains("Pathname=" + Bin + @"\SnmpExtensionAgent.dll", Values(ProductKey));
+            Assert.Equal(new[] { "1=a", "2=b", "4=c", "5=" + ProductKey }, m_oMachine.Values(AgentsKey));
+            Assert.Contains("Pathname=" + Bin + @"\SnmpExtensionAgent.dll", m_oMachine.Values(ProductKey));
 
             Assert.Equal(0, InstallUtil("/u"));
-            Assert.Equal(new[] { "1=a", "2=b", "4=c" }, Values(AgentsKey));
-            Assert.DoesNotContain("Pathname", string.Join(" ", Values(ProductKey)));
+            Assert.Equal(new[] { "1=a", "2=b", "4=c" }, m_oMachine.Values(AgentsKey));
+            Assert.DoesNotContain("Pathname", string.Join(" ", m_oMachine.Values(ProductKey)));
         }
     }
 }

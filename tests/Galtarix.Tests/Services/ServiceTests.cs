@@ -3,8 +3,6 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using System.Reflection;
 using System.Windows.Forms;
 using System.Xml.Linq;
@@ -13,8 +11,8 @@ using Galtarix.ACService.Installation;
 using Galtarix.ACService.Utility;
 using Galtarix.Capture.SiteMonitorService;
 using Galtarix.RENLETEC.Configuration;
-using Galtarix.SAL.Server;
 using Galtarix.Tests.Data;
+using Galtarix.Tests.Licensing;
 using Microsoft.Win32;
 using Xunit;
 
@@ -274,44 +272,15 @@ namespace Galtarix.Tests.Services
         private const string ComponentKey = ServiceKeyName + @"\ACIS\ACI Service";
         private const string ServiceKeyName = @"Software\Galtarix Image Products\Ascent Capture Service";
         private static readonly string Bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."));
-        private readonly string m_strRegistry;
+        private readonly MonoRegistryFolder m_oMachine;
         private string m_strOutput;
 
         public InstallationTests()
         {
-            m_strRegistry = Path.Combine(Server, "registry");
-            Set(@"Software\Galtarix Image Products\Ascent Capture\3.0", "ServerPath", Server);
-            Set(@"Software\Galtarix Image Products\Ascent Capture\3.0", "LocalPath", Path.Combine(Server, "local"));
-            Set(@"Software\Galtarix Image Products\Ascent Capture\3.0", "ExePath", Bin);
-        }
-
-        private static int FreePort()
-        {
-            TcpListener oFree = new TcpListener(IPAddress.Loopback, 0);
-            oFree.Start();
-            int nPort = ((IPEndPoint)oFree.LocalEndpoint).Port;
-            oFree.Stop();
-            return nPort;
-        }
-
-        // Mono keeps a key as a folder (its path in lower case) holding values.xml.
-        private string ValuesFile(string strKey)
-        {
-            return Path.Combine(m_strRegistry, "LocalMachine", strKey.Replace('\\', '/').ToLowerInvariant(), "values.xml");
-        }
-
-        private void Set(string strKey, string strName, object oValue)
-        {
-            string strFile = ValuesFile(strKey);
-            Directory.CreateDirectory(Path.GetDirectoryName(strFile));
-            XElement oValues = File.Exists(strFile) ? XElement.Load(strFile) : new XElement("values");
-            oValues.Add(new XElement("value", new XAttribute("name", strName), new XAttribute("type", oValue is int ? "int" : "string"), oValue));
-            File.WriteAllText(strFile, oValues.ToString());
-        }
-
-        private string Get(string strKey, string strName)
-        {
-            return XElement.Load(ValuesFile(strKey)).Elements().Single(v => (string)v.Attribute("name") == strName).Value;
+            m_oMachine = new MonoRegistryFolder(Path.Combine(Server, "registry"));
+            m_oMachine.Set(@"Software\Galtarix Image Products\Ascent Capture\3.0", "ServerPath", Server);
+            m_oMachine.Set(@"Software\Galtarix Image Products\Ascent Capture\3.0", "LocalPath", Path.Combine(Server, "local"));
+            m_oMachine.Set(@"Software\Galtarix Image Products\Ascent Capture\3.0", "ExePath", Bin);
         }
 
         /// <summary>Runs bin/&lt;program&gt;.exe; its exit code as the system keeps it (the low byte).</summary>
@@ -320,7 +289,7 @@ namespace Galtarix.Tests.Services
             ProcessStartInfo oStart = new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, strProgram + ".exe") + "\" " +
                 string.Join(" ", astrArgs.Select(a => "\"" + a + "\"")))
             { UseShellExecute = false, RedirectStandardOutput = true };
-            oStart.EnvironmentVariables["MONO_REGISTRY_PATH"] = m_strRegistry;
+            oStart.EnvironmentVariables["MONO_REGISTRY_PATH"] = m_oMachine.Folder;
             oStart.EnvironmentVariables["MONO_IOMAP"] = "all";
             using (Process oProcess = Process.Start(oStart))
             {
@@ -343,18 +312,18 @@ namespace Galtarix.Tests.Services
         public void InstSvcEnablesTheAciServiceAndStartsTheService_RestartsIt_AndAcisCfgDisablesIt()
         {
             // As 003 registers the component; the service's remoting port is a free one.
-            Set(ServiceKeyName, "HttpPort", FreePort().ToString());
-            Set(ComponentKey, "Assembly Name", "ACISrvc.dll");
-            Set(ComponentKey, "Class", "Galtarix.ACIS.ACIService.ACIServiceImpl");
-            Set(ComponentKey, "Enabled", 0);
-            Set(ComponentKey, "Protocol", "http");
+            m_oMachine.Set(ServiceKeyName, "HttpPort", TestLicenceServer.FreePort().ToString());
+            m_oMachine.Set(ComponentKey, "Assembly Name", "ACISrvc.dll");
+            m_oMachine.Set(ComponentKey, "Class", "Galtarix.ACIS.ACIService.ACIServiceImpl");
+            m_oMachine.Set(ComponentKey, "Enabled", 0);
+            m_oMachine.Set(ComponentKey, "Protocol", "http");
             Assert.Equal(0, Run("InstallUtil", Path.Combine(Bin, "ACSvc.exe")));
             try
             {
                 Assert.Equal(0, Run("InstSvc", "/k", @"ACIS\ACI Service", "/s"));   // validated by the running service
-                Assert.Equal("1", Get(ComponentKey, "Enabled"));
+                Assert.Equal("1", m_oMachine.Get(ComponentKey, "Enabled"));
                 XElement oEntry = XElement.Load(Path.Combine(Server, "Config", "ACConfig.xml")).Descendants("Service").Single();
-                Assert.Equal(@"ACIS\ACI Service|http|" + Get(ServiceKeyName, "HttpPort"), oEntry.Attribute("Key").Value + "|" + oEntry.Attribute("Protocol").Value + "|" + oEntry.Attribute("Port").Value);
+                Assert.Equal(@"ACIS\ACI Service|http|" + m_oMachine.Get(ServiceKeyName, "HttpPort"), oEntry.Attribute("Key").Value + "|" + oEntry.Attribute("Protocol").Value + "|" + oEntry.Attribute("Port").Value);
                 int nService = ServiceProcess();
                 Assert.NotEqual(0, nService);
 
@@ -367,7 +336,7 @@ namespace Galtarix.Tests.Services
                 // The last component disabled, the service is stopped; its uninstall then stops
                 // where InstallUtil is not in Mono's framework folder.
                 Assert.Equal(0, Run("Galtarix.ACIS.AcisCfg", "/d", "/s"));
-                Assert.Equal("0", Get(ComponentKey, "Enabled"));
+                Assert.Equal("0", m_oMachine.Get(ComponentKey, "Enabled"));
                 Assert.Empty(XElement.Load(Path.Combine(Server, "Config", "ACConfig.xml")).Descendants("Service"));
                 Assert.Equal(0, ServiceProcess());
             }
@@ -381,47 +350,27 @@ namespace Galtarix.Tests.Services
         [Fact]
         public void SiteMonitorInstallsUnattendedWithTheMissingLicenceLogged()
         {
-            SALicSvrOptions oOptions = new SALicSvrOptions { LegacyServerPort = FreePort() };
-            Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oOptions.LegacyServerPort.ToString());
-            using (new SALicServerHost(oOptions))
+            using (TestLicenceServer oServer = new TestLicenceServer(false))
+            {
+                m_oMachine.Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oServer.Port.ToString());
                 Assert.Equal(0, Run("InstallUtil", "/unattended", @"/username=CORP\svc", "/password=pw", Path.Combine(Bin, "Galtarix.Capture.SiteMonitorService.exe")));
+            }
             Assert.StartsWith("No Enterprise license is available for Galtarix Capture Site Monitor Service.", m_strOutput);
         }
     }
 
     public class SiteMonitorServiceTests : IDisposable
     {
-        private const string cm_strClientKey = @"SOFTWARE\Galtarix\SALicClient";
-        private readonly object m_oOldPort;
-        private readonly SALicServerHost m_oHost;
+        private readonly TestLicenceServer m_oServer = new TestLicenceServer();
 
         private class Service : SiteMonitorService
         {
             public void Start() { OnStart(new string[0]); }
         }
 
-        public SiteMonitorServiceTests()
-        {
-            TcpListener oFree = new TcpListener(IPAddress.Loopback, 0);
-            oFree.Start();
-            SALicSvrOptions oOptions = new SALicSvrOptions { LegacyServerPort = ((IPEndPoint)oFree.LocalEndpoint).Port };
-            oFree.Stop();
-            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
-            {
-                m_oOldPort = oKey.GetValue("ServerPort");
-                oKey.SetValue("ServerPort", oOptions.LegacyServerPort);
-            }
-            m_oHost = new SALicServerHost(oOptions);
-        }
-
         public void Dispose()
         {
-            m_oHost.Dispose();
-            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
-            {
-                if (m_oOldPort == null) oKey.DeleteValue("ServerPort");
-                else oKey.SetValue("ServerPort", m_oOldPort);
-            }
+            m_oServer.Dispose();
         }
 
         [Fact]

@@ -2,16 +2,14 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using System.Reflection;
 using System.Resources;
 using System.Threading.Tasks;
 using System.Windows.Forms;
 using System.Xml.Linq;
 using Galtarix.ACDeployUtil;
-using Galtarix.SAL.Server;
 using Galtarix.Tests.Data;
+using Galtarix.Tests.Licensing;
 using Xunit;
 using ExceptionsEnum = Galtarix.ACDeployUtil.DorvolinACDeployUtilException.ExceptionsEnum;
 
@@ -27,39 +25,18 @@ namespace Galtarix.Tests.Support
         protected const string ProductKey = @"Software\Galtarix Image Products\Ascent Capture\3.0";
         protected static readonly string Bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."));
         protected readonly string Local;
-        private readonly string m_strRegistry;
+        protected readonly MonoRegistryFolder Machine;
         protected string Output, Errors;
 
         protected SupportTest()
         {
             Local = Path.Combine(Server, "local");
-            m_strRegistry = Path.Combine(Server, "registry");
+            Machine = new MonoRegistryFolder(Path.Combine(Server, "registry"));
             Directory.CreateDirectory(Local);
-            Set(ProductKey, "ServerPath", Server);
-            Set(ProductKey, "LocalPath", Local);
-            Set(ProductKey, "ExePath", Bin);
-            Set(ProductKey, "StationID", "OLDSTATION");
-        }
-
-        // Mono keeps a key as a folder (its path in lower case) holding values.xml.
-        private string ValuesFile(string strKey)
-        {
-            return Path.Combine(m_strRegistry, "LocalMachine", strKey.Replace('\\', '/').ToLowerInvariant(), "values.xml");
-        }
-
-        protected void Set(string strKey, string strName, string strValue)
-        {
-            string strFile = ValuesFile(strKey);
-            Directory.CreateDirectory(Path.GetDirectoryName(strFile));
-            XElement oValues = File.Exists(strFile) ? XElement.Load(strFile) : new XElement("values");
-            oValues.Elements().Where(v => (string)v.Attribute("name") == strName).Remove();
-            oValues.Add(new XElement("value", new XAttribute("name", strName), new XAttribute("type", "string"), strValue));
-            File.WriteAllText(strFile, oValues.ToString());
-        }
-
-        protected string Get(string strKey, string strName)
-        {
-            return XElement.Load(ValuesFile(strKey)).Elements().Where(v => (string)v.Attribute("name") == strName).Select(v => v.Value).Single();
+            Machine.Set(ProductKey, "ServerPath", Server);
+            Machine.Set(ProductKey, "LocalPath", Local);
+            Machine.Set(ProductKey, "ExePath", Bin);
+            Machine.Set(ProductKey, "StationID", "OLDSTATION");
         }
 
         /// <summary>Runs bin/&lt;program&gt;.exe; its exit code as the system keeps it (the low byte).</summary>
@@ -68,7 +45,7 @@ namespace Galtarix.Tests.Support
             ProcessStartInfo oStart = new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, strProgram + ".exe") + "\" " +
                 string.Join(" ", astrArgs.Select(a => "'" + a + "'")))
             { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
-            oStart.EnvironmentVariables["MONO_REGISTRY_PATH"] = m_strRegistry;
+            oStart.EnvironmentVariables["MONO_REGISTRY_PATH"] = Machine.Folder;
             oStart.EnvironmentVariables["MONO_IOMAP"] = "all";
             using (Process oProcess = Process.Start(oStart))
             {
@@ -86,13 +63,11 @@ namespace Galtarix.Tests.Support
         [Fact]
         public void ReportGivesEverySectionOnTheConsoleAndInTheLog()
         {
-            TcpListener oFree = new TcpListener(IPAddress.Loopback, 0);
-            oFree.Start();
-            SALicSvrOptions oOptions = new SALicSvrOptions { LegacyServerPort = ((IPEndPoint)oFree.LocalEndpoint).Port };
-            oFree.Stop();
-            Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oOptions.LegacyServerPort.ToString());
-            using (new SALicServerHost(oOptions))
+            using (TestLicenceServer oServer = new TestLicenceServer(false))
+            {
+                Machine.Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oServer.Port.ToString());
                 Assert.Equal(0, Run("ACSysInfo"));
+            }
 
             string[] astrLines = Output.Replace("\r", "").Split('\n');
             int nLine = 0;
@@ -211,8 +186,8 @@ namespace Galtarix.Tests.Support
 
             Assert.Equal(0, Run("Galtarix.ACDeployUtil", "/sitename:Berlin", "-siteid:42", "/STATIONID:ST2"));
 
-            Assert.Equal("ST2", Get(ProductKey, "StationID"));
-            Assert.Equal(Server, Get(ProductKey, "ServerPath"));
+            Assert.Equal("ST2", Machine.Get(ProductKey, "StationID"));
+            Assert.Equal(Server, Machine.Get(ProductKey, "ServerPath"));
             XElement oConfig = XElement.Load(Path.Combine(Server, "Config", "ACConfig.xml"));
             Assert.Equal(s_strMachine + @"\INST1", oConfig.Element("StandardInstance").Value);
             Assert.Equal(s_strMachine, (string)oConfig.Element("Service").Attribute("Host"));
@@ -231,11 +206,11 @@ namespace Galtarix.Tests.Support
         public void ServerRetargetMovesItsPathsToTheNewServerPathAndThisComputer()
         {
             const string cm_strComponents = @"Software\Microsoft\Windows\CurrentVersion\Installer\UserData\S-1-5-18\Components\0A1B2C";
-            Set(cm_strServerKey, "ServerPath", @"\\OLDHOST\CaptureSV");
-            Set(ProductKey, "ServerPath", @"\\OLDHOST\CaptureSV");
-            Set(cm_strComponents, "C1", @"\\OLDHOST\CaptureSV\Config\ACConfig.xml");
-            Set(cm_strComponents, "C2", @"C:\Program Files\Galtarix\Bin\absdb.dll");
-            Set(cm_strLicenceKey, "SharedLicenseServerFileUnc", @"\\OLDHOST\Licenses\lic.dat");
+            Machine.Set(cm_strServerKey, "ServerPath", @"\\OLDHOST\CaptureSV");
+            Machine.Set(ProductKey, "ServerPath", @"\\OLDHOST\CaptureSV");
+            Machine.Set(cm_strComponents, "C1", @"\\OLDHOST\CaptureSV\Config\ACConfig.xml");
+            Machine.Set(cm_strComponents, "C2", @"C:\Program Files\Galtarix\Bin\absdb.dll");
+            Machine.Set(cm_strLicenceKey, "SharedLicenseServerFileUnc", @"\\OLDHOST\Licenses\lic.dat");
             string strNew = Path.Combine(Server, "new");
             Directory.CreateDirectory(Path.Combine(strNew, "StationID"));
             File.WriteAllText(Path.Combine(strNew, "StationID", "OLDSTATION"), "");
@@ -244,12 +219,12 @@ namespace Galtarix.Tests.Support
             Assert.Contains(strNew + "x", Errors);
 
             Assert.Equal(0, Run("Galtarix.ACDeployUtil", "/serverpath:" + strNew, "/stationid:ST9", "/sitename:Paris", "/siteid:7"));
-            Assert.Equal(strNew + @"\Config\ACConfig.xml", Get(cm_strComponents, "C1"));
-            Assert.Equal(@"C:\Program Files\Galtarix\Bin\absdb.dll", Get(cm_strComponents, "C2"));
-            Assert.Equal(strNew, Get(ProductKey, "ServerPath"));
-            Assert.Equal(strNew, Get(cm_strServerKey, "ServerPath"));
-            Assert.Equal("ST9", Get(ProductKey, "StationID"));
-            Assert.Equal(@"\\" + s_strMachine + @"\Licenses\lic.dat", Get(cm_strLicenceKey, "SharedLicenseServerFileUnc"));
+            Assert.Equal(strNew + @"\Config\ACConfig.xml", Machine.Get(cm_strComponents, "C1"));
+            Assert.Equal(@"C:\Program Files\Galtarix\Bin\absdb.dll", Machine.Get(cm_strComponents, "C2"));
+            Assert.Equal(strNew, Machine.Get(ProductKey, "ServerPath"));
+            Assert.Equal(strNew, Machine.Get(cm_strServerKey, "ServerPath"));
+            Assert.Equal("ST9", Machine.Get(ProductKey, "StationID"));
+            Assert.Equal(@"\\" + s_strMachine + @"\Licenses\lic.dat", Machine.Get(cm_strLicenceKey, "SharedLicenseServerFileUnc"));
             Assert.Equal(new[] { "ST9" }, Directory.GetFiles(Path.Combine(strNew, "StationID")).Select(Path.GetFileName));
 
             // The tool now finds the site it wrote in the new server path's database.
@@ -262,8 +237,8 @@ namespace Galtarix.Tests.Support
         [Fact]
         public void WorkstationRetargetMovesItsStationMarkToTheNewServerPath()
         {
-            Set(ProductKey, "ServerPath", @"\\OLDHOST\CaptureSV");
-            Set(cm_strLicenceKey, "SharedLicenseServerFileUnc", @"\\OLDHOST\Licenses\lic.dat");
+            Machine.Set(ProductKey, "ServerPath", @"\\OLDHOST\CaptureSV");
+            Machine.Set(cm_strLicenceKey, "SharedLicenseServerFileUnc", @"\\OLDHOST\Licenses\lic.dat");
             string strStations = Path.Combine(Server, "StationID");
             Directory.CreateDirectory(strStations);
             File.WriteAllText(Path.Combine(strStations, "OLDSTATION"), "");
@@ -274,10 +249,10 @@ namespace Galtarix.Tests.Support
 
             Assert.Equal(0, Run("Galtarix.ACDeployUtil", "/serverpath:" + Server, "/stationid:WS7", "/batchnotificationservername:BNHOST"));
             Assert.Equal(new[] { "TAKEN", "WS7" }, Directory.GetFiles(strStations).Select(Path.GetFileName).OrderBy(n => n, StringComparer.Ordinal));
-            Assert.Equal(Server, Get(ProductKey, "ServerPath"));
-            Assert.Equal("WS7", Get(ProductKey, "StationID"));
-            Assert.Equal("BNHOST", Get(ProductKey, "ServerName"));
-            Assert.Equal(@"\\" + s_strMachine + @"\Licenses\lic.dat", Get(cm_strLicenceKey, "SharedLicenseServerFileUnc"));
+            Assert.Equal(Server, Machine.Get(ProductKey, "ServerPath"));
+            Assert.Equal("WS7", Machine.Get(ProductKey, "StationID"));
+            Assert.Equal("BNHOST", Machine.Get(ProductKey, "ServerName"));
+            Assert.Equal(@"\\" + s_strMachine + @"\Licenses\lic.dat", Machine.Get(cm_strLicenceKey, "SharedLicenseServerFileUnc"));
             Assert.False(File.Exists(Path.Combine(Local, "old.txt")));
             Assert.Contains("Batch notification server: BNHOST", Output);
         }
@@ -296,13 +271,13 @@ namespace Galtarix.Tests.Support
             Assert.Equal(Code(ExceptionsEnum.InvalidValue), Run("Galtarix.ACDeployUtil", "/stationid:ST_2"));
             Assert.Contains("Invalid value: stationid", Errors);
             Assert.Equal(Code(ExceptionsEnum.InvalidParameterForConfiguration), Run("Galtarix.ACDeployUtil", "/serverpath:" + Server));
-            Assert.Equal("OLDSTATION", Get(ProductKey, "StationID"));
+            Assert.Equal("OLDSTATION", Machine.Get(ProductKey, "StationID"));
         }
 
         [Fact]
         public void WithoutTheDatabaseLibraryInItsProgramFolderNoInstallationIsFound()
         {
-            Set(ProductKey, "ExePath", Local);
+            Machine.Set(ProductKey, "ExePath", Local);
             Assert.Equal(Code(ExceptionsEnum.ACNotFound), Run("Galtarix.ACDeployUtil", "/?"));
             Assert.Contains("not installed", Errors);
         }

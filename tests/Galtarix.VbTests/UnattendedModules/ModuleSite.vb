@@ -1,8 +1,5 @@
 Imports System.Drawing.Imaging
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports Galtarix.SAL.Server
 
 ''' <summary>
 ''' A capture site of its own (CaptureSite) for the unattended modules (032, 062): batch class
@@ -62,20 +59,4 @@ Public Class ModuleSite
             End Try
         End Using
     End Sub
-
-    ''' <summary>Runs a program with a licence server (whose engine holds no licence) of its own; answers its exit code.</summary>
-    Public Function RunLicensed(strProgram As String, ParamArray astrArgs() As String) As Integer
-        Using StartLicenceServer()
-            Return Run(strProgram, astrArgs)
-        End Using
-    End Function
-
-    Private Function StartLicenceServer() As SALicServerHost
-        Dim oFree As New TcpListener(IPAddress.Loopback, 0)
-        oFree.Start()
-        Dim oOptions As New SALicSvrOptions With {.LegacyServerPort = DirectCast(oFree.LocalEndpoint, IPEndPoint).Port}
-        oFree.Stop()
-        SetRegistry("SOFTWARE\Galtarix\SALicClient", "ServerPort", oOptions.LegacyServerPort)
-        Return New SALicServerHost(oOptions)
-    End Function
 End Class

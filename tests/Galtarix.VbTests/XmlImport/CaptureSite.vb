@@ -1,6 +1,9 @@
 Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
 Imports Galtarix.IDorvolinDb
 Imports Galtarix.IKdoLib
+Imports Galtarix.SAL.Server
 
 ''' <summary>
 ''' A capture installation of its own for programs that the tests start through ./start: its
@@ -55,6 +58,21 @@ Public Class CaptureSite
         File.WriteAllText(Path.Combine(strFolder, "values.xml"), String.Format("<values><value name=""{0}"" type=""int"">{1}</value></values>", strName, nValue))
     End Sub
 
+    ''' <summary>Runs a program with a licence server (whose engine holds no licence) of its own; answers its exit code.</summary>
+    Public Function RunLicensed(strProgram As String, ParamArray astrArgs() As String) As Integer
+        Using StartLicenceServer()
+            Return Run(strProgram, astrArgs)
+        End Using
+    End Function
+
+    Protected Function StartLicenceServer() As SALicServerHost
+        Dim oFree As New TcpListener(IPAddress.Loopback, 0)
+        oFree.Start()
+        Dim oOptions As New SALicSvrOptions With {.LegacyServerPort = DirectCast(oFree.LocalEndpoint, IPEndPoint).Port}
+        oFree.Stop()
+        SetRegistry("SOFTWARE\Galtarix\SALicClient", "ServerPort", oOptions.LegacyServerPort)
+        Return New SALicServerHost(oOptions)
+    End Function
     ''' <summary>The rows of a query on a batch's database, each as its fields joined by "|".</summary>
     Public Function BatchRows(nBatchID As Integer, strSql As String, ParamArray astrFields() As String) As List(Of String)
         Dim oDb As New KdoDatabase

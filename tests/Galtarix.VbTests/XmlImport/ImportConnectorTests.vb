@@ -1,8 +1,5 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Xml.Linq
-Imports Galtarix.SAL.Server
 
 ''' <summary>
 ''' 009's XML import connector (ACXMLAI), started through ./start on a capture site of its own.
@@ -20,18 +17,6 @@ Public Class ImportConnectorTests
         Assert.Equal(0, m_oSite.Run("Galtarix.DataHost", "sql", "admin", "INSERT INTO BatchDef (Name) VALUES ('Invoices')"))
     End Sub
 
-    ''' <summary>Runs the connector with a licence server (whose engine holds no licence) of its own.</summary>
-    Private Sub RunLicensed(ParamArray astrArgs() As String)
-        Dim oFree As New TcpListener(IPAddress.Any, 0)
-        oFree.Start()
-        Dim oOptions As New SALicSvrOptions With {.LegacyServerPort = DirectCast(oFree.LocalEndpoint, IPEndPoint).Port}
-        oFree.Stop()
-        m_oSite.SetRegistry("SOFTWARE\Galtarix\SALicClient", "ServerPort", oOptions.LegacyServerPort)
-        Using New SALicServerHost(oOptions)
-            Assert.Equal(0, m_oSite.Run("ACXMLAI", astrArgs))
-        End Using
-    End Sub
-
     Private Function ErrorLog() As String
         Return File.ReadAllText(Directory.GetFiles(Path.Combine(m_oSite.LocalPath, "Logs"), "ERR_*.txt").Single())
     End Function
@@ -44,7 +29,7 @@ Public Class ImportConnectorTests
     <Fact>
     Public Sub TheImportRunEndsAtTheRefusedLicence()
         Dim strLog As String = Path.Combine(m_oSite.Folder, "acxmlai.txt")
-        RunLicensed("/l:" & strLog, "/f:" & m_strImport)
+        Assert.Equal(0, m_oSite.RunLicensed("ACXMLAI", "/l:" & strLog, "/f:" & m_strImport))
 
         Assert.Contains("Not licensed.", File.ReadAllText(strLog, Text.Encoding.Unicode))
         Assert.Contains(vbTab & "ProcessUnhandledException" & vbTab & "0" & vbTab, ErrorLog())
@@ -54,7 +39,7 @@ Public Class ImportConnectorTests
     <Fact>
     Public Sub AServiceRunEndsAtTheRefusedEnterpriseLicenceInTheEventLog()
         m_oSite.Environment("MONO_EVENTLOG_TYPE") = "local:" & Path.Combine(m_oSite.Folder, "events")
-        RunLicensed("/l:" & Path.Combine(m_oSite.Folder, "acxmlai.txt"), "/f:" & m_strImport, "-NoLogo", "-Service")
+        Assert.Equal(0, m_oSite.RunLicensed("ACXMLAI", "/l:" & Path.Combine(m_oSite.Folder, "acxmlai.txt"), "/f:" & m_strImport, "-NoLogo", "-Service"))
 
         Dim strEvents As String = String.Join("", Directory.GetFiles(Path.Combine(m_oSite.Folder, "events"), "*.log", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText))
         Assert.Contains("Source: Galtarix Capture Import Connector - XML", strEvents)
