@@ -14,22 +14,13 @@ typedef struct {
     unsigned int PagefileUsage, PeakPagefileUsage;
 } PROCESS_MEMORY_COUNTERS;
 
-/* A value of /proc/self/status in bytes (the file gives kB). */
+#include "procfs.h"
+
+/* A value of /proc/self/status in bytes, cut to the largest 32-bit number. */
 static unsigned int counter(const char *name)
 {
-    char line[256];
-    unsigned long long kb = 0;
-    size_t len = strlen(name);
-    FILE *f = fopen("/proc/self/status", "r");
-    if (f == NULL)
-        return 0;
-    while (fgets(line, sizeof line, f) != NULL)
-        if (strncmp(line, name, len) == 0 && line[len] == ':') {
-            sscanf(line + len + 1, "%llu", &kb);
-            break;
-        }
-    fclose(f);
-    return kb * 1024 > 0xFFFFFFFFULL ? 0xFFFFFFFFU : (unsigned int)(kb * 1024);
+    unsigned long long n = proc_value("/proc/self/status", name);
+    return n > 0xFFFFFFFFULL ? 0xFFFFFFFFU : (unsigned int)n;
 }
 
 /* Only this process (the pseudo handle -1) is known. */
