@@ -1,7 +1,6 @@
 using System;
-using System.Net;
-using System.Net.Sockets;
 using Galtarix.SAL.Server;
+using Galtarix.Tests.AcisRemote;
 using Microsoft.Win32;
 
 namespace Galtarix.Tests.Licensing
@@ -14,7 +13,7 @@ namespace Galtarix.Tests.Licensing
     public sealed class TestLicenceServer : IDisposable
     {
         private const string cm_strClientKey = @"SOFTWARE\Galtarix\SALicClient";
-        private readonly SALicSvrOptions m_oOptions = new SALicSvrOptions { LegacyServerPort = FreePort() };
+        private readonly SALicSvrOptions m_oOptions = new SALicSvrOptions { LegacyServerPort = CentralSite.FreePort() };
         private readonly bool m_bPointClient;
         private readonly object m_oOldPort;
         private SALicServerHost m_oHost;
@@ -34,15 +33,6 @@ namespace Galtarix.Tests.Licensing
         }
 
         public int Port { get { return m_oOptions.LegacyServerPort; } }
-
-        public static int FreePort()
-        {
-            TcpListener oFree = new TcpListener(IPAddress.Loopback, 0);
-            oFree.Start();
-            int nPort = ((IPEndPoint)oFree.LocalEndpoint).Port;
-            oFree.Stop();
-            return nPort;
-        }
 
         /// <summary>Shuts the server down and starts it again on the same port.</summary>
         public void Restart()

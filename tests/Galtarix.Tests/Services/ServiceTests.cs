@@ -11,6 +11,7 @@ using Galtarix.ACService.Installation;
 using Galtarix.ACService.Utility;
 using Galtarix.Capture.SiteMonitorService;
 using Galtarix.RENLETEC.Configuration;
+using Galtarix.Tests.AcisRemote;
 using Galtarix.Tests.Data;
 using Galtarix.Tests.Licensing;
 using Microsoft.Win32;
@@ -312,7 +313,7 @@ namespace Galtarix.Tests.Services
         public void InstSvcEnablesTheAciServiceAndStartsTheService_RestartsIt_AndAcisCfgDisablesIt()
         {
             // As 003 registers the component; the service's remoting port is a free one.
-            m_oMachine.Set(ServiceKeyName, "HttpPort", TestLicenceServer.FreePort().ToString());
+            m_oMachine.Set(ServiceKeyName, "HttpPort", CentralSite.FreePort().ToString());
             m_oMachine.Set(ComponentKey, "Assembly Name", "ACISrvc.dll");
             m_oMachine.Set(ComponentKey, "Class", "Galtarix.ACIS.ACIService.ACIServiceImpl");
             m_oMachine.Set(ComponentKey, "Enabled", 0);
