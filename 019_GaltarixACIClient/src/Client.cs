@@ -51,21 +51,35 @@ namespace Galtarix.ACIClient
 			}
 		}
 
-		private static string GetPrimaryCentralSiteURL()
+		/// <summary>Does the work on the system database, opened for it and closed after.</summary>
+		private static T WithDatabase<T>(Func<KdoDatabase, T> oWork)
 		{
 			KdoDatabase oDatabase = new KdoDatabase();
 			oDatabase.Open();
 			try
 			{
-				KdoRecordset oRs = oDatabase.GetNewCommand("procGetPrimaryCentralSite", CommandType.ctStoredProcedure).OpenRecordset();
-				if (oRs.EOF)
-					throw new InvalidOperationException("This remote site has no primary central site.");
-				return oRs.get_FieldValueString("SiteURL");
+				return oWork(oDatabase);
 			}
 			finally
 			{
 				oDatabase.Close();
 			}
+		}
+
+		/// <summary>Reads the primary central site's row (procGetPrimaryCentralSite; EOF when there is none).</summary>
+		private static T ReadPrimaryCentralSite<T>(Func<KdoRecordset, T> oRead)
+		{
+			return WithDatabase(oDatabase => oRead(oDatabase.GetNewCommand("procGetPrimaryCentralSite", CommandType.ctStoredProcedure).OpenRecordset()));
+		}
+
+		private static string GetPrimaryCentralSiteURL()
+		{
+			return ReadPrimaryCentralSite(oRs =>
+			{
+				if (oRs.EOF)
+					throw new InvalidOperationException("This remote site has no primary central site.");
+				return oRs.get_FieldValueString("SiteURL");
+			});
 		}
 
 		/// <summary>
@@ -75,9 +89,7 @@ namespace Galtarix.ACIClient
 		public clsPollingSettings GetPollingSettings()
 		{
 			clsPollingSettingsClass oSettings = new clsPollingSettingsClass();
-			KdoDatabase oDatabase = new KdoDatabase();
-			oDatabase.Open();
-			try
+			return WithDatabase(oDatabase =>
 			{
 				KdoRecordset oRs = oDatabase.OpenRecordset("SELECT * FROM AcisPollingSettings");
 				if (!oRs.EOF)
@@ -94,38 +106,29 @@ namespace Galtarix.ACIClient
 					oSettings.RSARetryMax = oRs.get_FieldValueLong("RSARetryMax");
 					oSettings.RSAStatusPollingInterval = oRs.get_FieldValueLong("RSAStatusPollingInterval");
 				}
-			}
-			finally
-			{
-				oDatabase.Close();
-			}
-			return oSettings;
+				return (clsPollingSettings)oSettings;
+			});
 		}
 
 		/// <summary>Keeps the settings as this site's polling settings.</summary>
 		public void SetPollingSettings(ref clsPollingSettings oSettings)
 		{
-			KdoDatabase oDatabase = new KdoDatabase();
-			oDatabase.Open();
-			try
+			clsPollingSettings oGiven = oSettings;
+			WithDatabase(oDatabase =>
 			{
 				KdoCommand oCommand = oDatabase.GetNewCommand("INSERT OR REPLACE INTO AcisPollingSettings (AcisPollingSettingsID, CentralControl, " +
 					"RSAPollingStart, RSAPollingInterval, RSARetryInterval, RSARetryMax, RSAStatusPollingInterval, InteractivePollingInterval) " +
 					"VALUES (1, @Central, @Start, @Poll, @Retry, @RetryMax, @Status, @Interactive)");
-				bool bPresent = oSettings.PollingSettingsPresent;
-				oCommand.AddParameter("Central", bPresent ? (object)oSettings.CentralControl : null);
-				oCommand.AddParameter("Start", bPresent ? (object)oSettings.RSAPollingStart : null);
-				oCommand.AddParameter("Poll", bPresent ? (object)oSettings.RSAPollingInterval : null);
-				oCommand.AddParameter("Retry", bPresent ? (object)oSettings.RSARetryInterval : null);
-				oCommand.AddParameter("RetryMax", bPresent ? (object)oSettings.RSARetryMax : null);
-				oCommand.AddParameter("Status", bPresent ? (object)oSettings.RSAStatusPollingInterval : null);
-				oCommand.AddParameter("Interactive", oSettings.InteractivePollingInterval);
-				oCommand.Execute(false);
-			}
-			finally
-			{
-				oDatabase.Close();
-			}
+				bool bPresent = oGiven.PollingSettingsPresent;
+				oCommand.AddParameter("Central", bPresent ? (object)oGiven.CentralControl : null);
+				oCommand.AddParameter("Start", bPresent ? (object)oGiven.RSAPollingStart : null);
+				oCommand.AddParameter("Poll", bPresent ? (object)oGiven.RSAPollingInterval : null);
+				oCommand.AddParameter("Retry", bPresent ? (object)oGiven.RSARetryInterval : null);
+				oCommand.AddParameter("RetryMax", bPresent ? (object)oGiven.RSARetryMax : null);
+				oCommand.AddParameter("Status", bPresent ? (object)oGiven.RSAStatusPollingInterval : null);
+				oCommand.AddParameter("Interactive", oGiven.InteractivePollingInterval);
+				return oCommand.Execute(false);
+			});
 		}
 
 		private string m_strUserName = "";
@@ -151,17 +154,7 @@ namespace Galtarix.ACIClient
 			try
 			{
 				IACIRemoteInfo oSite = GetCentralSiteInfo(strNewUrl);
-				KdoDatabase oDatabase = new KdoDatabase();
-				oDatabase.Open();
-				try
-				{
-					KdoRecordset oRs = oDatabase.GetNewCommand("procGetPrimaryCentralSite", CommandType.ctStoredProcedure).OpenRecordset();
-					return oRs.EOF || new Guid(oRs.get_FieldValueString("SiteGUID")) == oSite.SiteGuid ? "" : oSite.SiteName;
-				}
-				finally
-				{
-					oDatabase.Close();
-				}
+				return ReadPrimaryCentralSite(oRs => oRs.EOF || new Guid(oRs.get_FieldValueString("SiteGUID")) == oSite.SiteGuid ? "" : oSite.SiteName);
 			}
 			catch (Exception e)
 			{
@@ -179,21 +172,15 @@ namespace Galtarix.ACIClient
 			try
 			{
 				IACIRemoteInfo oSite = GetCentralSiteInfo(strUrl);
-				KdoDatabase oDatabase = new KdoDatabase();
-				oDatabase.Open();
-				try
+				WithDatabase(oDatabase =>
 				{
 					KdoCommand oCommand = oDatabase.GetNewCommand("DELETE FROM AcisCentralSite WHERE IsPrimary = 1 OR SiteGUID = @SiteGUID; " +
 						"INSERT INTO AcisCentralSite (SiteGUID, SiteName, SiteURL, IsPrimary) VALUES (@SiteGUID, @SiteName, @SiteURL, 1)");
 					oCommand.AddParameter("SiteGUID", oSite.SiteGuid.ToString("B").ToUpperInvariant());
 					oCommand.AddParameter("SiteName", oSite.SiteName);
 					oCommand.AddParameter("SiteURL", strUrl);
-					oCommand.Execute(false);
-				}
-				finally
-				{
-					oDatabase.Close();
-				}
+					return oCommand.Execute(false);
+				});
 			}
 			catch (Exception e)
 			{
