@@ -1,50 +1,62 @@
 using System;
+using System.Diagnostics;
 using System.IO;
-using System.IO.Compression;
+using System.Linq;
 
 namespace Galtarix.CabLib
 {
     /// <summary>
-    /// Packs the files of a folder into one archive. The archive is a ZIP file (no cabinet library
-    /// is to be had here), which Extract unpacks; a Windows cabinet made elsewhere cannot be read.
+    /// Packs the files of a folder into one cabinet file. The cabinet is written by Debian's gcab
+    /// (on the path), which Extract runs too.
     /// </summary>
     public class Compress
     {
         /// <summary>
         /// Packs every file under strFolder (its subfolders too) whose name fits strFilter, each by its
-        /// path below the folder. nSize and nFlags are the cabinet options of the callers (split
-        /// size, compression); a ZIP file needs neither.
+        /// path below the folder, MSZIP-compressed. nSize and nFlags are the cabinet options of the
+        /// callers (split size, compression); gcab writes one cabinet and takes neither.
         /// </summary>
         public void CompressFolder(string strFolder, string strCabFile, string strFilter, int nSize, int nFlags)
         {
             string strRoot = Path.GetFullPath(strFolder).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
-            using (ZipArchive oArchive = ZipFile.Open(strCabFile, ZipArchiveMode.Create))
-            {
-                foreach (string strFile in Directory.GetFiles(strRoot, strFilter, SearchOption.AllDirectories))
-                {
-                    string strName = strFile.Substring(strRoot.Length).Replace(Path.DirectorySeparatorChar, '/');
-                    oArchive.CreateEntryFromFile(strFile, strName);
-                }
-            }
+            string[] astrFiles = Directory.GetFiles(strRoot, strFilter, SearchOption.AllDirectories)
+                .Select(strFile => Gcab.Quote(strFile.Substring(strRoot.Length))).ToArray();
+            Gcab.Run(strRoot, "-c -z " + Gcab.Quote(Path.GetFullPath(strCabFile)) + " " + string.Join(" ", astrFiles));
         }
     }
 
-    /// <summary>Unpacks an archive that Compress made.</summary>
+    /// <summary>Unpacks a cabinet file.</summary>
     public class Extract
     {
-        /// <summary>Writes every file of the archive under strFolder, making folders as needed and replacing files there.</summary>
+        /// <summary>Writes every file of the cabinet under strFolder, making folders as needed and replacing files there.</summary>
         public void ExtractFile(string strCabFile, string strFolder)
         {
-            string strRoot = Path.GetFullPath(strFolder);
-            using (ZipArchive oArchive = ZipFile.OpenRead(strCabFile))
+            Gcab.Run(null, "-x -C " + Gcab.Quote(Path.GetFullPath(strFolder)) + " " + Gcab.Quote(Path.GetFullPath(strCabFile)));
+        }
+    }
+
+    /// <summary>Runs gcab; a failure throws IOException with its message.</summary>
+    internal static class Gcab
+    {
+        internal static string Quote(string strArgument)
+        {
+            return "\"" + strArgument.Replace("\\", "\\\\").Replace("\"", "\\\"") + "\"";
+        }
+
+        internal static void Run(string strFolder, string strArguments)
+        {
+            ProcessStartInfo oInfo = new ProcessStartInfo("gcab", strArguments)
             {
-                foreach (ZipArchiveEntry oEntry in oArchive.Entries)
-                {
-                    string strFile = Path.Combine(strRoot, oEntry.FullName);
-                    Directory.CreateDirectory(Path.GetDirectoryName(strFile));
-                    if (oEntry.Name.Length > 0)
-                        oEntry.ExtractToFile(strFile, true);
-                }
+                UseShellExecute = false,
+                RedirectStandardError = true,
+                WorkingDirectory = strFolder ?? Environment.CurrentDirectory
+            };
+            using (Process oGcab = Process.Start(oInfo))
+            {
+                string strError = oGcab.StandardError.ReadToEnd();
+                oGcab.WaitForExit();
+                if (oGcab.ExitCode != 0)
+                    throw new IOException("gcab " + strArguments + ": " + strError.Trim());
             }
         }
     }

@@ -42,6 +42,7 @@ namespace Galtarix.Tests.ImportExport
             oCab.CompressFolder(strCab, strFrom);
             oCab.DecompressFolder(strCab, strTo);
 
+            Assert.Equal("MSCF", System.Text.Encoding.ASCII.GetString(File.ReadAllBytes(strCab), 0, 4));
             Assert.Equal("<Admin/>", File.ReadAllText(Path.Combine(strTo, "admin.xml")));
             Assert.Equal("script", File.ReadAllText(Path.Combine(strTo, "Scripts", "a.sbl")));
         }
