@@ -197,8 +197,8 @@ namespace Galtarix.SeparatorSheet.Forms
             System.Drawing.Drawing2D.GraphicsState state = graphics.Save();
             try
             {
-                graphics.PageUnit = GraphicsUnit.Inch;
-                graphics.PageScale = 0.01f; // 1/100 of an inch
+                graphics.PageUnit = GraphicsUnit.Pixel;
+                graphics.ScaleTransform(graphics.DpiX / 100, graphics.DpiY / 100, System.Drawing.Drawing2D.MatrixOrder.Append); // 1/100 of an inch
 
                 using (Brush drawBrush = new SolidBrush(this.ForeColor))
                 {

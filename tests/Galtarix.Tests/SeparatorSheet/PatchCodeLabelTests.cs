@@ -1,4 +1,5 @@
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 using Galtarix.SeparatorSheet.Forms;
 using Xunit;
@@ -18,6 +19,18 @@ namespace Galtarix.Tests.SeparatorSheet
                 float dpi = graphics.DpiX;
                 Assert.Equal(100, size.Height);
                 Assert.Equal((int)(16 * dpi / 100) * 2 + (int)(24 * dpi / 100) + (int)(16 * dpi / 100), size.Width);
+            }
+        }
+
+        [Fact]
+        public void TheBarsAreDrawnApartInHundredthsOfAnInch()
+        {
+            using (PatchCodeLabel label = new PatchCodeLabel { PatchCode = PatchCode.Patch1, Orientation = Orientation.Vertical, Size = new Size(100, 100), ForeColor = Color.Black })
+            using (Bitmap bitmap = new Bitmap(100, 100))
+            {
+                // Patch I from the left at 96 dpi: fat bar 0-15 px, gap to 23, fat bar to 38, gap to 46.
+                label.DrawToBitmap(bitmap, new Rectangle(0, 0, 100, 100));
+                Assert.Equal(new[] { 0, 255, 0, 255 }, new[] { 8, 19, 30, 42 }.Select(x => (int)bitmap.GetPixel(x, 50).R));
             }
         }
     }
