@@ -1,16 +1,19 @@
 Imports Galtarix.AscentCaptureAdminMod
+Imports Galtarix.RENLETEC.Configuration
+Imports System.IO
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The Administration module's part for its extensions and setup panels, which it creates by ProgId
-''' and hands its application object (Application). The batch classes, document classes, field
-''' types and folder classes are rows of the system database (BatchDef, DocumentDef, FieldType,
-''' FolderDef).
+''' The Administration module's part for its extensions, setup panels and .NET script generator,
+''' which it creates by ProgId and hands its application object (Application) or its setup objects.
+''' The batch classes, document classes, field types, folder classes and recognition profiles are
+''' rows of the system database (BatchDef, DocumentDef, FieldType, FolderDef, RecognitionProfile).
 ''' </summary>
 Module Program
     Private Const Usage As String =
         "Galtarix.AdminModule.Host workflow <batch class>" & vbLf &
-        "Galtarix.AdminModule.Host setup"
+        "Galtarix.AdminModule.Host setup" & vbLf &
+        "Galtarix.AdminModule.Host script document|folder|recognition <name> <id>"
     ''' <summary>The menu item that 028's workflow extension answers (action 15).</summary>
     Public Const WorkflowMenu As String = "NET Workflow Agent Test Menu"
     Public Const WorkflowSetting As String = "Galtarix.ACWFSample.NET.Confidence"
@@ -19,6 +22,7 @@ Module Program
         Try
             If args.Length = 2 AndAlso args(0) = "workflow" Then Return Workflow(args(1))
             If args.Length = 1 AndAlso args(0) = "setup" Then Return Setup()
+            If args.Length = 4 AndAlso args(0) = "script" Then Return Script(args(1), args(2), CInt(args(3)))
             Console.Error.WriteLine(Usage)
             Return 2
         Catch e As Exception
@@ -88,5 +92,36 @@ Module Program
             Application.Run(oForm)
         End Using
         Return 0
+    End Function
+
+    ''' <summary>
+    ''' Has 065's generator create the .NET script project of a document class, folder class or
+    ''' recognition profile under the script ID, as the module does, and prints the project's files.
+    ''' </summary>
+    Private Function Script(strKind As String, strName As String, nScriptID As Integer) As Integer
+        Dim oApp As New AdminApplication()
+        Dim oGenerator As Object = CreateObject("Galtarix.AscentCapture.Scripting.NetScript.ScriptGenerator")
+        Select Case strKind
+            Case "document"
+                oGenerator.GenerateDocumentValidationScript(Find(oApp.DocumentClasses, "document class", strName), nScriptID)
+            Case "folder"
+                oGenerator.GenerateFolderValidationScript(Find(oApp.FolderClasses, "folder class", strName), nScriptID)
+            Case "recognition"
+                oGenerator.GenerateRecognitionScript(Find(oApp.RecognitionProfs, "recognition profile", strName), nScriptID)
+            Case Else
+                Console.Error.WriteLine(Usage)
+                Return 2
+        End Select
+        For Each strFile As String In Directory.GetFiles(Path.Combine(AscentInfo.ServerPath, "AdminDB", "Scripts", nScriptID.ToString("x8")), "*", SearchOption.AllDirectories)
+            Console.WriteLine(strFile)
+        Next
+        Return 0
+    End Function
+
+    ''' <summary>The setup object of that name.</summary>
+    Private Function Find(oItems As IEnumerable(Of Object), strWhat As String, strName As String) As Object
+        Dim oItem As Object = oItems.FirstOrDefault(Function(o) o.Name = strName)
+        If oItem Is Nothing Then Throw New ArgumentException("There is no " & strWhat & " " & strName & ".")
+        Return oItem
     End Function
 End Module

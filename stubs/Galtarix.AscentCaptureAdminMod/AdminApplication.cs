@@ -2,8 +2,10 @@
 // AdminApplication), which the module sets as Application on its extensions and setup panels. The
 // module is not here: its host (examples/AdminModuleHost, or a test) makes the application and
 // picks the active batch class. The setup objects are rows of the system database: batch classes
-// (BatchDef), document classes (DocumentDef), field types (FieldType), folder classes (FolderDef),
-// and a batch class's custom storage strings (BatchDefCustomStorage, Sql\Admin\Schema\).
+// (BatchDef), document classes (DocumentDef) with their index fields (IndexField), field types
+// (FieldType), folder classes (FolderDef) with theirs (FolderIndexField), recognition profiles
+// (RecognitionProfile), and a batch class's custom storage strings (BatchDefCustomStorage,
+// Sql\Admin\Schema\).
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -24,7 +26,15 @@ namespace Galtarix.AscentCaptureAdminMod
 
         public DocumentClasses DocumentClasses
         {
-            get { return new DocumentClasses(Read("SELECT Name FROM DocumentDef ORDER BY Name", r => new DocumentClass { Name = r.get_FieldValueString(0) })); }
+            get
+            {
+                return new DocumentClasses(Read("SELECT DocumentDefID, Name FROM DocumentDef ORDER BY Name", r =>
+                {
+                    DocumentClass oClass = new DocumentClass { Name = r.get_FieldValueString(1) };
+                    AddIndexFields(oClass.IndexFields, "SELECT Name FROM IndexField WHERE DocumentDefID = @ID ORDER BY OrderNumber", r.get_FieldValueLong(0));
+                    return oClass;
+                }));
+            }
         }
 
         public FieldTypes FieldTypes
@@ -34,17 +44,40 @@ namespace Galtarix.AscentCaptureAdminMod
 
         public FolderClasses FolderClasses
         {
-            get { return new FolderClasses(Read("SELECT Name FROM FolderDef ORDER BY Name", r => new FolderClass { Name = r.get_FieldValueString(0) })); }
+            get
+            {
+                return new FolderClasses(Read("SELECT FolderDefID, Name FROM FolderDef ORDER BY Name", r =>
+                {
+                    FolderClass oClass = new FolderClass { Name = r.get_FieldValueString(1) };
+                    AddIndexFields(oClass.IndexFields, "SELECT Name FROM FolderIndexField WHERE FolderDefID = @ID ORDER BY OrderNumber", r.get_FieldValueLong(0));
+                    return oClass;
+                }));
+            }
         }
 
-        private static IList<T> Read<T>(string strSql, Func<KdoRecordset, T> oMake)
+        public RecognitionProfs RecognitionProfs
+        {
+            get { return new RecognitionProfs(Read("SELECT Name FROM RecognitionProfile ORDER BY Name", r => new RecognitionProf { Name = r.get_FieldValueString(0) })); }
+        }
+
+        private static void AddIndexFields(IndexFields oFields, string strSql, int nID)
+        {
+            foreach (IndexField oField in Read(strSql, r => new IndexField { Name = r.get_FieldValueString(0) }, nID))
+                oFields.Add(oField);
+        }
+
+        /// <summary>The rows of a query (with the ID as @ID, when one is given).</summary>
+        private static IList<T> Read<T>(string strSql, Func<KdoRecordset, T> oMake, int? nID = null)
         {
             List<T> oList = new List<T>();
             KdoDatabase oDb = new KdoDatabase();
             oDb.Open();
             try
             {
-                for (KdoRecordset oRs = oDb.OpenRecordset(strSql); !oRs.EOF; oRs.MoveNext())
+                KdoCommand oCommand = oDb.GetNewCommand(strSql);
+                if (nID.HasValue)
+                    oCommand.AddParameter("ID", nID.Value);
+                for (KdoRecordset oRs = oCommand.OpenRecordset(); !oRs.EOF; oRs.MoveNext())
                     oList.Add(oMake(oRs));
             }
             finally
@@ -146,5 +179,10 @@ namespace Galtarix.AscentCaptureAdminMod
     public class FolderClasses : ReadOnlyCollection<FolderClass>
     {
         internal FolderClasses(IList<FolderClass> oList) : base(oList) { }
+    }
+
+    public class RecognitionProfs : ReadOnlyCollection<RecognitionProf>
+    {
+        internal RecognitionProfs(IList<RecognitionProf> oList) : base(oList) { }
     }
 }
