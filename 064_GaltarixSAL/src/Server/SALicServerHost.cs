@@ -5,12 +5,14 @@ using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Tcp;
 using System.Threading;
 using ACLicInf;
+using Microsoft.Win32;
 
 namespace Galtarix.SAL.Server
 {
     /// <summary>
     /// The licence server's start: Init, publish over .NET Remoting on the legacy port as
-    /// tcp://host:port/SALicInterface, Shutdown on exit (Ctrl+C).
+    /// tcp://host:port/SALicInterface, Shutdown on exit (Ctrl+C). The start takes the port from the
+    /// clients' setting ServerPort (HKLM\SOFTWARE\Galtarix\SALicClient, default 2424).
     /// </summary>
     public sealed class SALicServerHost : IDisposable
     {
@@ -37,6 +39,7 @@ namespace Galtarix.SAL.Server
         private static void Main()
         {
             SALicSvrOptions oOptions = new SALicSvrOptions();
+            oOptions.LegacyServerPort = Convert.ToInt32(Registry.GetValue(@"HKEY_LOCAL_MACHINE\SOFTWARE\Galtarix\SALicClient", "ServerPort", null) ?? oOptions.LegacyServerPort);
             using (new SALicServerHost(oOptions))
             {
                 ManualResetEvent oExit = new ManualResetEvent(false);

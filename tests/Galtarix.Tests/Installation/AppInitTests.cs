@@ -10,9 +10,9 @@ using System.Xml.Linq;
 using Galtarix.ACIS.ACISInterface;
 using Galtarix.DorvolinDb;
 using Galtarix.RENLETEC.Configuration;
-using Galtarix.SAL.Server;
 using Galtarix.Tests.AcisRemote;
 using Galtarix.Tests.Data;
+using Galtarix.Tests.Licensing;
 using Microsoft.Win32;
 using Xunit;
 
@@ -30,7 +30,6 @@ namespace Galtarix.Tests.Installation
         private static readonly string Bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."));
         private readonly string m_strRegistry;
         private readonly string m_strIni;
-        private readonly SALicSvrOptions m_oLicence = new SALicSvrOptions { LegacyServerPort = CentralSite.FreePort() };
         private readonly object m_oLicencePort = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Galtarix\SALicClient").GetValue("ServerPort");
         private readonly object m_oLocalPath = AscentInfo.GetRegistrySetting("LocalPath", null, false);
 
@@ -41,11 +40,10 @@ namespace Galtarix.Tests.Installation
             Set(cm_strProduct, "ServerPath", Server);
             Set(cm_strProduct, "LocalPath", Server);
             Set(cm_strProduct, "ExePath", Bin);
-            Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", m_oLicence.LegacyServerPort);
             Set(@"Software\Galtarix Image Products\Ascent Capture Service", "HttpPort", CentralSite.FreePort());
-            // The same for a run here, in this process's registry.
+            // The same for a run here, in this process's registry, whose licence server is on a port of its own.
             AscentInfo.SetRegistrySetting("LocalPath", Server, false);
-            Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Galtarix\SALicClient").SetValue("ServerPort", m_oLicence.LegacyServerPort);
+            Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Galtarix\SALicClient").SetValue("ServerPort", CentralSite.FreePort());
         }
 
         void IDisposable.Dispose()
@@ -143,8 +141,11 @@ namespace Galtarix.Tests.Installation
                      "[DBUtil]\nSiteName=Test Site\nSiteID=7\nSiteGUID=" + cm_strSiteGuid + "\n" +
                      "[Upgrade]\nPreviousVersion=9.0\nUseBatchCatMth=Yes\nSqlServerBackupFile=backup.bak\n" +
                      "[LaunchApp]\nLaunchExe=/bin/touch\nLaunchExeArgs=\"" + Path.Combine(Server, "launched") + "\"\n");
-            using (new SALicServerHost(m_oLicence))
+            using (TestLicenceServer oLicence = new TestLicenceServer(false))
+            {
+                Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oLicence.Port);
                 Assert.Equal(0, RunAppInit());
+            }
 
             Assert.False(File.Exists(m_strIni));
             Assert.Equal("7|Test Site|" + cm_strSiteGuid, SiteInfo());
@@ -186,8 +187,9 @@ namespace Galtarix.Tests.Installation
         public void ARemoteSiteIsActivatedAtItsCentralSiteAndACIRsaAsksThereForItsActivation()
         {
             using (CentralSite oSite = new CentralSite())
-            using (new SALicServerHost(m_oLicence))
+            using (TestLicenceServer oLicence = new TestLicenceServer(false))
             {
+                Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oLicence.Port);
                 Guid oCentral = Guid.NewGuid();
                 oSite.Answer = delegate(ACIClientOperationsEnum e, object[] a, ref object[] r)
                 {
@@ -217,7 +219,7 @@ namespace Galtarix.Tests.Installation
             // In this process's registry, as DataTest set it: the server path, the program folder of ./start.
             WriteIni("[Main]\nUpgrade=True\n[DBUtil]\nSiteName=Test Site\nSiteID=seven\n");
             List<string> oDialogs;
-            using (new SALicServerHost(m_oLicence))
+            using (new TestLicenceServer())
                 oDialogs = RunAppInitHere();
             Assert.Equal(3, oDialogs.Count);
             Assert.EndsWith("Software Licensing|" + AscentInfo.GetRegistrySettingString("AppTitle", "", false) +

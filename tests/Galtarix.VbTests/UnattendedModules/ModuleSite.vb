@@ -36,9 +36,7 @@ Public Class ModuleSite
     ''' Enterprise licence), waits until the condition holds (at most a minute), and ends the module.
     ''' </summary>
     Public Sub RunUntil(strProgram As String, oDone As Func(Of Boolean), ParamArray astrArgs() As String)
-        Using StartLicenceServer()
-            RunUntilDone(strProgram, oDone, astrArgs)
-        End Using
+        WithLicenceServer(Sub() RunUntilDone(strProgram, oDone, astrArgs))
     End Sub
 
     Private Sub RunUntilDone(strProgram As String, oDone As Func(Of Boolean), astrArgs() As String)

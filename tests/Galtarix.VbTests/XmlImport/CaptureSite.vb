@@ -3,7 +3,6 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports Galtarix.IDorvolinDb
 Imports Galtarix.IKdoLib
-Imports Galtarix.SAL.Server
 
 ''' <summary>
 ''' A capture installation of its own for programs that the tests start through ./start: its
@@ -34,15 +33,20 @@ Public Class CaptureSite
         End Get
     End Property
 
-    ''' <summary>Runs a program of bin/ as ./start does, in the site's folder; answers its exit code.</summary>
-    Public Function Run(strProgram As String, ParamArray astrArgs() As String) As Integer
+    ''' <summary>A program of bin/ started as ./start does, in the site's folder, its output read.</summary>
+    Protected Function StartInfo(strProgram As String, astrArgs() As String) As ProcessStartInfo
         Dim strStart As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "start"))
         Dim oInfo As New ProcessStartInfo(strStart, strProgram & " " & String.Join(" ", astrArgs.Select(Function(a) """" & a & """"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = Folder}
         For Each oPair As KeyValuePair(Of String, String) In Environment
             oInfo.EnvironmentVariables(oPair.Key) = oPair.Value
         Next
-        Using oProcess As Process = Process.Start(oInfo)
+        Return oInfo
+    End Function
+
+    ''' <summary>Runs a program of bin/ as ./start does, in the site's folder; answers its exit code.</summary>
+    Public Function Run(strProgram As String, ParamArray astrArgs() As String) As Integer
+        Using oProcess As Process = Process.Start(StartInfo(strProgram, astrArgs))
             Dim oError As Threading.Tasks.Task(Of String) = oProcess.StandardError.ReadToEndAsync()
             Output = oProcess.StandardOutput.ReadToEnd()
             Assert.True(oProcess.WaitForExit(120000), strProgram & " did not end")
@@ -60,19 +64,31 @@ Public Class CaptureSite
 
     ''' <summary>Runs a program with a licence server (whose engine holds no licence) of its own; answers its exit code.</summary>
     Public Function RunLicensed(strProgram As String, ParamArray astrArgs() As String) As Integer
-        Using StartLicenceServer()
-            Return Run(strProgram, astrArgs)
-        End Using
+        Dim nExitCode As Integer
+        WithLicenceServer(Sub() nExitCode = Run(strProgram, astrArgs))
+        Return nExitCode
     End Function
 
-    Protected Function StartLicenceServer() As SALicServerHost
+    ''' <summary>
+    ''' Does the job while the site's licence server runs, started through ./start on a free port: the
+    ''' site's ServerPort, which its start takes as the clients do.
+    ''' </summary>
+    Protected Sub WithLicenceServer(oJob As Action)
         Dim oFree As New TcpListener(IPAddress.Loopback, 0)
         oFree.Start()
-        Dim oOptions As New SALicSvrOptions With {.LegacyServerPort = DirectCast(oFree.LocalEndpoint, IPEndPoint).Port}
+        Dim nPort As Integer = DirectCast(oFree.LocalEndpoint, IPEndPoint).Port
         oFree.Stop()
-        SetRegistry("SOFTWARE\Galtarix\SALicClient", "ServerPort", oOptions.LegacyServerPort)
-        Return New SALicServerHost(oOptions)
-    End Function
+        SetRegistry("SOFTWARE\Galtarix\SALicClient", "ServerPort", nPort)
+        Using oServer As Process = Process.Start(StartInfo("Galtarix.SAL.Server", {}))
+            Try
+                Assert.StartsWith("Licence server listening on port " & nPort & ";", oServer.StandardOutput.ReadLine())
+                oJob()
+            Finally
+                If Not oServer.HasExited Then oServer.Kill()
+                oServer.WaitForExit()
+            End Try
+        End Using
+    End Sub
     ''' <summary>The rows of a query on a batch's database, each as its fields joined by "|".</summary>
     Public Function BatchRows(nBatchID As Integer, strSql As String, ParamArray astrFields() As String) As List(Of String)
         Dim oDb As New KdoDatabase
