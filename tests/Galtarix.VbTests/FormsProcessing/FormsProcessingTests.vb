@@ -1,28 +1,14 @@
-Imports System.IO
-
 ''' <summary>
 ''' 056's forms-processing driver (CImp), run by examples/FPViewHost as the module's shell would,
-''' on the batches that an import made on a capture site of its own.
+''' on a waiting batch of a capture site of its own (ModuleSite).
 ''' </summary>
 Public Class FormsProcessingTests
     Implements IDisposable
 
-    Private ReadOnly m_oSite As New CaptureSite
+    Private ReadOnly m_oSite As New ModuleSite("March")
 
     Public Sub New()
-        Dim strIn As String = Path.Combine(m_oSite.Folder, "in")
-        Directory.CreateDirectory(strIn)
-        For Each strPage As String In {"a", "b", "c"}
-            File.WriteAllText(Path.Combine(strIn, strPage & ".tif"), "page " & strPage)
-        Next
-        File.WriteAllText(Path.Combine(strIn, "import.xml"), "<ImportSession UserID='Admin'><Batches>" &
-            "<Batch Name='March' BatchClassName='Invoices'><Documents>" &
-            "<Document FormTypeName='Invoice Form'><Pages><Page ImportFileName='a.tif'/></Pages></Document>" &
-            "<Document FormTypeName='Letter'><Pages><Page ImportFileName='b.tif'/><Page ImportFileName='c.tif'/></Pages></Document>" &
-            "</Documents></Batch></Batches></ImportSession>")
-        Assert.Equal(0, m_oSite.Run("Galtarix.DataHost", "sql", "admin", "INSERT INTO BatchDef (Name) VALUES ('Invoices'); " &
-            "INSERT INTO DocumentDef (Name) VALUES ('Invoice'); INSERT INTO FormType (DocumentDefID, Name) VALUES (1, 'Invoice Form')"))
-        Assert.Equal(0, m_oSite.Run("Galtarix.XmlImport.Host", "/f:" & Path.Combine(strIn, "import.xml")))
+        Assert.Equal(0, m_oSite.Run("Galtarix.DataHost", "sql", "admin", "INSERT INTO DocumentDef (Name) VALUES ('Invoice'); INSERT INTO FormType (DocumentDefID, Name) VALUES (1, 'Invoice Form')"))
     End Sub
 
     <Fact>

@@ -2,28 +2,31 @@ Imports System.Drawing.Imaging
 Imports System.IO
 
 ''' <summary>
-''' A capture site of its own (CaptureSite) for the unattended modules (032, 062): batch class
-''' Invoices, and batches that an import (examples/XmlImportHost) made, each with two documents of
-''' one and two page images. A module runs as ./start runs it, while the test waits.
+''' A capture site of its own (CaptureSite) for the modules that take waiting batches (032, 056,
+''' 062): batch class Invoices, and batches made as the README tells (rows of the runtime stand-in's
+''' tables through Galtarix.DataHost, the page images in the batch's image folder), each with two
+''' documents of one and two page images. A module runs as ./start runs it, while the test waits.
 ''' </summary>
 Public Class ModuleSite
     Inherits CaptureSite
 
     Public Sub New(ParamArray astrBatches() As String)
-        Dim strIn As String = Path.Combine(Folder, "in")
-        Directory.CreateDirectory(strIn)
-        For Each strPage As String In {"a", "b", "c"}
-            Using oImage As New System.Drawing.Bitmap(96, 128)
-                oImage.Save(Path.Combine(strIn, strPage & ".png"), ImageFormat.Png)
-            End Using
-        Next
-        File.WriteAllText(Path.Combine(strIn, "import.xml"), "<ImportSession UserID='Admin'><Batches>" & String.Concat(astrBatches.Select(Function(b) _
-            "<Batch Name='" & b & "' BatchClassName='Invoices'><Documents>" &
-            "<Document FormTypeName='Invoice Form'><Pages><Page ImportFileName='a.png'/></Pages></Document>" &
-            "<Document FormTypeName='Letter'><Pages><Page ImportFileName='b.png'/><Page ImportFileName='c.png'/></Pages></Document>" &
-            "</Documents></Batch>")) & "</Batches></ImportSession>")
         Assert.Equal(0, Run("Galtarix.DataHost", "sql", "admin", "INSERT INTO BatchDef (Name) VALUES ('Invoices')"))
-        Assert.Equal(0, Run("Galtarix.XmlImport.Host", "/f:" & Path.Combine(strIn, "import.xml")))
+        For nBatchID As Integer = 1 To astrBatches.Length
+            Dim strImages As String = Path.Combine(ServerPath, "Images", nBatchID.ToString("X8"))
+            Dim astrPages() As String = {1, 2, 3}.Select(Function(n) Path.Combine(strImages, n.ToString("X8") & ".png")).ToArray()
+            Directory.CreateDirectory(strImages)
+            For Each strPage As String In astrPages
+                Using oImage As New System.Drawing.Bitmap(96, 128)
+                    oImage.Save(strPage, ImageFormat.Png)
+                End Using
+            Next
+            Assert.Equal(0, Run("Galtarix.DataHost", "sql", "batch:" & nBatchID, String.Format(
+                "UPDATE Batch SET BatchDefID = 1, Name = '{0}'; INSERT INTO ImportBatch (BatchID, State) VALUES ({1}, 'Ready'); " &
+                "INSERT INTO ImportDocument (DocID, FormType) VALUES (1, 'Invoice Form'), (2, 'Letter'); " &
+                "INSERT INTO ImportPage (PageID, DocID, ImageFile) VALUES (1, 1, '{2}'), (2, 2, '{3}'), (3, 2, '{4}')",
+                astrBatches(nBatchID - 1), nBatchID, astrPages(0), astrPages(1), astrPages(2))))
+        Next
     End Sub
 
     ''' <summary>The modules (process IDs) that have closed the batch.</summary>

@@ -1,11 +1,13 @@
 Imports System.IO
+Imports System.Reflection
 Imports System.Xml.Linq
 Imports System.Xml.XPath
 Imports ACXMLAIS
+Imports Galtarix.RENLETEC.Configuration
 
 ''' <summary>
-''' 038's XML import processor, run by examples/XmlImportHost as 009 drives it, into the capture
-''' runtime's stand-in (the data layer's batch databases) of a capture site of its own.
+''' 038's XML import processor, driven here as 009 drives it, into the capture runtime's stand-in
+''' (the data layer's batch databases) of a capture site of its own.
 ''' </summary>
 Public Class XmlImportTests
     Implements IDisposable
@@ -22,8 +24,30 @@ Public Class XmlImportTests
         Assert.Equal(0, m_oSite.Run("Galtarix.DataHost", "sql", "admin", "INSERT INTO BatchDef (Name, ImageDir) VALUES ('Invoices', '')"))
     End Sub
 
-    Private Function Import() As Integer
-        Return m_oSite.Run("Galtarix.XmlImport.Host", "/f:" & Path.Combine(m_strIn, "*.xml"))
+    ''' <summary>
+    ''' Runs 038's processor here as 009 drives it once the import licence is granted, on the site's
+    ''' server and local paths, until no batch is left; the files are those /f: would name (this
+    ''' process's command line names none). Answers the batches, page files and messages, one a line.
+    ''' </summary>
+    Private Function Import() As String
+        Dim strEvents As String = ""
+        Dim aoPaths() As Object = {AscentInfo.GetRegistrySetting("ServerPath", Nothing, False), AscentInfo.GetRegistrySetting("LocalPath", Nothing, False)}
+        AscentInfo.SetRegistrySetting("ServerPath", m_oSite.ServerPath, False)
+        AscentInfo.SetRegistrySetting("LocalPath", m_oSite.LocalPath, False)
+        Try
+            Using oProcessor As New clsXMLFileProcessor
+                GetType(clsXMLFileProcessor).GetField("m_strFileSpec", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(oProcessor, Path.Combine(m_strIn, "*.xml"))
+                AddHandler oProcessor.ProcessingBatch, Sub(strName As String, strClass As String, ByRef bCancel As Boolean) strEvents &= "Batch " & strName & vbLf
+                AddHandler oProcessor.ProcessingFile, Sub(lCurrent As Integer, lMax As Integer, ByRef bCancel As Boolean) strEvents &= String.Format("Page file {0} of {1}", lCurrent, lMax) & vbLf
+                AddHandler oProcessor.DisplayMessage, Sub(strMsg As String, ByRef bCancel As Boolean) strEvents &= strMsg & vbLf
+                While oProcessor.DoProcessFiles()
+                End While
+            End Using
+        Finally
+            AscentInfo.SetRegistrySetting("ServerPath", aoPaths(0), False)
+            AscentInfo.SetRegistrySetting("LocalPath", aoPaths(1), False)
+        End Try
+        Return strEvents
     End Function
 
     Private Function Element(strFile As String, strXPath As String) As XElement
@@ -46,8 +70,7 @@ Public Class XmlImportTests
             "<Folders><Folder FolderClassName='Year'><Documents><Document><Pages><Page ImportFileName='c.tif'/></Pages></Document></Documents></Folder></Folders>" &
             "</Folder></Folders></Batch></Batches></ImportSession>")
 
-        Assert.Equal(0, Import())
-        Assert.Contains("Page file 3 of 3", m_oSite.Output)
+        Assert.Contains("Page file 3 of 3", Import())
         Assert.Equal("1", Element("invoices.xml", "//Batch").Attribute("Processed").Value)
         Assert.Equal({"1|March|3|Ready"}, m_oSite.BatchRows(1, "SELECT b.BatchID, Name, Priority, State FROM Batch b JOIN ImportBatch i ON i.BatchID = b.BatchID", "BatchID", "Name", "Priority", "State"))
         Assert.Equal({"1||Customer", "2|1|Year"}, m_oSite.BatchRows(1, "SELECT * FROM ImportFolder", "FolderID", "ParentFolderID", "FolderClass"))
@@ -58,8 +81,7 @@ Public Class XmlImportTests
         Assert.Equal("page c", File.ReadAllText(Path.Combine(m_oSite.ServerPath, "Images", "00000001", "00000003.tif")))
 
         ' A processed batch is not taken again.
-        Assert.Equal(0, Import())
-        Assert.DoesNotContain("March", m_oSite.Output)
+        Assert.DoesNotContain("March", Import())
         Assert.False(Directory.Exists(Path.Combine(m_oSite.ServerPath, "Batches", "2")))
     End Sub
 
@@ -75,7 +97,7 @@ Public Class XmlImportTests
         File.WriteAllText(Path.Combine(m_strIn, "3.xml"),
             "<ImportSession UserID='Admin' Password='wrong'><Batches><Batch Name='B4' BatchClassName='Invoices'/></Batches></ImportSession>")
 
-        Assert.Equal(0, Import())
+        Dim strEvents As String = Import()
         Assert.Equal("5", Element("1.xml", "//Batch[@Name='B1']").Attribute("ErrorCode").Value)
         Assert.Equal("9", Element("1.xml", "//Batch[@Name='B2']").Attribute("ErrorCode").Value)
         Assert.Contains("The page missing.tif could not be imported.", Element("1.xml", "//Page[@ImportFileName='missing.tif']").Attribute("ErrorMessage").Value)
@@ -83,7 +105,7 @@ Public Class XmlImportTests
         Assert.Equal("4", Element("3.xml", "/ImportSession").Attribute("ErrorCode").Value)
         Assert.Equal("4", Element("3.xml", "//Batch").Attribute("ErrorCode").Value)
         Assert.All({"1.xml", "2.xml", "3.xml"}, Sub(f) Assert.Null(Element(f, "//Batch[not(@Processed='1')]")))
-        Assert.Contains("The batch B1 could not be created.", m_oSite.Output)
+        Assert.Contains("The batch B1 could not be created.", strEvents)
 
         ' B2 was deleted; B3, whose session keeps failed batches, stays open with its first page.
         Assert.Equal({"1"}, Directory.GetDirectories(Path.Combine(m_oSite.ServerPath, "Batches")).Select(AddressOf Path.GetFileName))
