@@ -92,6 +92,11 @@ namespace PrPFDataHost
                 Console.Error.WriteLine("Unknown command " + args[2] + ".");
                 return 2;
             }
+            catch (ArgumentException e)
+            {
+                Console.WriteLine(e.Message);
+                return 1;
+            }
             finally
             {
                 oProfile.Logout();

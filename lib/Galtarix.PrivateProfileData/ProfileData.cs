@@ -246,15 +246,19 @@ namespace Galtarix.PrivateProfileData
         public UserInfo GetUserInfoByID(string strUserID) { return First(Users("IsGroup = 0 AND UserID = @id", "@id", strUserID ?? "")); }
         public GroupInfo GetGroupInfo(int lKey) { return First(Groups("IsGroup = 1 AND ProfileKey = @k", "@k", lKey)); }
 
-        /// <summary>Adds a user; the password is kept as a salted hash.</summary>
+        /// <summary>Adds a user; the password is kept as a salted hash. An empty user ID, or one taken in any letter case, is refused.</summary>
         public UserInfo AddUser(string strUserID, string sPwd, string sName, string sDesc, bool bLinked, int lDomainID, string strSID, bool bTemp)
         {
+            if (string.IsNullOrEmpty(strUserID) || GetUserInfoByID(strUserID) != null)
+                throw new ArgumentException(string.IsNullOrEmpty(strUserID) ? "A user needs a user ID." : "A user already has the ID " + strUserID + ".", "strUserID");
             return GetUserInfo(m_oDb.Insert("INSERT INTO Profile (IsGroup, UserID, Name, Description, Password, Linked, DomainID, SID, IsTemp) VALUES (0, @id, @n, @d, @p, @l, @dom, @sid, @tmp)",
                 "@id", strUserID, "@n", sName ?? strUserID, "@d", sDesc, "@p", HashPassword(sPwd), "@l", bLinked, "@dom", lDomainID, "@sid", strSID, "@tmp", bTemp));
         }
 
         public GroupInfo AddGroup(string sName, string sDesc, bool bLinked, int lDomainID, string strSID)
         {
+            if (First(Groups("IsGroup = 1 AND Name = @n", "@n", sName ?? "")) != null)
+                throw new ArgumentException("A group is already named " + sName + ".", "sName");
             return GetGroupInfo(m_oDb.Insert("INSERT INTO Profile (IsGroup, Name, Description, Linked, DomainID, SID) VALUES (1, @n, @d, @l, @dom, @sid)",
                 "@n", sName, "@d", sDesc, "@l", bLinked, "@dom", lDomainID, "@sid", strSID));
         }

@@ -94,6 +94,26 @@ namespace Galtarix.Tests.Profiles
         }
 
         [Fact]
+        public void FacadeRefusesAGroupNameOrUserIDTakenInAnyCaseAndAnEmptyUserID()
+        {
+            Galtarix.PrivateProfileDataCom.ProfileData oProfile = new Galtarix.PrivateProfileDataCom.ProfileData();
+            oProfile.InitProfileData();
+            int nGroup = (int)oProfile.AddGroup("g" + m_strUser, "", false, 0, "").ProfilePrimaryKey;
+            try
+            {
+                Assert.Throws<ArgumentException>(() => oProfile.AddGroup("G" + m_strUser, "", false, 0, ""));
+                Assert.Throws<ArgumentException>(() => oProfile.AddUser(m_strUser.ToUpperInvariant(), "pw", "Same", "", false, 0, "", false));
+                Assert.Throws<ArgumentException>(() => oProfile.AddUser("", "pw", "Nobody", "", false, 0, "", false));
+                Assert.True(oProfile.GetGroupsColl().Count >= 3);
+            }
+            finally
+            {
+                oProfile.DeleteGroup(nGroup);
+                oProfile.Dispose();
+            }
+        }
+
+        [Fact]
         public void FacadeGivesNewItemsToTheDefaultGroup()
         {
             Galtarix.PrivateProfileDataCom.ProfileData oProfile = new Galtarix.PrivateProfileDataCom.ProfileData();
