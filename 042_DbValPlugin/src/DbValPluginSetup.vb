@@ -54,6 +54,8 @@ Public Class DbValPluginSetup
                 oSetupData.ReturnMessage(ex.Message)
             Catch ex As ColumnNotFoundException
                 'harmless and expected exception
+            Catch ex As TableNotInDatabaseException
+                ' As a missing column: PublishErrors reports it.
             End Try
         End Using
     End Sub
@@ -66,8 +68,11 @@ Public Class DbValPluginSetup
             Try
                 'load the database object from script
                 dbVal.Load(oSetupData, True)
-            Catch ex As OleDbException
+            Catch ex As System.Data.Common.DbException
                 'connection failed.
+                Exit Sub
+            Catch ex As TableNotInDatabaseException
+                oSetupData.ReturnMessage(ex.Message)
                 Exit Sub
             Catch ex As ColumnNotFoundException
                 ' One message only. The index field checks are skipped while a column is missing.

@@ -219,11 +219,16 @@ Public Class DbValPluginTests
     End Sub
 
     <Fact>
-    Public Sub PublishReportsAnUnreachableDatabaseAndValidateAMissingIndexField()
+    Public Sub PublishReportsAnUnreachableDatabaseAndValidateAMissingTableOrIndexField()
         Dim nAssoc As Integer = Assoc("Database Validation", "Customers", 41, "", Storage().Replace(Dsn, "Missing"))
         Dim oMessages As List(Of String) = Setup(nAssoc, DorvolinValPluginSetupEvent.DorvolinValPluginSetupEventPublish)
         Assert.Equal("Unable to connect to the validation database.", oMessages(0))
         Assert.Contains("Data source name not found", oMessages(1))
+        Assert.Empty(Setup(nAssoc, DorvolinValPluginSetupEvent.DorvolinValPluginSetupEventValidate))
+
+        Sql("UPDATE ValidationPlugInAssoc SET CustomStorageString = '" & Storage().Replace("Name=""Customer""", "Name=""Gone""") & "'")
+        Assert.Empty(Setup(nAssoc, DorvolinValPluginSetupEvent.DorvolinValPluginSetupEventPublish))
+        Assert.Equal({"A database column used by this validation is missing."}, Setup(nAssoc, DorvolinValPluginSetupEvent.DorvolinValPluginSetupEventValidate))
 
         Sql("UPDATE ValidationPlugInAssoc SET CustomStorageString = '" & Storage().Replace("IndexField=""City""", "IndexField=""Town""") & "'")
         Assert.Empty(Setup(nAssoc, DorvolinValPluginSetupEvent.DorvolinValPluginSetupEventPublish))
