@@ -3,8 +3,8 @@
 // /SiteGUID=... [...] /LogFile=<file>" makes the system database (its schema) and gives the site
 // its name, number and GUID (those given); the SQL Server options (/Configuration, /ServerName,
 // ...) have nothing to set here. "/SB ..." sets up the SQL Server security boost account: there is
-// no SQL Server here, so nothing is set. The outcome goes to the log file as [Error] Status (0 or
-// 1) and Message.
+// no SQL Server here, so it fails, as does any other switch. The outcome goes to the log file as
+// [Error] Status (0 or 1) and Message.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -12,6 +12,9 @@ using Galtarix.AbsDB;
 
 internal static class DBUtil
 {
+    private static readonly string[] cm_astrSwitches = { "/Install", "/SiteName", "/SiteID", "/SiteGUID", "/Configuration", "/ServerName", "/ServiceName",
+        "/DatabaseName", "/CreateNewDatabase", "/Authentication", "/LoginID", "/Password", "/BatchesInSqlServer", "/RemoteSite", "/LogFile" };
+
     private static int Main(string[] args)
     {
         Dictionary<string, string> oArgs = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
@@ -24,6 +27,11 @@ internal static class DBUtil
         string strMessage = "";
         try
         {
+            if (oArgs.ContainsKey("/SB"))
+                throw new NotSupportedException("There is no SQL Server here: no security boost account can be set up.");
+            foreach (string strSwitch in oArgs.Keys)
+                if (!Array.Exists(cm_astrSwitches, s => s.Equals(strSwitch, StringComparison.OrdinalIgnoreCase)))
+                    throw new ArgumentException("Unknown switch " + strSwitch + ".");
             if (oArgs.ContainsKey("/Install"))
             {
                 AbsSiteInfo oSite = new CAbsLoginClass().SiteInfo;
