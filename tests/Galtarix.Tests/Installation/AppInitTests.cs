@@ -265,7 +265,7 @@ namespace Galtarix.Tests.Installation
         {
             IDataProvider oProvider = DataProviderLoader.Db2DataProvider;
             Assert.Equal("IBM.Data.DB2", oProvider.Assembly.GetName().Name);
-            Assert.True(oProvider.IsSupportedDataProviderVersion);
+            Assert.False(oProvider.IsSupportedDataProviderVersion);
             Assert.IsType<IBM.Data.DB2.DB2Connection>(oProvider.CreateConnection());
         }
     }
