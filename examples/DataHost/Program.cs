@@ -118,16 +118,19 @@ Galtarix.DataHost oldversion";
             oSubst.ValidatePath = bValidate;
             KdoDatabase oDb = OpenSystem();
             oSubst.DoSubstitutions(oDb, nBatchDefID);
-            Print(oDb, "SELECT BatchDefID, ImageDir FROM BatchDef WHERE BatchDefID = " + nBatchDefID, "BatchDefID", "ImageDir");
-            Print(oDb, "SELECT * FROM ReleaseSetup WHERE BatchDefID = " + nBatchDefID, "ReleaseSetupID", "ConnectString", "ReleaseDir", "TextFileDir", "GaltarixPDFDir");
-            Print(oDb, "SELECT c.* FROM CustomProperty c JOIN ReleaseSetup r ON r.ReleaseSetupID = c.ReleaseSetupID WHERE r.BatchDefID = " + nBatchDefID,
-                  "CustomPropertyID", "Name", "Value");
+            KdoCommand oCommand = oDb.GetNewCommand("SELECT BatchDefID, ImageDir FROM BatchDef WHERE BatchDefID = @BatchDefID");
+            oCommand.AddParameter("BatchDefID", nBatchDefID);
+            Print(oCommand, "BatchDefID", "ImageDir");
+            oCommand.Command = "SELECT * FROM ReleaseSetup WHERE BatchDefID = @BatchDefID";
+            Print(oCommand, "ReleaseSetupID", "ConnectString", "ReleaseDir", "TextFileDir", "GaltarixPDFDir");
+            oCommand.Command = "SELECT c.* FROM CustomProperty c JOIN ReleaseSetup r ON r.ReleaseSetupID = c.ReleaseSetupID WHERE r.BatchDefID = @BatchDefID";
+            Print(oCommand, "CustomPropertyID", "Name", "Value");
             oDb.Close();
         }
 
-        private static void Print(KdoDatabase oDb, string strSql, params string[] astrFields)
+        private static void Print(KdoCommand oCommand, params string[] astrFields)
         {
-            KdoRecordset oRs = oDb.OpenRecordset(strSql);
+            KdoRecordset oRs = oCommand.OpenRecordset();
             for (; !oRs.EOF; oRs.MoveNext())
                 Console.WriteLine(string.Join("  ", Array.ConvertAll(astrFields, f => f + "=" + oRs.get_FieldValueString(f))));
             oRs.Close();
@@ -163,9 +166,9 @@ Galtarix.DataHost oldversion";
             oFolders.Dispose();
             Console.WriteLine("AutoFolder: {0} {1}", bDone, oFolders.ErrorMessage);
             oDb = OpenBatch(nBatchID);
-            Print(oDb, "SELECT f.*, (SELECT group_concat(Value, ',') FROM FolderField WHERE FolderID = f.FolderID) AS Vals FROM BatchFolder f ORDER BY FolderID",
+            Print(oDb.GetNewCommand("SELECT f.*, (SELECT group_concat(Value, ',') FROM FolderField WHERE FolderID = f.FolderID) AS Vals FROM BatchFolder f ORDER BY FolderID"),
                   "FolderID", "ParentFolderID", "FolderDefID", "OrderNumber", "Vals");
-            Print(oDb, "SELECT * FROM BatchDocument ORDER BY DocID", "DocID", "FolderID", "OrderNumber", "Rejected", "Note");
+            Print(oDb.GetNewCommand("SELECT * FROM BatchDocument ORDER BY DocID"), "DocID", "FolderID", "OrderNumber", "Rejected", "Note");
             oDb.Close();
             return bDone ? 0 : 3;
         }
