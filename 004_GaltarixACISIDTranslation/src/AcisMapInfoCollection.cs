@@ -108,10 +108,20 @@ namespace Galtarix.ACIS.IDTranslation
 														int nOriginalID)
 		{
 			return String.Format("{0}:{1}:{2}:OriginalID={3}",
-				new Guid(strBatchDefGuid).ToString("B"),
+				NormalizedGuid(strBatchDefGuid),
 				strTableName.ToLowerInvariant(),
 				strColumnName.ToLowerInvariant(),
 				nOriginalID);
+		}
+
+		/// <summary>
+		/// A GUID in its braced lower-case form; text that is no GUID is only lowered, so it matches
+		/// itself alone and nothing throws.
+		/// </summary>
+		private static String NormalizedGuid(String strGuid)
+		{
+			Guid oGuid;
+			return Guid.TryParse(strGuid, out oGuid) ? oGuid.ToString("B") : strGuid?.ToLowerInvariant();
 		}
 
 		#endregion
@@ -129,7 +139,7 @@ namespace Galtarix.ACIS.IDTranslation
 		{
 			foreach (IAcisIdMapInfo oMapInfo in this)
 			{
-				if(new Guid(oMapInfo.BatchDefGUID) == new Guid(strBatchDefGuid) &&
+				if(NormalizedGuid(oMapInfo.BatchDefGUID) == NormalizedGuid(strBatchDefGuid) &&
 					String.Compare(oMapInfo.TableName, strTable, 
 					StringComparison.OrdinalIgnoreCase) == 0  &&
 					String.Compare(oMapInfo.ColumnName, strColumn, 

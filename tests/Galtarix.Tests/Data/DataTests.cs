@@ -102,7 +102,7 @@ namespace Galtarix.Tests.Data
             string strGuid = Guid.NewGuid().ToString("B");
             IAcisIdMap oMap = new AcisIdMap();
             oMap.SaveIdTranslations(strGuid, Pairs(strGuid, "BatchDef", "BatchDefID", 5, 12));
-            oMap.SaveIdTranslations(strGuid, Pairs(strGuid, "BatchDef", "BatchDefID", 6, 13));
+            oMap.SaveIdTranslations(strGuid, Pairs("no GUID", "BatchDef", "BatchDefID", 6, 13)); // saved under strGuid
 
             Assert.Equal(12, oMap.RetrieveNewId(strGuid, "BatchDef", "BatchDefID", 5));
             Assert.Equal(13, oMap.RetrieveNewId(strGuid, "BatchDef", "BatchDefID", 6));
