@@ -117,7 +117,7 @@ namespace Galtarix.Capture.SiteMonitorService
             sb.AppendFormat("{0}\r\n", serviceInstaller1.DisplayName);
             sb.Append("\r\n");
             // The {0} in the resource text receives the server path.
-            sb.AppendFormat(DorvolinResourceManager.ReplaceProductTokens(SiteMonitorServiceResources.ServiceResourceRequirement), AscentInfo.ServerPath);
+            sb.AppendFormat(SiteMonitorServiceResources.ServiceResourceRequirement, AscentInfo.ServerPath);
             enableForm.ResourceRequirements = sb.ToString();
             DialogResult result = enableForm.ShowDialog();
             if (result == DialogResult.OK)
@@ -178,7 +178,6 @@ namespace Galtarix.Capture.SiteMonitorService
 
         private void DisplayErrorOrWarningMessage(ResourceMessageForm.MsgTypeEnum msgType, string message)
         {
-            message = DorvolinResourceManager.ReplaceProductTokens(message);
             // A silent setup must not block on a modal form.
             if (unattended)
             {
