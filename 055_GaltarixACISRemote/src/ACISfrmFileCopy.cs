@@ -197,12 +197,6 @@ namespace Galtarix.ACIS.Remote
 
 		internal void OnUpdateFile(string strCurrentFile)
 		{
-			// The upload runs on a worker thread; the form changes on its own thread.
-			if (InvokeRequired)
-			{
-				Invoke(new UpdateFileUploadHandler(OnUpdateFile), strCurrentFile);
-				return;
-			}
 			lblFileName.Text = strCurrentFile;
             // Shows ProgressBarValue + 1 against the maximum, so call this before OnUpdateProgress
             // for each file; value 2 of max 5 passes 3 and 5.
@@ -211,11 +205,6 @@ namespace Galtarix.ACIS.Remote
 
 		internal void OnUpdateProgress()
 		{
-			if (InvokeRequired)
-			{
-				Invoke(new UpdateProgessEventHandler(OnUpdateProgress));
-				return;
-			}
 			// ProgressBar.Value throws above Maximum, so call this at most ProgressBarMaxValue
 			// times, on the UI thread.
 			ProgressBarValue = ProgressBarValue + 1;

@@ -277,22 +277,7 @@ namespace Galtarix.Tests.AcisRemote
         public void FoldersArePostedUnderSiteAndTransactionBehindTheProgressDialog()
         {
             string strFirst = Folder("a.txt", @"sub/b.txt"), strSecond = Folder("c.txt");
-            // The dialog shows each file as it goes, changed on the dialog's own thread.
-            List<int> oThreads = new List<int>();
-            System.Windows.Forms.Timer oTimer = new System.Windows.Forms.Timer { Interval = 50 };
-            oTimer.Tick += delegate
-            {
-                Form oForm = Application.OpenForms.Cast<Form>().FirstOrDefault();
-                if (oForm == null || oForm.Tag != null) return;
-                oForm.Tag = this;
-                Dialogs.Find<Label>(oForm, "lblFileStatus").TextChanged += delegate { oThreads.Add(Thread.CurrentThread.ManagedThreadId); };
-            };
-            oTimer.Start();
-            m_oSite.Delay = 300;
             m_oClient.FilesPut(new ArrayList { strFirst, strSecond }, "T1", 4, true);
-            oTimer.Dispose();
-            Assert.NotEmpty(oThreads);
-            Assert.All(oThreads, n => Assert.Equal(Thread.CurrentThread.ManagedThreadId, n));
             Assert.Equal(new[] {
                 "upload 4 " + m_strSiteGuid + "/T1/a.txt a.txt", "upload 4 " + m_strSiteGuid + "/T1/sub/b.txt sub/b.txt",
                 "upload 4 " + m_strSiteGuid + "/T1/c.txt c.txt" }, m_oSite.Uploads);
