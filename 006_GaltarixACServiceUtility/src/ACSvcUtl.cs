@@ -66,8 +66,10 @@ namespace Galtarix.ACService.Utility
 
           m_strInstallUtil = Path.Combine( System.Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), "InstallUtil.exe" );
           // ACSvc.exe is expected in the same folder as this assembly; InstallUtil comes from the
-          // running framework's runtime directory.
+          // running framework's runtime directory, or from this folder where that has none (Mono).
           m_strServicePath = Path.Combine( Path.GetDirectoryName( Assembly.GetExecutingAssembly().Location ), "ACSvc.exe" );
+          if ( !File.Exists( m_strInstallUtil ) )
+              m_strInstallUtil = Path.Combine( Path.GetDirectoryName( m_strServicePath ), "InstallUtil.exe" );
       }
 
       public string TcpPort

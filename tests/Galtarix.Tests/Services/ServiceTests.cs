@@ -304,8 +304,8 @@ namespace Galtarix.Tests.Services
         private int ServiceProcess()
         {
             string strLock = Path.Combine(Server, "services", "Ascent Capture Service", "lock");
-            if (!File.Exists(strLock)) return 0;
-            int nPid = int.Parse(File.ReadAllText(strLock).Trim());
+            int nPid;   // mono-service makes the file, then writes its id
+            if (!File.Exists(strLock) || !int.TryParse(File.ReadAllText(strLock).Trim(), out nPid)) return 0;
             return Directory.Exists("/proc/" + nPid) ? nPid : 0;
         }
 
@@ -334,12 +334,13 @@ namespace Galtarix.Tests.Services
                 Assert.NotEqual(0, ServiceProcess());
                 Assert.NotEqual(nService, ServiceProcess());
 
-                // The last component disabled, the service is stopped; its uninstall then stops
-                // where InstallUtil is not in Mono's framework folder.
+                // The last component disabled, the service is stopped and uninstalled (InstallUtil
+                // of bin/, as Mono's framework folder has none).
                 Assert.Equal(0, Run("Galtarix.ACIS.AcisCfg", "/d", "/s"));
                 Assert.Equal("0", m_oMachine.Get(ComponentKey, "Enabled"));
                 Assert.Empty(XElement.Load(Path.Combine(Server, "Config", "ACConfig.xml")).Descendants("Service"));
                 Assert.Equal(0, ServiceProcess());
+                Assert.False(Directory.Exists(Path.Combine(Server, "services", "Ascent Capture Service")));
             }
             finally
             {
