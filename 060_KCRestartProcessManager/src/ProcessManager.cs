@@ -439,9 +439,11 @@ namespace KCRestartProcessManager
                     if (nIndex < 0)
                     {
                         ProcessModuleCollection modules = null;
+                        string[] astrMaps = null;
                         try
                         {
                             modules = proc.Modules;
+                            astrMaps = File.ReadAllLines("/proc/" + proc.Id + "/maps");
                         }
                         catch (System.Exception oEx)
                         {
@@ -456,7 +458,7 @@ namespace KCRestartProcessManager
                         {
                             foreach (ProcessModule module in modules)
                             {
-                                strModuleName = module.FileName;
+                                strModuleName = GetModuleFileName(module, astrMaps);
                                 if (!String.IsNullOrEmpty(strModuleName))
                                 {
                                     nIndex = m_oTargetFiles.FindIndex(delegate(string s)
@@ -476,6 +478,15 @@ namespace KCRestartProcessManager
                 }
             }
             SaveProcessList();
+        }
+
+        // Mono names every module of another process by the process's own file (mono's, for a
+        // mono program); the file mapped at the module's address in /proc/<pid>/maps is its own.
+        static string GetModuleFileName(ProcessModule module, string[] astrMaps)
+        {
+            string strStart = module.BaseAddress.ToString("x8") + "-";
+            string strLine = astrMaps == null ? null : Array.Find(astrMaps, s => s.StartsWith(strStart, StringComparison.Ordinal) && s.Contains("/"));
+            return strLine == null ? module.FileName : strLine.Substring(strLine.IndexOf('/'));
         }
 
         void StopProcesses()
@@ -839,9 +850,10 @@ namespace KCRestartProcessManager
         {
             if (Directory.Exists(strTargetFolder))
             {
-                string[] strFiles = Directory.GetFiles(strTargetFolder, "*.OCX");
-                string[] strFiles2 = Directory.GetFiles(strTargetFolder, "*.DLL");
-                string[] strFiles3 = Directory.GetFiles(strTargetFolder, "*.EXE");
+                // The extensions in any case, as on Windows (Directory.GetFiles matches case here).
+                string[] strFiles = Array.FindAll(Directory.GetFiles(strTargetFolder), s => s.EndsWith(".OCX", StringComparison.OrdinalIgnoreCase));
+                string[] strFiles2 = Array.FindAll(Directory.GetFiles(strTargetFolder), s => s.EndsWith(".DLL", StringComparison.OrdinalIgnoreCase));
+                string[] strFiles3 = Array.FindAll(Directory.GetFiles(strTargetFolder), s => s.EndsWith(".EXE", StringComparison.OrdinalIgnoreCase));
                 if (strFiles3 != null)
                 {
                     m_oTargetFiles.AddRange(strFiles3);

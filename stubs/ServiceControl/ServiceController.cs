@@ -1,7 +1,9 @@
 // Stands in for System.ServiceProcess.ServiceController, which Mono does not implement on this
 // system: the services of this machine, as the service control manager of advapi32 (the
-// stand-in in stubs/native) knows them, found, started and stopped through it.
+// stand-in in stubs/native) knows them, found, started, stopped and waited for through it.
+// Each call asks the service control manager, so Refresh has nothing to do.
 using System.ComponentModel;
+using System.Threading;
 using System.Runtime.InteropServices;
 
 namespace System.ServiceProcess
@@ -17,7 +19,12 @@ namespace System.ServiceProcess
         Paused = 7
     }
 
-    public class ServiceController
+    public class TimeoutException : SystemException
+    {
+        public TimeoutException(string strMessage) : base(strMessage) { }
+    }
+
+    public class ServiceController : Component
     {
         [StructLayout(LayoutKind.Sequential)]
         private struct SERVICE_STATUS
@@ -46,7 +53,7 @@ namespace System.ServiceProcess
         [DllImport("advapi32.dll")]
         private static extern bool CloseServiceHandle(IntPtr hSCObject);
 
-        private const int SERVICE_WIN32 = 0x30, SERVICE_STATE_ALL = 3, SERVICE_CONTROL_STOP = 1, SC_MANAGER_ENUMERATE_SERVICE = 4;
+        private const int SERVICE_WIN32 = 0x30, SERVICE_STATE_ALL = 3, SERVICE_CONTROL_STOP = 1, SC_MANAGER_ENUMERATE_SERVICE = 4, SERVICE_ACCEPT_STOP = 1;
         private const int SERVICE_QUERY_STATUS = 4, SERVICE_START = 0x10, SERVICE_STOP = 0x20;
 
         private ServiceController(string strServiceName, string strDisplayName)
@@ -66,6 +73,29 @@ namespace System.ServiceProcess
                 SERVICE_STATUS oStatus = new SERVICE_STATUS();
                 Call(SERVICE_QUERY_STATUS, h => QueryServiceStatus(h, out oStatus));
                 return (ServiceControllerStatus)oStatus.dwCurrentState;
+            }
+        }
+
+        public bool CanStop
+        {
+            get
+            {
+                SERVICE_STATUS oStatus = new SERVICE_STATUS();
+                Call(SERVICE_QUERY_STATUS, h => QueryServiceStatus(h, out oStatus));
+                return (oStatus.dwControlsAccepted & SERVICE_ACCEPT_STOP) != 0;
+            }
+        }
+
+        public void Refresh()
+        {
+        }
+
+        public void WaitForStatus(ServiceControllerStatus eDesiredStatus, TimeSpan oTimeout)
+        {
+            for (DateTime dtmEnd = DateTime.Now + oTimeout; Status != eDesiredStatus; Thread.Sleep(250))
+            {
+                if (DateTime.Now > dtmEnd)
+                    throw new TimeoutException("Time out has expired and the operation has not been completed.");
             }
         }
 

@@ -157,19 +157,42 @@ namespace Galtarix.Tests.Monitoring
             }
         }
 
-        [Fact]
-        public void KCRestartReportsTheFilesOfItsTargetThatNoProgramUses()
+        private static readonly string Bin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."));
+
+        /// <summary>Runs KCRestart /InUse on the folder: its exit code and output.</summary>
+        private static string InUse(string strFolder)
         {
-            string strBin = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", ".."));
-            ProcessStartInfo oStart = new ProcessStartInfo("mono", "\"" + Path.Combine(strBin, "KCRestartProcessManager.exe") + "\" /InUse /Target: \"" + Path.Combine(m_strServer, "Forms") + "\"")
+            ProcessStartInfo oStart = new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, "KCRestartProcessManager.exe") + "\" /InUse /Target: \"" + strFolder + "\"")
             { UseShellExecute = false, RedirectStandardOutput = true };
             oStart.EnvironmentVariables["MONO_IOMAP"] = "all";
             using (Process oProcess = Process.Start(oStart))
             {
                 string strOutput = oProcess.StandardOutput.ReadToEnd();
                 oProcess.WaitForExit();
-                Assert.Equal(0, oProcess.ExitCode);
-                Assert.Contains("Files in use by 0 processes or services." + Environment.NewLine + "Work completed with status 0.", strOutput);
+                return oProcess.ExitCode + ":" + strOutput;
+            }
+        }
+
+        [Fact]
+        public void KCRestartReportsTheFilesOfItsTargetThatNoProgramUses()
+        {
+            string strOutput = InUse(Path.Combine(m_strServer, "Forms"));
+            Assert.StartsWith("0:", strOutput);
+            Assert.Contains("Files in use by 0 processes or services." + Environment.NewLine + "Work completed with status 0.", strOutput);
+        }
+
+        [Fact]
+        public void KCRestartFindsAMonoProgramRunningFromAFileOfItsTarget()
+        {
+            File.Copy(Path.Combine(Bin, "ReSpawn.exe"), Path.Combine(m_strBin, "ReSpawn.exe"));
+            using (Process oProgram = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(m_strBin, "ReSpawn.exe") + "\" 30 true") { UseShellExecute = false }))
+            {
+                for (DateTime dtmEnd = DateTime.Now.AddSeconds(10); !File.ReadAllText("/proc/" + oProgram.Id + "/maps").Contains(m_strBin) && DateTime.Now < dtmEnd; )
+                    System.Threading.Thread.Sleep(100);   // until mono has mapped the program
+                string strOutput = InUse(m_strBin);
+                oProgram.Kill();
+                Assert.StartsWith("1:", strOutput);
+                Assert.Contains("Files in use by 1 processes or services.", strOutput);
             }
         }
     }

@@ -334,6 +334,11 @@ namespace Galtarix.Tests.Services
                 Assert.NotEqual(0, ServiceProcess());
                 Assert.NotEqual(nService, ServiceProcess());
 
+                // KCRestart finds the service's process by the program file it runs.
+                string strErrorLog = Path.Combine(Server, "inuse.txt");
+                Assert.Equal(1, Run("KCRestartProcessManager", "/InUse", "/Target:" + Path.Combine(Bin, "ACSvc.exe"), "/ErrorLog:" + strErrorLog));
+                Assert.Equal("Ascent Capture Service", File.ReadAllText(strErrorLog).Trim());
+
                 // The last component disabled, the service is stopped and uninstalled (InstallUtil
                 // of bin/, as Mono's framework folder has none).
                 Assert.Equal(0, Run("Galtarix.ACIS.AcisCfg", "/d", "/s"));
