@@ -5,41 +5,46 @@ Imports Microsoft.Win32
 
 ''' <summary>
 ''' 026's monitor of the capture services: its window polls the hosts of ACConfig.xml over SNMP
-''' (the mgmtapi/snmpapi stand-ins) and here reads a test agent of this machine.
+''' (the mgmtapi/snmpapi stand-ins) and here reads the agent stand-in (stubs/SnmpAgent) on a free port.
 ''' </summary>
 Public Class ServicesMonitorTests
     Implements IDisposable
 
     Private Const Capture As String = ".1.3.6.1.4.1.21812.3.1.1.1.2.3"
-    Private ReadOnly m_oAgent As New SnmpAgent
+    Private ReadOnly m_strValues As String = Path.GetTempFileName()
+    Private ReadOnly m_oAgent As Process
     Private ReadOnly m_strConfig As String
     Private ReadOnly m_strSaved As String
 
     Public Sub New()
-        Environment.SetEnvironmentVariable("GALTARIX_SNMP_PORT", CStr(m_oAgent.Port))
+        ' Service 7 (process 100) is application 100.1; service 8 (process 200) has no application.
+        ' Application 1's log: 12:00 at +02:00 is 10:00 UTC, before the two entries of 11:00 UTC.
+        File.WriteAllLines(m_strValues, {
+            ".1.3.6.1.2.1.1.5.0 string station1",
+            Capture & ".5.1.2.100.7 string Import Connector",
+            Capture & ".5.1.3.100.7 string Running",
+            Capture & ".5.1.2.200.8 string PDF Generator",
+            Capture & ".5.1.3.200.8 string Stopped",
+            Capture & ".2.1.10.100.1 integer 7",
+            Capture & ".2.1.2.100.1 timeticks 180000",
+            Capture & ".2.1.5.100.1 counter 30",
+            Capture & ".3.1.2.1.1 octet 07 E6 03 01 0B 00 00 00",
+            Capture & ".3.1.3.1.1 string Batch 12 imported",
+            Capture & ".3.1.2.1.2 octet 07 E6 03 01 0C 00 00 00 2B 02 00",
+            Capture & ".3.1.3.1.2 string Batch 11 imported",
+            Capture & ".3.1.2.1.3 octet 07 E6 03 01 0B 00 00 00",
+            Capture & ".3.1.3.1.3 string Batch 13 imported"})
+        Dim oStart As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "SnmpAgent.exe") & """ """ & m_strValues & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        oStart.EnvironmentVariables("GALTARIX_SNMP_PORT") = "0"
+        m_oAgent = Process.Start(oStart)
+        ' "SNMP agent on UDP port <n>" once it answers.
+        Environment.SetEnvironmentVariable("GALTARIX_SNMP_PORT", m_oAgent.StandardOutput.ReadLine().Split(" "c).Last())
         Using oKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Galtarix Image Products\Ascent Capture\3.0")
             m_strConfig = Path.Combine(CStr(oKey.GetValue("ServerPath")), "Config", "ACConfig.xml")
         End Using
         Directory.CreateDirectory(Path.GetDirectoryName(m_strConfig))
         If File.Exists(m_strConfig) Then m_strSaved = File.ReadAllText(m_strConfig)
         File.WriteAllText(m_strConfig, "<ACConfig><Workstation Host='127.0.0.1'/><Workstation/><Workstation Host='127.0.0.1'/></ACConfig>")
-
-        m_oAgent.SetString(".1.3.6.1.2.1.1.5.0", "station1")
-        ' Service 7 (process 100) is application 100.1; service 8 (process 200) has no application.
-        m_oAgent.SetString(Capture & ".5.1.2.100.7", "Import Connector")
-        m_oAgent.SetString(Capture & ".5.1.3.100.7", "Running")
-        m_oAgent.SetString(Capture & ".5.1.2.200.8", "PDF Generator")
-        m_oAgent.SetString(Capture & ".5.1.3.200.8", "Stopped")
-        m_oAgent.SetNumber(Capture & ".2.1.10.100.1", 7)
-        m_oAgent.SetNumber(Capture & ".2.1.2.100.1", 180000, &H43)
-        m_oAgent.SetNumber(Capture & ".2.1.5.100.1", 30, &H41)
-        ' Application 1's log: 12:00 at +02:00 is 10:00 UTC, before the two entries of 11:00 UTC.
-        m_oAgent.SetBytes(Capture & ".3.1.2.1.1", {7, 230, 3, 1, 11, 0, 0, 0})
-        m_oAgent.SetString(Capture & ".3.1.3.1.1", "Batch 12 imported")
-        m_oAgent.SetBytes(Capture & ".3.1.2.1.2", {7, 230, 3, 1, 12, 0, 0, 0, Asc("+"), 2, 0})
-        m_oAgent.SetString(Capture & ".3.1.3.1.2", "Batch 11 imported")
-        m_oAgent.SetBytes(Capture & ".3.1.2.1.3", {7, 230, 3, 1, 11, 0, 0, 0})
-        m_oAgent.SetString(Capture & ".3.1.3.1.3", "Batch 13 imported")
     End Sub
 
     Private Shared Function Rows(oList As ListView) As List(Of String)
@@ -83,10 +88,11 @@ Public Class ServicesMonitorTests
             End While
             Assert.Equal(Color.Black, oList.Items(1).ForeColor)
 
-            m_oAgent.ErrorStatus = 5
+            m_oAgent.Kill()
+            m_oAgent.WaitForExit()
             oForm.GetType().GetMethod("UpdateServices", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oForm, Nothing)
 
-            Assert.Equal("Error updating data for 127.0.0.1." & Environment.NewLine & "Snmp Request Failed" & Environment.NewLine & "ErrorStatus: GENERR  ErrorIndex: 1", oDialogs.Messages.Single())
+            Assert.Equal("Error updating data for 127.0.0.1." & Environment.NewLine & "The request timed-out.", oDialogs.Messages.Single())
             Assert.Equal({Color.Red, Color.Red}, oList.Items.Cast(Of ListViewItem).Select(Function(i) i.ForeColor))
         End Using
     End Sub
@@ -120,7 +126,9 @@ Public Class ServicesMonitorTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If Not m_oAgent.HasExited Then m_oAgent.Kill()
         m_oAgent.Dispose()
+        File.Delete(m_strValues)
         If m_strSaved Is Nothing Then File.Delete(m_strConfig) Else File.WriteAllText(m_strConfig, m_strSaved)
     End Sub
 End Class

@@ -1,49 +1,72 @@
+Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.Threading
+Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' An SNMPv1 agent on this machine for the monitor's tests, in place of a host's capture agent:
-''' it answers GET and GETNEXT from its table of values on a free UDP port of the loopback
-''' address, or every request with ErrorStatus when that is set.
+''' Stands in for the SNMP service of a workstation with the suite's capture agent (068's extension
+''' agent, which is lost), as 026's monitor asks it: an SNMPv1 agent on this machine that answers
+''' GET and GETNEXT of any community from a values file, one object a line:
+''' "&lt;object ID&gt; &lt;type&gt; &lt;value&gt;", the type string (text), octet (hex bytes), integer,
+''' counter (Counter32) or timeticks; an object not in the file (or none after it) is noSuchName.
+'''   SnmpAgent &lt;values file&gt;
+''' It listens on UDP port 161, or the one in GALTARIX_SNMP_PORT (0: a free one), and prints the
+''' port it took; Ctrl+C ends it.
 ''' </summary>
-Public Class SnmpAgent
-    Implements IDisposable
+Module SnmpAgent
 
-    Private ReadOnly m_oSocket As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
     Private ReadOnly m_oValues As New SortedList(Of String, Byte())(Comparer(Of String).Create(AddressOf CompareOids))
-    Private ReadOnly m_oThread As Thread
-    Public ErrorStatus As Integer
 
-    Public Sub New()
-        m_oThread = New Thread(AddressOf Serve) With {.IsBackground = True}
-        m_oThread.Start()
-    End Sub
+    Function Main(astrArgs() As String) As Integer
+        If astrArgs.Length <> 1 Then
+            Console.Error.WriteLine("SnmpAgent <values file>")
+            Return 1
+        End If
+        Dim astrLines() As String = File.ReadAllLines(astrArgs(0))
+        For i As Integer = 0 To astrLines.Length - 1
+            Dim oLine As Match = Regex.Match(astrLines(i), "^\s*(\S+)\s+(\S+)\s?(.*)$")
+            Try
+                If oLine.Success Then
+                    m_oValues(oLine.Groups(1).Value) = Value(oLine.Groups(2).Value, oLine.Groups(3).Value)
+                ElseIf astrLines(i).Trim() <> "" Then
+                    Throw New FormatException("no object ID, type and value")
+                End If
+            Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is OverflowException
+                Console.Error.WriteLine("{0}({1}): {2}", astrArgs(0), i + 1, ex.Message)
+                Return 1
+            End Try
+        Next
 
-    Public ReadOnly Property Port As Integer
-        Get
-            Return DirectCast(m_oSocket.Client.LocalEndPoint, IPEndPoint).Port
-        End Get
-    End Property
+        Dim strPort As String = Environment.GetEnvironmentVariable("GALTARIX_SNMP_PORT")
+        Using oSocket As New UdpClient(New IPEndPoint(IPAddress.Any, If(String.IsNullOrEmpty(strPort), 161, Integer.Parse(strPort))))
+            Console.WriteLine("SNMP agent on UDP port {0}", DirectCast(oSocket.Client.LocalEndPoint, IPEndPoint).Port)
+            Do
+                Dim oFrom As New IPEndPoint(IPAddress.Any, 0)
+                Dim abAnswer() As Byte = Answer(oSocket.Receive(oFrom))
+                oSocket.Send(abAnswer, abAnswer.Length, oFrom)
+            Loop
+        End Using
+    End Function
 
-    Public Sub SetString(strOid As String, strValue As String)
-        SetBytes(strOid, Text.Encoding.UTF8.GetBytes(strValue))
-    End Sub
+    ''' <summary>The encoded value of a line of the values file.</summary>
+    Private Function Value(strType As String, strValue As String) As Byte()
+        Select Case strType.ToLowerInvariant()
+            Case "string"
+                Return Tlv(&H4, Text.Encoding.UTF8.GetBytes(strValue))
+            Case "octet"
+                strValue = strValue.Replace(" ", "")
+                Return Tlv(&H4, Enumerable.Range(0, strValue.Length \ 2).Select(Function(i) Convert.ToByte(strValue.Substring(2 * i, 2), 16)).ToArray())
+            Case "integer"
+                Return Tlv(2, Number(Long.Parse(strValue)))
+            Case "counter"
+                Return Tlv(&H41, Number(Long.Parse(strValue)))
+            Case "timeticks"
+                Return Tlv(&H43, Number(Long.Parse(strValue)))
+        End Select
+        Throw New FormatException("unknown type " & strType)
+    End Function
 
-    Public Sub SetBytes(strOid As String, abValue As Byte())
-        SyncLock m_oValues
-            m_oValues(strOid) = Tlv(&H4, abValue)
-        End SyncLock
-    End Sub
-
-    ''' <summary>An INTEGER (tag 2) or an unsigned value: Counter32 (&amp;H41), TimeTicks (&amp;H43).</summary>
-    Public Sub SetNumber(strOid As String, nValue As Integer, Optional bTag As Byte = 2)
-        SyncLock m_oValues
-            m_oValues(strOid) = Tlv(bTag, Number(nValue))
-        End SyncLock
-    End Sub
-
-    Private Shared Function CompareOids(a As String, b As String) As Integer
+    Private Function CompareOids(a As String, b As String) As Integer
         Dim an() As Long = a.Trim("."c).Split("."c).Select(AddressOf Long.Parse).ToArray()
         Dim bn() As Long = b.Trim("."c).Split("."c).Select(AddressOf Long.Parse).ToArray()
         For i As Integer = 0 To Math.Min(an.Length, bn.Length) - 1
@@ -51,19 +74,6 @@ Public Class SnmpAgent
         Next
         Return an.Length.CompareTo(bn.Length)
     End Function
-
-    Private Sub Serve()
-        Try
-            Do
-                Dim oFrom As New IPEndPoint(IPAddress.Any, 0)
-                Dim abRequest() As Byte = m_oSocket.Receive(oFrom)
-                Dim abAnswer() As Byte = Answer(abRequest)
-                m_oSocket.Send(abAnswer, abAnswer.Length, oFrom)
-            Loop
-        Catch ex As ObjectDisposedException
-        Catch ex As SocketException
-        End Try
-    End Sub
 
     ''' <summary>Message { version, community, PDU { id, status, index, bindings } }.</summary>
     Private Function Answer(abRequest() As Byte) As Byte()
@@ -81,7 +91,7 @@ Public Class SnmpAgent
         Dim abBindings() As Byte = Read(abPdu, nAt, Nothing)
 
         Dim oOut As New List(Of Byte)
-        Dim nStatus As Integer = ErrorStatus, nIndex As Integer = If(ErrorStatus <> 0, 1, 0)
+        Dim nStatus As Integer = 0, nIndex As Integer = 0
         nAt = 0
         Dim nBinding As Integer = 0
         While nAt < abBindings.Length
@@ -91,12 +101,10 @@ Public Class SnmpAgent
             Dim abName() As Byte = Read(abBinding, nIn, Nothing)
             Dim strOid As String = DecodeOid(abName)
             Dim abValue() As Byte = Nothing
-            SyncLock m_oValues
-                If bType = &HA1 Then
-                    strOid = m_oValues.Keys.FirstOrDefault(Function(k) CompareOids(k, strOid) > 0)
-                End If
-                If strOid IsNot Nothing AndAlso m_oValues.ContainsKey(strOid) Then abValue = m_oValues(strOid)
-            End SyncLock
+            If bType = &HA1 Then
+                strOid = m_oValues.Keys.FirstOrDefault(Function(k) CompareOids(k, strOid) > 0)
+            End If
+            If strOid IsNot Nothing AndAlso m_oValues.ContainsKey(strOid) Then abValue = m_oValues(strOid)
             If abValue Is Nothing Then
                 If nStatus = 0 Then nStatus = 2 : nIndex = nBinding
                 oOut.AddRange(Tlv(&H30, Tlv(&H6, abName).Concat({CByte(5), CByte(0)}).ToArray()))
@@ -108,7 +116,7 @@ Public Class SnmpAgent
         Return Tlv(&H30, Tlv(2, {0}).Concat(Tlv(4, abCommunity)).Concat(Tlv(&HA2, abAnswerPdu)).ToArray())
     End Function
 
-    Private Shared Function Read(ab() As Byte, ByRef nAt As Integer, ByRef bTag As Byte) As Byte()
+    Private Function Read(ab() As Byte, ByRef nAt As Integer, ByRef bTag As Byte) As Byte()
         bTag = ab(nAt)
         Dim nLength As Integer = ab(nAt + 1)
         nAt += 2
@@ -126,7 +134,7 @@ Public Class SnmpAgent
         Return abContent
     End Function
 
-    Private Shared Function Tlv(bTag As Byte, abContent() As Byte) As Byte()
+    Private Function Tlv(bTag As Byte, abContent() As Byte) As Byte()
         Dim oOut As New List(Of Byte) From {bTag}
         If abContent.Length < &H80 Then
             oOut.Add(CByte(abContent.Length))
@@ -137,16 +145,17 @@ Public Class SnmpAgent
         Return oOut.ToArray()
     End Function
 
-    Private Shared Function Number(nValue As Integer) As Byte()
+    ''' <summary>The shortest two's-complement bytes: an INTEGER, or an unsigned Counter32 or TimeTicks.</summary>
+    Private Function Number(nValue As Long) As Byte()
         Dim ab() As Byte = BitConverter.GetBytes(nValue).Reverse().ToArray()
         Dim nSkip As Integer = 0
-        While nSkip < 3 AndAlso ((ab(nSkip) = 0 AndAlso ab(nSkip + 1) < &H80) OrElse (ab(nSkip) = &HFF AndAlso ab(nSkip + 1) >= &H80))
+        While nSkip < 7 AndAlso ((ab(nSkip) = 0 AndAlso ab(nSkip + 1) < &H80) OrElse (ab(nSkip) = &HFF AndAlso ab(nSkip + 1) >= &H80))
             nSkip += 1
         End While
         Return ab.Skip(nSkip).ToArray()
     End Function
 
-    Private Shared Function EncodeOid(strOid As String) As Byte()
+    Private Function EncodeOid(strOid As String) As Byte()
         Dim an() As Long = strOid.Trim("."c).Split("."c).Select(AddressOf Long.Parse).ToArray()
         Dim oOut As New List(Of Byte) From {CByte(an(0) * 40 + an(1))}
         For Each n As Long In an.Skip(2)
@@ -161,7 +170,7 @@ Public Class SnmpAgent
         Return oOut.ToArray()
     End Function
 
-    Private Shared Function DecodeOid(ab() As Byte) As String
+    Private Function DecodeOid(ab() As Byte) As String
         Dim oIds As New List(Of Long) From {ab(0) \ 40, ab(0) Mod 40}
         Dim n As Long = 0
         For Each b As Byte In ab.Skip(1)
@@ -170,8 +179,4 @@ Public Class SnmpAgent
         Next
         Return "." & String.Join(".", oIds)
     End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_oSocket.Close()
-    End Sub
-End Class
+End Module
