@@ -17,7 +17,7 @@ namespace Galtarix.UserInterface.Example
             {
                 case "about":
                     using (AboutBoxForm oAbout = new AboutBoxForm(56256))
-                        oAbout.ShowDialog();
+                        Console.WriteLine("about box closed: " + oAbout.ShowDialog());
                     break;
                 case "splash":
                     // As 009 and 062: shown and left to close itself.

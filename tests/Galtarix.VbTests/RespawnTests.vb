@@ -19,12 +19,14 @@ Public Class RespawnTests
     End Sub
 
     <Fact>
-    Public Sub NonNumericFirstWordWaitsSixtySeconds()
+    Public Sub NonNumericFirstWordWaitsSixtySecondsThenRunsTheWholeCommand()
         Dim marker As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Dim watch As Stopwatch = Stopwatch.StartNew()
         Using p As Process = RunRespawn("touch " & marker)
-            Assert.False(p.WaitForExit(3000))
-            p.Kill()
+            p.WaitForExit(90000)
         End Using
-        Assert.False(File.Exists(marker))
+        Assert.True(watch.Elapsed.TotalSeconds >= 60)
+        Assert.True(File.Exists(marker))
+        File.Delete(marker)
     End Sub
 End Class

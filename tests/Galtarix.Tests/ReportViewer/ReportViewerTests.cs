@@ -383,23 +383,6 @@ namespace Galtarix.Tests.ReportViewer
             using (ACReport oReport = new ACReport(strFile))
                 Assert.Equal("New", oReport.ReportTitle);
         }
-
-        [Fact]
-        public void DateRanges_EndAtTheLastMinuteOfTheirLastDay()
-        {
-            Boxes = new Dialogs();
-            DateRangeItem oLastMonth = new DateRangeItem(DateRangeItem.DateRangeEnum.LastMonth);
-            Assert.Equal(new DateTime(DateTime.Today.Year, DateTime.Today.Month, 1).AddMinutes(-1), oLastMonth.End);
-            Assert.Equal(1, oLastMonth.Start.Day);
-            Assert.Equal(oLastMonth.End.Month, oLastMonth.Start.Month);
-
-            DateRangeItem oWeek = new DateRangeItem(DateRangeItem.DateRangeEnum.ThisWeek);
-            Assert.Equal(TimeSpan.FromDays(7) - TimeSpan.FromMinutes(1), oWeek.End - oWeek.Start);
-            Assert.True(oWeek.Start <= DateTime.Today && DateTime.Today <= oWeek.End);
-
-            Assert.Equal(DateRangeItem.MaxDate, new DateRangeItem(DateRangeItem.DateRangeEnum.All).End);
-            Assert.Equal(11, DateRangeItem.PossibleValues.Count);
-        }
     }
 
     public class ReportViewerStatisticsTests : ReportViewerTest

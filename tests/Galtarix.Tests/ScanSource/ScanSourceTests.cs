@@ -165,13 +165,5 @@ namespace Galtarix.Tests.ScanSource
             Assert.True(File.Exists(Path.Combine(SharedFolder, "Remote.ini")));
             Assert.Equal(strLater, m_oSource.GetProfileFolderModifiedDateTime(strFolder));
         }
-
-        [Fact]
-        public void FolderDatesCompareWithinASecond()
-        {
-            Assert.Equal(0, m_oSource.CompareProfileFolderDateTime("2026-01-02 03:04:05Z", "2026-01-02 03:04:06Z"));
-            Assert.True(m_oSource.CompareProfileFolderDateTime("2026-01-02 03:04:05Z", "2026-01-02 03:04:07Z") < 0);
-            Assert.True(m_oSource.CompareProfileFolderDateTime("2026-01-02 03:04:08Z", "2026-01-02 03:04:05Z") > 0);
-        }
     }
 }

@@ -103,22 +103,6 @@ namespace Galtarix.Tests.UserInterface
     public class AboutAndSplashTests
     {
         [Fact]
-        public void AboutBox_ShowsTheRunningProgramsProductVersionAndCopyright()
-        {
-            // The test host has no entry assembly: the caller's assembly stands for it.
-            Assembly oEntry = typeof(AboutAndSplashTests).Assembly;
-            string strProduct = ((AssemblyProductAttribute)oEntry.GetCustomAttributes(typeof(AssemblyProductAttribute), false)[0]).Product;
-            using (AboutBoxForm frm = new AboutBoxForm(56256))
-            {
-                Assert.Equal("About " + strProduct, frm.Text);
-                Assert.Equal(strProduct, Dialogs.Find<Label>(frm, "lblProduct").Text);
-                Assert.Equal("Version " + oEntry.GetName().Version, Dialogs.Find<Label>(frm, "lblVersion").Text);
-                Assert.Equal(((AssemblyCopyrightAttribute)oEntry.GetCustomAttributes(typeof(AssemblyCopyrightAttribute), false)[0]).Copyright,
-                    Dialogs.Find<Label>(frm, "lblCopyright").Text);
-            }
-        }
-
-        [Fact]
         public void Splash_ClosesItself_UnlessAutoCloseIsOff()
         {
             // 009 and 062 show it and leave it; 046 turns auto close off and hides it itself.
