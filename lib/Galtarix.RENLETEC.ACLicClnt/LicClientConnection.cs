@@ -84,6 +84,15 @@ namespace Galtarix.RENLETEC.ACLicClnt
             nChallenge = (int)oRefArgs[0];
         }
 
+        /// <summary>At a central site: the activation code of a remote site of its own, for the remote site's challenge.</summary>
+        public string GetRemoteActivationCode(string strClientSiteGuid, string strCentralSiteGuid, ref int nChallenge)
+        {
+            object[] oRefArgs;
+            string strCode = (string)Execute(LicOperationEnum.GetRemoteActivationCode, out oRefArgs, strClientSiteGuid, strCentralSiteGuid, nChallenge);
+            nChallenge = (int)oRefArgs[0];
+            return strCode;
+        }
+
         /// <summary>Hands the licence server the activation code that the central site gave this remote site.</summary>
         public void SetRemoteActivationCode(string strCode, int nChallenge, int nResponse)
         {

@@ -1,14 +1,16 @@
 // Stand-in for ACSvc.exe, the capture service ("Ascent Capture Service") that hosts the service
 // components registered under HKLM\Software\Galtarix Image Products\Ascent Capture Service
-// \<Product>\<Component>. Its part here: it runs as a service (under mono-service) and answers the
+// \<Product>\<Component>. Its part here: it runs as a service (under mono-service), answers the
 // service utilities' (006) validation at http://localhost:<HttpPort>/ACService with the errors and
-// warnings of the enabled components. Its installer (run by InstallUtil) enters the service in the
-// service control manager, as the service installers do on Windows.
+// warnings of the enabled components, and starts those that are services (IService), with its log
+// for them (ServiceUtil), on its HTTP channel. Its installer (run by InstallUtil) enters the service
+// in the service control manager, as the service installers do on Windows.
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Configuration.Install;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -17,6 +19,7 @@ using System.Runtime.Remoting;
 using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Http;
 using System.ServiceProcess;
+using Galtarix.RENLETEC.Log;
 using Microsoft.Win32;
 
 namespace Galtarix.ACService.Host
@@ -34,6 +37,7 @@ namespace Galtarix.ACService.Host
         public const string Name = "Ascent Capture Service";
         private const string cm_strRegKey = @"Software\Galtarix Image Products\Ascent Capture Service";
         private HttpChannel m_oChannel;
+        private List<IService> m_oServices;
 
         public CaptureService()
         {
@@ -59,10 +63,18 @@ namespace Galtarix.ACService.Host
             m_oChannel = new HttpChannel(nHttpPort);
             ChannelServices.RegisterChannel(m_oChannel, false);
             RemotingServices.Marshal(new Validation(oComponents), "ACService");
+            m_oServices = oComponents.OfType<IService>().ToList();
+            foreach (IService oService in m_oServices)
+            {
+                oService.Init(new ServiceUtil());
+                oService.Start();
+            }
         }
 
         protected override void OnStop()
         {
+            foreach (IService oService in m_oServices)
+                oService.Stop();
             ChannelServices.UnregisterChannel(m_oChannel);
         }
     }
@@ -90,6 +102,30 @@ namespace Galtarix.ACService.Host
         public override object InitializeLifetimeService()
         {
             return null; // as long as the service runs
+        }
+    }
+
+    /// <summary>The host's log for its components: the service's event log, and the product's error log.</summary>
+    public class ServiceUtil : IServiceUtil
+    {
+        public void WriteEventLogEntryWarning(string strMessage)
+        {
+            EventLog.WriteEntry(CaptureService.Name, strMessage, EventLogEntryType.Warning);
+        }
+
+        public void WriteEventLogEntryError(string strMessage)
+        {
+            EventLog.WriteEntry(CaptureService.Name, strMessage, EventLogEntryType.Error);
+        }
+
+        public void WriteEventLogEntryInfo(string strMessage)
+        {
+            EventLog.WriteEntry(CaptureService.Name, strMessage, EventLogEntryType.Information);
+        }
+
+        public void WriteCaptureLogEntry(string strSource, int nLine, int nPkg, int nErr1, int nErr2, int nErr3, string strMsg1, string strMsg2, string strMsg3)
+        {
+            new CaptureLog().LogError(strSource, nLine, nPkg, nErr1, nErr2, nErr3, strMsg1, strMsg2, strMsg3);
         }
     }
 
