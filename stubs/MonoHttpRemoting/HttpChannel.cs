@@ -1,10 +1,10 @@
-// Stands in, for the ACIS remote client (055, which compiles this file), for the client transport
-// of Mono's HTTP remoting channel, which falls short twice: it takes credentials and timeout from
-// the channel only, never from a proxy's sink properties, and it keeps a response's connection
-// until the response is read to its end, which the binary formatter never does, so after two calls
-// to a server every further call waits for a connection. This channel is Mono's with its own
-// transport: each call is one HTTP POST to the proxy's URL with the proxy's credentials,
-// preauthentication, timeout and client certificates, and the answer is read whole.
+// Stands in, for the ACIS remote client (055) and install helper (002), which compile this file,
+// for the client transport of Mono's HTTP remoting channel, which falls short twice: it takes
+// credentials and timeout from the channel only, never from a proxy's sink properties, and it keeps
+// a response's connection until the response is read to its end, which the binary formatter never
+// does, so after two calls to a server every further call waits for a connection. This channel is
+// Mono's with its own transport: each call is one HTTP POST to the proxy's URL with the proxy's
+// credentials, preauthentication, timeout and client certificates, and the answer is read whole.
 using System;
 using System.Collections;
 using System.IO;
