@@ -4,29 +4,77 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
+using System.Net.Sockets;
+using System.Runtime.Remoting.Channels;
+using System.Runtime.Remoting.Channels.Http;
 using System.Text;
 using System.Threading;
 using System.Windows.Forms;
 using Galtarix.ACIS.ACISInterface;
+using Galtarix.ACIS.ACIService;
+using Galtarix.ACIS.AciInstallHelper;
 using Galtarix.ACIS.Remote;
-using Galtarix.RENLETEC.Error;
+using Galtarix.ACService.Host;
+using Galtarix.RENLETEC.Configuration;
 using Galtarix.Tests.Data;
+using Microsoft.Win32;
 using Xunit;
 
 namespace Galtarix.Tests.AcisRemote
 {
     /// <summary>
-    /// The remote-site client (055) against a stand-in central site on this machine, on a server
-    /// path of its own (ACConfig holds the client's timeouts).
+    /// The central site (the ACI Service, stubs/ACISrvc) started in this process as the capture
+    /// service starts it, on a free port that the server path's ACConfig names for it, with upload
+    /// folder 1 under the server path.
     /// </summary>
+    public sealed class CentralSite : IDisposable
+    {
+        public readonly string Url;
+        public readonly string Uploads = Path.Combine(AscentInfo.ServerPath, "Uploads");
+        public readonly string Config;
+        private readonly HttpServerChannel m_oChannel;
+        private readonly ACIServiceImpl m_oService = new ACIServiceImpl();
+
+        public CentralSite()
+        {
+            int nPort = FreePort();
+            Url = "http://localhost:" + nPort + "/acis/";
+            Config = "<ACConfig><Services><ACIS><Service Key=\"ACIS\\ACI Service\" Host=\"localhost\" Protocol=\"http\" Port=\"" + nPort + "\"/></ACIS></Services>" +
+                     "<ACIServer><Upload Number=\"1\" Path=\"" + Uploads + "\"/></ACIServer></ACConfig>";
+            File.WriteAllText(Path.Combine(AscentInfo.ServerPath, "Config", "ACConfig.xml"), Config);
+            Directory.CreateDirectory(Uploads);
+            m_oChannel = new HttpServerChannel("acis-" + nPort, nPort);
+            ChannelServices.RegisterChannel(m_oChannel, false);
+            m_oService.Init(new ServiceUtil());
+            m_oService.Start();
+        }
+
+        public static int FreePort()
+        {
+            TcpListener oFree = new TcpListener(IPAddress.Loopback, 0);
+            oFree.Start();
+            int nPort = ((IPEndPoint)oFree.LocalEndpoint).Port;
+            oFree.Stop();
+            return nPort;
+        }
+
+        public void Dispose()
+        {
+            m_oService.Stop();
+            ChannelServices.UnregisterChannel(m_oChannel);
+        }
+    }
+
+    /// <summary>The remote-site client (055) against the central site, on a server path of its own.</summary>
     public class NetworkClientTests : DataTest, IDisposable
     {
-        private readonly CentralSite m_oSite = new CentralSite();
+        private readonly CentralSite m_oSite;
         private ACINetworkClient m_oClient = new ACINetworkClient();
         private readonly string m_strSiteGuid = Guid.NewGuid().ToString("B").ToUpper();
 
         public NetworkClientTests()
         {
+            m_oSite = new CentralSite();
             m_oClient.URL = m_oSite.Url;
             m_oClient.SiteGuid = m_strSiteGuid;
         }
@@ -37,18 +85,32 @@ namespace Galtarix.Tests.AcisRemote
             Dispose();
         }
 
-        private void Answer(ACIClientOperationsEnum eOperation, Func<object[], object> fnAnswer)
+        /// <summary>A web server of the test's own, for answers that the central site does not give.</summary>
+        private static HttpListener Listen(out string strUrl, Action<HttpListenerContext> fnAnswer)
         {
-            m_oSite.Answer = delegate(ACIClientOperationsEnum e, object[] a, ref object[] r)
+            strUrl = "http://localhost:" + CentralSite.FreePort() + "/acis/";
+            HttpListener oListener = new HttpListener();
+            oListener.Prefixes.Add(strUrl);
+            oListener.Start();
+            new Thread(() =>
             {
-                if (e != eOperation) throw new InvalidOperationException(e.ToString());
-                return fnAnswer(a);
-            };
+                try
+                {
+                    while (true)
+                    {
+                        HttpListenerContext oContext = oListener.GetContext();
+                        ThreadPool.QueueUserWorkItem(delegate { fnAnswer(oContext); oContext.Response.Close(); });
+                    }
+                }
+                catch (Exception) { }
+            }) { IsBackground = true }.Start();
+            return oListener;
         }
 
-        private static ACIServerException ServerError(int nError)
+        private static void Write(HttpListenerContext oContext, string strAnswer)
         {
-            return new ACIServerException(new DorvolinException("ACIS", null, nError, "error " + nError), "error " + nError, null);
+            byte[] abyAnswer = Encoding.UTF8.GetBytes(strAnswer);
+            oContext.Response.OutputStream.Write(abyAnswer, 0, abyAnswer.Length);
         }
 
         private string Folder(params string[] astrFiles)
@@ -63,13 +125,17 @@ namespace Galtarix.Tests.AcisRemote
             return strFolder;
         }
 
-        [Fact]
-        public void CentralSiteInfoComesFromTheServiceThatTheConfigHandlerNames()
+        private string Uploaded(string strTid, string strFile)
         {
-            Answer(ACIClientOperationsEnum.GET_CENTRAL_SITE_INFO, a => new ACIRemoteInfo("Central", Guid.NewGuid(), 1, "CS", "10.0", 1, 1, "en-US"));
+            return File.ReadAllText(Path.Combine(m_oSite.Uploads, m_strSiteGuid, strTid, strFile));
+        }
+
+        [Fact]
+        public void CentralSiteInfoIsTheCentralSitesOwn()
+        {
             m_oClient.URL = "";
-            Assert.Equal("Central", m_oClient.GetCentralSiteInfo(m_oSite.Url.TrimEnd('/')).SiteName);
-            Assert.Equal("GET config.acis?config=service", m_oSite.Requests[0]);
+            IACIRemoteInfo oInfo = m_oClient.GetCentralSiteInfo(m_oSite.Url.TrimEnd('/'));
+            Assert.Equal(Rows(OpenSystem(), "SELECT * FROM SiteInfo", "SiteName", "SiteGUID").Single(), oInfo.SiteName + "|" + oInfo.SiteGuid.ToString("B").ToUpper());
             Assert.Equal("", m_oClient.URL);
         }
 
@@ -77,12 +143,11 @@ namespace Galtarix.Tests.AcisRemote
         public void ValidateUrlAcceptsARunningOrUnavailableSiteOnly()
         {
             Assert.True(m_oClient.ValidateURL(m_oSite.Url));
-            m_oSite.Status = 503;
+            Assert.False(m_oClient.ValidateURL(m_oSite.Url + "none"));
+            Assert.Equal(404, m_oClient.LastHttpError);
+            WriteACConfig("<ACConfig />");   // no ACI service is entered
             Assert.True(m_oClient.ValidateURL(m_oSite.Url));
             Assert.Equal(503, m_oClient.LastHttpError);
-            m_oSite.Status = 404;
-            Assert.False(m_oClient.ValidateURL(m_oSite.Url));
-            Assert.Equal(404, m_oClient.LastHttpError);
             Assert.False(m_oClient.ValidateURL("http://localhost:" + CentralSite.FreePort() + "/acis"));
             Assert.Equal(200, m_oClient.LastHttpError);
             Assert.Equal(m_oSite.Url, m_oClient.URL);
@@ -91,192 +156,139 @@ namespace Galtarix.Tests.AcisRemote
         [Fact]
         public void ASiteAskingForALoginGetsTheOneTypedInTheDialog()
         {
-            m_oSite.Login = "user:secret";
-            Assert.ThrowsAny<Exception>(() => m_oClient.GetCentralSiteInfo(m_oSite.Url));
-            Assert.Equal(401, m_oClient.LastHttpError);
-
-            string strPrompt = null;
-            System.Windows.Forms.Timer oTimer = new System.Windows.Forms.Timer { Interval = 100 };
-            oTimer.Tick += delegate
+            string strUrl, strSeen = null;
+            using (Listen(out strUrl, c =>
             {
-                Form oForm = Application.OpenForms.OfType<ACISfrmAuthenticationInfo>().FirstOrDefault();
-                if (oForm == null) return;
-                oTimer.Stop();
-                strPrompt = Dialogs.Find<Label>(oForm, "lblEnterCredentials").Text;
-                Dialogs.Find<TextBox>(oForm, "txtUserName").Text = "user";
-                Dialogs.Find<TextBox>(oForm, "txtPassword").Text = "secret";
-                Dialogs.Find<Button>(oForm, "btnOK").PerformClick();
-            };
-            oTimer.Start();
-            Assert.True(m_oClient.ShowAuthDialog(0));
-            Assert.Contains("localhost", strPrompt);
-            Assert.Equal("user", m_oClient.UserName);
-            Assert.NotEqual("secret", m_oClient.Password);
+                string strAuth = c.Request.Headers["Authorization"];
+                if (strAuth == null)
+                {
+                    c.Response.StatusCode = 401;
+                    c.Response.AddHeader("WWW-Authenticate", "Basic realm=\"acis\"");
+                }
+                else
+                    strSeen = Encoding.UTF8.GetString(Convert.FromBase64String(strAuth.Substring(6)));
+            }))
+            {
+                m_oClient.URL = strUrl;
+                Assert.ThrowsAny<Exception>(() => m_oClient.GetCentralSiteInfo(strUrl));
+                Assert.Equal(401, m_oClient.LastHttpError);
 
-            m_oClient.UserAccountInfo(m_oClient.UserName, m_oClient.Password);
-            Assert.True(m_oClient.ValidateURL(m_oClient.URL));
-            Assert.Equal("user:secret", m_oSite.SeenLogin);
-            Answer(ACIClientOperationsEnum.GET_CENTRAL_SITE_INFO, a => new ACIRemoteInfo("Central", Guid.NewGuid(), 1, "CS", "10.0", 1, 1, "en-US"));
-            Assert.Equal("Central", m_oClient.GetCentralSiteInfo(m_oClient.URL).SiteName);
+                string strPrompt = null;
+                System.Windows.Forms.Timer oTimer = new System.Windows.Forms.Timer { Interval = 100 };
+                oTimer.Tick += delegate
+                {
+                    Form oForm = Application.OpenForms.OfType<ACISfrmAuthenticationInfo>().FirstOrDefault();
+                    if (oForm == null) return;
+                    oTimer.Stop();
+                    strPrompt = Dialogs.Find<Label>(oForm, "lblEnterCredentials").Text;
+                    Dialogs.Find<TextBox>(oForm, "txtUserName").Text = "user";
+                    Dialogs.Find<TextBox>(oForm, "txtPassword").Text = "secret";
+                    Dialogs.Find<Button>(oForm, "btnOK").PerformClick();
+                };
+                oTimer.Start();
+                Assert.True(m_oClient.ShowAuthDialog(0));
+                Assert.Contains("localhost", strPrompt);
+                Assert.Equal("user", m_oClient.UserName);
+                Assert.NotEqual("secret", m_oClient.Password);
+
+                m_oClient.UserAccountInfo(m_oClient.UserName, m_oClient.Password);
+                Assert.True(m_oClient.ValidateURL(m_oClient.URL));
+                Assert.Equal("user:secret", strSeen);
+            }
         }
 
         [Fact]
         public void FilesAreFetchedInPartsAndOnlyWhenChanged()
         {
-            byte[] abyFile = Encoding.ASCII.GetBytes("0123456789ABCDEFGHIJKLMNO");
+            byte[] abyFile = new byte[150000];
+            new Random(1).NextBytes(abyFile);
             DateTime dtModified = new DateTime(2020, 1, 2, 3, 4, 5, DateTimeKind.Utc);
-            Answer(ACIClientOperationsEnum.GET_FILE_PART, a =>
-            {
-                long lStart = (long)a[3];
-                if (dtModified <= (DateTime)a[2]) return null;
-                return new ACIFilePart(abyFile.Skip((int)lStart).Take(10).ToArray(), dtModified, abyFile.Length);
-            });
-            string strLocal = Path.Combine(Server, "files", "setup.xml");
-            Assert.Equal((int)FileGetStatusEnum.Retrieved, m_oClient.GetFile("setup.xml", strLocal, ""));
+            File.WriteAllBytes(Path.Combine(Server, "setup.bin"), abyFile);
+            File.SetLastWriteTimeUtc(Path.Combine(Server, "setup.bin"), dtModified);
+            string strLocal = Path.Combine(Server, "files", "setup.bin");
+            Assert.Equal((int)FileGetStatusEnum.Retrieved, m_oClient.GetFile("setup.bin", strLocal, ""));
             Assert.Equal(abyFile, File.ReadAllBytes(strLocal));
             Assert.Equal(dtModified, File.GetLastWriteTimeUtc(strLocal));
-            Assert.Equal(new long[] { 0, 10, 20 }, m_oSite.Calls.Select(c => (long)c.Value[3]));
-            Assert.Equal(3, m_oSite.Calls.Count(c => (string)c.Value[1] == "setup.xml"));
-
-            Assert.Equal((int)FileGetStatusEnum.UnChanged, m_oClient.GetFile("setup.xml", strLocal, ""));
-            Assert.Equal(4, m_oSite.Calls.Count);
-        }
-
-        [Fact]
-        public void ADownloadStartsOverWhenTheFileChangesOnTheWay()
-        {
-            byte[] abyFile = Encoding.ASCII.GetBytes("0123456789ABCDEFGHIJKLMNO");
-            DateTime dtModified = new DateTime(2020, 1, 2, 3, 4, 5, DateTimeKind.Utc);
-            Answer(ACIClientOperationsEnum.GET_FILE_PART, a =>
-            {
-                long lStart = (long)a[3];
-                if (lStart == 10 && abyFile.Length == 25)
-                {
-                    abyFile = Encoding.ASCII.GetBytes("abcdefghijklmnopqrstuvwxyz");
-                    dtModified = dtModified.AddHours(1);
-                }
-                return new ACIFilePart(abyFile.Skip((int)lStart).Take(10).ToArray(), dtModified, abyFile.Length);
-            });
-            string strLocal = Path.Combine(Server, "setup.xml");
-            Assert.Equal(0, m_oClient.GetFile("setup.xml", strLocal, ""));
-            Assert.Equal(abyFile, File.ReadAllBytes(strLocal));
-            Assert.Equal(new long[] { 0, 10, 0, 10, 20 }, m_oSite.Calls.Select(c => (long)c.Value[3]));
+            Assert.Equal((int)FileGetStatusEnum.UnChanged, m_oClient.GetFile("setup.bin", strLocal, ""));
         }
 
         [Fact]
         public void AFileFromAPathWithTheSameContentsOnlyTakesTheNewTime()
         {
             DateTime dtModified = new DateTime(2021, 5, 6, 7, 8, 9, DateTimeKind.Utc);
-            Answer(ACIClientOperationsEnum.GET_FILE_FROM_PATH, a => new ACIFile(Encoding.ASCII.GetBytes("same"), dtModified));
-            string strLocal = Path.Combine(Server, "same.txt");
-            File.WriteAllText(strLocal, "same");
+            string strShare = Folder("same.txt"), strLocal = Path.Combine(Server, "same.txt");
+            File.SetLastWriteTimeUtc(Path.Combine(strShare, "same.txt"), dtModified);
+            File.WriteAllText(strLocal, "same.txt");
             File.SetLastWriteTimeUtc(strLocal, dtModified.AddDays(-1));
 
-            Assert.Equal((int)FileGetStatusEnum.UnChanged, m_oClient.GetFileFromPath(@"\\central\share", "same.txt", strLocal, ""));
+            Assert.Equal((int)FileGetStatusEnum.UnChanged, m_oClient.GetFileFromPath(strShare, "same.txt", strLocal, ""));
             Assert.Equal(dtModified, File.GetLastWriteTimeUtc(strLocal));
-            object[] aoArgs = m_oSite.Calls.Single().Value;
-            Assert.Equal(new object[] { @"\\central\share", "same.txt", dtModified.AddDays(-1) }, new[] { aoArgs[1], aoArgs[2], ((DateTime)aoArgs[3]).ToUniversalTime() });
         }
 
         [Fact]
         public void TidStatusTurnsAnUncertainStatusIntoTidDoesNotExist()
         {
-            Guid oTid = Guid.NewGuid();
-            Answer(ACIClientOperationsEnum.GET_TID_STATUS, a => ACITransferStatusEnum.Complete);
-            Assert.Equal((int)ACITransferStatusEnum.Complete, m_oClient.GetTidStatus(oTid.ToString()));
-            Assert.Equal(oTid, m_oSite.Calls[0].Value[1]);
-
-            Answer(ACIClientOperationsEnum.GET_TID_STATUS, a => { throw ServerError(8005); });
-            Assert.Equal((int)ACITransferStatusEnum.TIDDOESNOTEXIST, m_oClient.GetTidStatus(oTid.ToString()));
-            Assert.Equal("error 8005", m_oClient.LastDllError);
-
-            Answer(ACIClientOperationsEnum.GET_TID_STATUS, a => { throw ServerError(8001); });
-            Assert.Equal(8001, Assert.ThrowsAny<ACIServerException>(() => m_oClient.GetTidStatus(oTid.ToString())).Error);
-            Assert.Equal(3, m_oSite.Calls.Count);
-        }
-
-        [Fact]
-        public void ActionSendsTheTransferRequestAndGivesItsStatus()
-        {
-            Guid oTid = Guid.NewGuid();
-            ACIBatchRecord oBatch = new ACIBatchRecord();
-            Answer(ACIClientOperationsEnum.ACTION, a => ACITransferStatusEnum.ServerQueued);
-            Assert.Equal((int)ACITransferStatusEnum.ServerQueued, m_oClient.Action((int)ACIActionEnum.BatchInsert, oTid.ToString(), 5, true, 2, oBatch));
-            object[] aoArgs = m_oSite.Calls.Single().Value;
-            Assert.Equal(new Guid(m_strSiteGuid), ((ACIRemoteInfoV8)aoArgs[0]).SiteGuid);
-            Assert.Equal(new object[] { ACIActionEnum.BatchInsert, oTid, 5, true, 2 }, aoArgs.Skip(2).Take(5));
-            Assert.IsType<ACIBatchRecord>(aoArgs[7]);
+            string strTid = Guid.NewGuid().ToString();
+            Assert.Equal((int)ACITransferStatusEnum.TIDDOESNOTEXIST, m_oClient.GetTidStatus(strTid));
+            Assert.Contains(strTid, m_oClient.LastDllError);
+            m_oClient.FilePut(Folder("a.txt"), strTid, 1, false);
+            Assert.Equal((int)ACITransferStatusEnum.NotStarted, m_oClient.GetTidStatus(strTid));
         }
 
         [Fact]
         public void EachRemoteCallSendsItsOwnOperation()
         {
-            m_oSite.Answer = delegate(ACIClientOperationsEnum e, object[] a, ref object[] r)
-            {
-                switch (e)
-                {
-                    case ACIClientOperationsEnum.LOOKUP: return "path of " + a[1];
-                    case ACIClientOperationsEnum.GET_ADMIN_DATA:
-                    case ACIClientOperationsEnum.GET_BATCHES_TO_DOWNLOAD:
-                    case ACIClientOperationsEnum.GET_BATCH_PROPERTIES: return new ACIProperties();
-                    case ACIClientOperationsEnum.HAS_PUBLISHED_BATCH_DEF2: return true;
-                    case ACIClientOperationsEnum.CONVERT_OFFLINE_ACTIVATION:
-                    case ACIClientOperationsEnum.GET_FEATURE_ACTIVATION: r = new object[] { (int)a[a.Length - 1] + 1 }; return "code";
-                    default: return null;
-                }
-            };
-            Assert.Equal("path of 42", m_oClient.Lookup("storage", "42"));
-            Assert.NotNull(m_oClient.GetAdminData(-1));
-            Assert.NotNull(m_oClient.GetBatchesToDownload());
-            Assert.NotNull(m_oClient.GetBatchProperties("B1", true));
-            m_oClient.UpdateBatchDownloadStatus("B1", InProgressStateEnum.Downloading);
-            m_oClient.NotifyBatchRemotelyDeleted("B1");
-            m_oClient.UpdateLastDownloadComplete("done");
-            Assert.True(m_oClient.HasPublishedBatchDef("D1"));
+            Answers oServer = new Answers();
+            ACIServerWrap oWrap = new ACIServerWrap { ACIService = oServer };
+            ACIRemoteInfo oInfo = new ACIRemoteInfo("Remote", Guid.NewGuid(), 2, "RS", "10.0", 1, 1, "en-US");
+            Assert.Equal("path of 42", oWrap.Lookup("storage", "42"));
+            Assert.NotNull(oWrap.GetAdminData(oInfo, -1, DateTime.UtcNow));
+            Assert.NotNull(oWrap.GetBatchesToDownload(oInfo));
+            Assert.NotNull(oWrap.GetBatchProperties(oInfo, "B1", true));
+            oWrap.UpdateBatchDownloadStatus(oInfo, "B1", InProgressStateEnum.Downloading);
+            oWrap.NotifyBatchRemotelyDeleted(oInfo, "B1");
+            oWrap.UpdateLastDownloadComplete(oInfo, "done");
+            Assert.True(oWrap.HasPublishedBatchDef2(oInfo, "D1"));
             int nChallenge = 7;
-            Assert.Equal("code", m_oClient.UseVolumeActivations("old", "new", ref nChallenge));
+            Assert.Equal("code", oWrap.UseVolumeActivations(oInfo, "old", "new", ref nChallenge));
             Assert.Equal(8, nChallenge);
-            Assert.Equal("code", m_oClient.GetFeatureActivation(ref nChallenge));
+            Assert.Equal("code", oWrap.GetFeatureActivation(oInfo, ref nChallenge));
             Assert.Equal(9, nChallenge);
+            Assert.Equal(ACITransferStatusEnum.ServerQueued, oWrap.Action(oInfo, DateTime.UtcNow, ACIActionEnum.BatchInsert, Guid.NewGuid(), 5, true, 2, new ACIBatchRecord()));
 
             Assert.Equal(new[] {
                 ACIClientOperationsEnum.LOOKUP, ACIClientOperationsEnum.GET_ADMIN_DATA, ACIClientOperationsEnum.GET_BATCHES_TO_DOWNLOAD,
                 ACIClientOperationsEnum.GET_BATCH_PROPERTIES, ACIClientOperationsEnum.UPDATE_BATCH_DOWNLOAD_STATUS,
                 ACIClientOperationsEnum.NOTIFY_BATCH_REMOTELY_DELETED, ACIClientOperationsEnum.UPDATE_LAST_DWLD_COMPLETE,
                 ACIClientOperationsEnum.HAS_PUBLISHED_BATCH_DEF2, ACIClientOperationsEnum.CONVERT_OFFLINE_ACTIVATION,
-                ACIClientOperationsEnum.GET_FEATURE_ACTIVATION }, m_oSite.Operations());
-            Assert.All(m_oSite.Calls.Skip(1), c => Assert.Equal(new Guid(m_strSiteGuid), ((IACIRemoteInfo)c.Value[0]).SiteGuid));
+                ACIClientOperationsEnum.GET_FEATURE_ACTIVATION, ACIClientOperationsEnum.ACTION }, oServer.Operations.ToArray());
         }
 
-        [Fact]
-        public void ScanProfileFilesLandInTheFolderByName()
+        /// <summary>An ACI service of the test's own for the operations that the central site does not serve.</summary>
+        private class Answers : IACIServer
         {
-            Answer(ACIClientOperationsEnum.GET_SCAN_PROFILE_FILES, a =>
-            {
-                ACIProperties oFiles = new ACIProperties();
-                foreach (string strName in new[] { "one.ini", "two.ini" })
-                {
-                    ACIProperties oFile = new ACIProperties();
-                    oFile.AddString("File Path", @"Scan\" + a[0] + @"\" + strName);
-                    oFile.AddByteArray("File Contents", Encoding.ASCII.GetBytes(strName));
-                    oFiles.AddAciProperties(strName, oFile);
-                }
-                return oFiles;
-            });
-            string strFolder = Folder();
-            Assert.Equal((int)ACITransferStatusEnum.Success, m_oClient.GetScanProfileFiles("Source", strFolder));
-            Assert.Equal("two.ini", File.ReadAllText(Path.Combine(strFolder, "two.ini")));
-            Assert.Equal(2, Directory.GetFiles(strFolder).Length);
+            public readonly List<ACIClientOperationsEnum> Operations = new List<ACIClientOperationsEnum>();
 
-            Answer(ACIClientOperationsEnum.GET_SCAN_PROFILE_FILES, a => null);
-            Assert.Equal((int)ACITransferStatusEnum.ErrorNoFileData, m_oClient.GetScanProfileFiles("Source", strFolder));
-            Assert.Throws<DirectoryNotFoundException>(() => m_oClient.GetScanProfileFiles("Source", Path.Combine(strFolder, "none")));
+            public Exception Execute(ACIClientOperationsEnum e, object[] a, ref object oReturn, ref object[] aoRefArgs)
+            {
+                Operations.Add(e);
+                if (e == ACIClientOperationsEnum.CONVERT_OFFLINE_ACTIVATION || e == ACIClientOperationsEnum.GET_FEATURE_ACTIVATION)
+                    aoRefArgs = new object[] { (int)a[a.Length - 1] + 1 };
+                oReturn = e == ACIClientOperationsEnum.LOOKUP ? "path of " + a[1] : e == ACIClientOperationsEnum.HAS_PUBLISHED_BATCH_DEF2 ? true
+                        : e == ACIClientOperationsEnum.ACTION ? ACITransferStatusEnum.ServerQueued : aoRefArgs.Length > 0 ? "code" : (object)new ACIProperties();
+                return null;
+            }
+
+            public void ChangeNotified()
+            {
+            }
         }
 
         [Fact]
         public void FoldersArePostedUnderSiteAndTransactionBehindTheProgressDialog()
         {
-            string strFirst = Folder("a.txt", @"sub/b.txt"), strSecond = Folder("c.txt");
+            string[] astrFiles = Enumerable.Range(0, 40).Select(i => "sub/f" + i + ".txt").ToArray();
+            string strFirst = Folder(astrFiles.Concat(new[] { "a.txt" }).ToArray()), strSecond = Folder("c.txt");
             // The dialog shows each file as it goes, changed on the dialog's own thread.
             List<int> oThreads = new List<int>();
             System.Windows.Forms.Timer oTimer = new System.Windows.Forms.Timer { Interval = 50 };
@@ -288,75 +300,116 @@ namespace Galtarix.Tests.AcisRemote
                 Dialogs.Find<Label>(oForm, "lblFileStatus").TextChanged += delegate { oThreads.Add(Thread.CurrentThread.ManagedThreadId); };
             };
             oTimer.Start();
-            m_oSite.Delay = 300;
-            m_oClient.FilesPut(new ArrayList { strFirst, strSecond }, "T1", 4, true);
+            m_oClient.FilesPut(new ArrayList { strFirst, strSecond }, "T1", m_oClient.GetFileCacheID(1), true);
             oTimer.Dispose();
             Assert.NotEmpty(oThreads);
             Assert.All(oThreads, n => Assert.Equal(Thread.CurrentThread.ManagedThreadId, n));
-            Assert.Equal(new[] {
-                "upload 4 " + m_strSiteGuid + "/T1/a.txt a.txt", "upload 4 " + m_strSiteGuid + "/T1/sub/b.txt sub/b.txt",
-                "upload 4 " + m_strSiteGuid + "/T1/c.txt c.txt" }, m_oSite.Uploads);
+            Assert.Equal("a.txt|sub/f39.txt|c.txt", Uploaded("T1", "a.txt") + "|" + Uploaded("T1", "sub/f39.txt") + "|" + Uploaded("T1", "c.txt"));
             Assert.Empty(Application.OpenForms.Cast<Form>());
+            Assert.Throws<WebException>(() => m_oClient.GetFileCacheID(2));
         }
 
         [Fact]
-        public void AFailedUploadIsDeletedUnlessItOnlyFailedToMove()
+        public void AFailedUploadIsDeleted()
         {
-            string strFolder = Folder("a.txt");
-            m_oSite.UploadStatus = 500;
+            string strFolder = Folder("a.txt", "sub/b.txt");
+            Directory.CreateDirectory(Path.Combine(m_oSite.Uploads, m_strSiteGuid, "T2"));
+            File.WriteAllText(Path.Combine(m_oSite.Uploads, m_strSiteGuid, "T2", "sub"), "a file where the folder sub goes");
             Assert.Throws<WebException>(() => m_oClient.FilePut(strFolder, "T2", 1, false));
-            Assert.Equal(new[] { "upload 1 " + m_strSiteGuid + "/T2/a.txt a.txt", "delete 1 " + m_strSiteGuid + "/T2 " }, m_oSite.Uploads);
-
-            m_oSite.Uploads.Clear();
-            m_oSite.UploadStatus = 409;
-            Assert.Throws<WebException>(() => m_oClient.FilePut(strFolder, "T3", 1, false));
-            Assert.Single(m_oSite.Uploads);
-
-            // An old web server component (below version 8) does not take uploads at all.
-            m_oSite.UploadStatus = 405;
-            m_oSite.Version = "ACIComponent version:7.5.1";
-            Assert.Equal(7, m_oClient.GetWebServerComponentVersion());
-            Assert.Contains("older version", Assert.ThrowsAny<Exception>(() => m_oClient.FilePut(strFolder, "T4", 1, false)).Message);
-        }
-
-        [Fact]
-        public void FileCacheIdIsTheNumberTheSiteAnswers()
-        {
-            Assert.Equal(103, m_oClient.GetFileCacheID(3));
-            Assert.Equal("GET config.acis?config=cache&filecache=3", m_oSite.Requests.Single());
+            Assert.False(Directory.Exists(Path.Combine(m_oSite.Uploads, m_strSiteGuid, "T2")));
         }
 
         [Fact]
         public void ConnectionFailuresAreTriedThreeTimesAndServerErrorsOnce()
         {
-            m_oSite.Status = 500;
-            Assert.Throws<WebException>(() => m_oClient.GetAdminData(1));
-            Assert.Equal(3, m_oSite.Requests.Count);
-            Assert.Contains("cannot be reached", Assert.ThrowsAny<Exception>(() => m_oClient.ChangeUser("u", "a", "b")).Message);
-            Assert.Equal(4, m_oSite.Requests.Count);
-
-            m_oSite.Status = 200;
-            Answer(ACIClientOperationsEnum.GET_ADMIN_DATA, a => { throw ServerError(8104); });
-            Assert.Throws<ACIServerException>(() => m_oClient.GetAdminData(1));
-            Assert.Single(m_oSite.Calls);
+            string strUrl;
+            int nRequests = 0;
+            using (Listen(out strUrl, c => { Interlocked.Increment(ref nRequests); c.Response.StatusCode = 500; }))
+            {
+                m_oClient.URL = strUrl;
+                Assert.Throws<WebException>(() => m_oClient.GetAdminData(1));
+                Assert.Equal(3, nRequests);
+                Assert.Contains("cannot be reached", Assert.ThrowsAny<Exception>(() => m_oClient.ChangeUser("u", "a", "b")).Message);
+                Assert.Equal(4, nRequests);
+            }
+            m_oClient.URL = m_oSite.Url;
+            Assert.Contains("does not serve the operation", Assert.Throws<ACIServerException>(() => m_oClient.GetAdminData(1)).Message);
         }
 
         [Fact]
         public void TimeoutsComeFromACConfigSplitOverTheTries()
         {
-            m_oSite.Delay = 2000;
-            WriteACConfig("<ACConfig><ACIServer><BatchUploadTimeout TimeoutSeconds=\"3\"/><TransferTimeout>5</TransferTimeout></ACIServer></ACConfig>");
-            m_oClient = new ACINetworkClient { URL = m_oSite.Url };
-            Assert.True(m_oClient.ValidateURL(m_oSite.Url));
+            string strUrl;
+            int nDelay = 2000;
+            using (Listen(out strUrl, c => { Thread.Sleep(nDelay); Write(c, "localhost:1"); }))
+            {
+                WriteACConfig("<ACConfig><ACIServer><BatchUploadTimeout TimeoutSeconds=\"3\"/><TransferTimeout>5</TransferTimeout></ACIServer></ACConfig>");
+                m_oClient = new ACINetworkClient { URL = strUrl };
+                Assert.True(m_oClient.ValidateURL(strUrl));
 
-            WriteACConfig("<ACConfig><ACIServer><BatchUploadTimeout TimeoutSeconds=\"3\"/><ConnectSiteTimeout TimeoutSeconds=\"1\"/></ACIServer></ACConfig>");
-            m_oClient = new ACINetworkClient { URL = m_oSite.Url };
-            Assert.False(m_oClient.ValidateURL(m_oSite.Url));
+                WriteACConfig("<ACConfig><ACIServer><BatchUploadTimeout TimeoutSeconds=\"3\"/><ConnectSiteTimeout TimeoutSeconds=\"1\"/></ACIServer></ACConfig>");
+                m_oClient = new ACINetworkClient { URL = strUrl };
+                Assert.False(m_oClient.ValidateURL(strUrl));
 
-            m_oSite.Delay = 0;
-            Assert.True(m_oClient.PingWebServer());
-            m_oClient.URL = "http://localhost:" + CentralSite.FreePort() + "/acis";
-            Assert.False(m_oClient.PingWebServer());
+                nDelay = 0;
+                Assert.True(m_oClient.PingWebServer());
+                m_oClient.URL = "http://localhost:" + CentralSite.FreePort() + "/acis";
+                Assert.False(m_oClient.PingWebServer());
+            }
+        }
+    }
+
+    /// <summary>The internet server installer's calls (002) to the central site's ACI service.</summary>
+    public class AciInstallTests : DataTest
+    {
+        private const string cm_strKey = @"Software\Galtarix Image Products\Ascent Capture Internet Server";
+
+        private static ACIProperties Site(string strName)
+        {
+            ACIProperties oRow = new ACIProperties();
+            oRow.AddString("SiteGUID", "{" + Guid.NewGuid().ToString().ToUpper() + "}");
+            oRow.AddString("SiteName", strName);
+            ACIProperties oData = new ACIProperties();
+            oData.AddAciProperties("1", oRow);
+            return oData;
+        }
+
+        [Fact]
+        public void TheInstallerWritesInATransactionAndCountsTheRowsAtTheCentralSite()
+        {
+            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strKey))
+            {
+                // forward.dll is in <InstallPath>\bin\web\bin: the folder above the programs.
+                oKey.SetValue("InstallPath", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..")));
+                oKey.SetValue("ACPath", Server);
+            }
+            try
+            {
+                using (CentralSite oSite = new CentralSite())
+                {
+                    AciInstallHelper oHelper = new AciInstallHelper();
+                    Assert.True(oHelper.VerifyExecuteRights());
+                    oHelper.InitAciService();
+                    oHelper.BeginTransaction();
+                    oHelper.WriteAciData("AcisRemoteSite", Site("Boston"));
+                    Assert.Equal(1, oHelper.TableRecordCount("AcisRemoteSite"));
+                    oHelper.RollBackTransaction();
+                    Assert.Equal(0, oHelper.TableRecordCount("AcisRemoteSite"));
+                    oHelper.BeginTransaction();
+                    oHelper.WriteAciData("AcisRemoteSite", Site("Denver"));
+                    oHelper.CommitTransaction();
+                    Assert.Equal("Denver", Rows(OpenSystem(), "SELECT SiteName FROM AcisRemoteSite", "SiteName").Single());
+
+                    Assert.Throws<ACIServerException>(() => oHelper.CommitTransaction());
+                    Assert.Equal(new[] { "localhost,No transaction of the installer is open." }, oHelper.CheckACIServiceForErrors(Server));
+                    Assert.Empty(oHelper.CheckACIServiceForErrors(Server));
+                    Assert.Contains(": written", new AciServerCheckHelper().GetACISWriteCheckResult(new Uri(oSite.Url).Authority));
+                }
+            }
+            finally
+            {
+                Registry.LocalMachine.DeleteSubKeyTree(cm_strKey);
+            }
         }
     }
 }

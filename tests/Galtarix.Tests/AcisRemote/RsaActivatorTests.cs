@@ -2,10 +2,9 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using Galtarix.ACIS.ACISInterface;
 using Galtarix.RENLETEC.Configuration;
-using Galtarix.SAL.Server;
 using Galtarix.Tests.Data;
+using Galtarix.Tests.Licensing;
 using Microsoft.Win32;
 using Xunit;
 
@@ -65,40 +64,12 @@ namespace Galtarix.Tests.AcisRemote
         [Fact]
         public void TheCentralSitesActivationIsRefusedByTheLicenceServer()
         {
-            const string cm_strClientKey = @"SOFTWARE\Galtarix\SALicClient";
-            SALicSvrOptions oOptions = new SALicSvrOptions { LegacyServerPort = CentralSite.FreePort() };
-            object oOldPort;
-            using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
+            using (new TestLicenceServer())
+            using (CentralSite oSite = new CentralSite())
             {
-                oOldPort = oKey.GetValue("ServerPort");
-                oKey.SetValue("ServerPort", oOptions.LegacyServerPort);
-            }
-            try
-            {
-                using (CentralSite oSite = new CentralSite())
-                using (new SALicServerHost(oOptions))
-                {
-                    oSite.Answer = delegate(ACIClientOperationsEnum e, object[] a, ref object[] r)
-                    {
-                        r = new object[] { (int)a[1] + 1 };
-                        return e == ACIClientOperationsEnum.GET_FEATURE_ACTIVATION ? "ACTIVATION" : null;
-                    };
-                    SetPrimaryCentralSite(oSite.Url);
-                    Assert.Equal(1, RunAciRsa());
-
-                    object[] aoArgs = oSite.Calls.Single(c => c.Key == ACIClientOperationsEnum.GET_FEATURE_ACTIVATION).Value;
-                    string strSiteGuid = Rows(OpenSystem(), "SELECT SiteGUID FROM SiteInfo", "SiteGUID").Single();
-                    Assert.Equal(new Guid(strSiteGuid), ((IACIRemoteInfo)aoArgs[0]).SiteGuid);
-                    Assert.Contains("Not licensed.", LastLoggedError());
-                }
-            }
-            finally
-            {
-                using (RegistryKey oKey = Registry.LocalMachine.CreateSubKey(cm_strClientKey))
-                {
-                    if (oOldPort == null) oKey.DeleteValue("ServerPort");
-                    else oKey.SetValue("ServerPort", oOldPort);
-                }
+                SetPrimaryCentralSite(oSite.Url);
+                Assert.Equal(1, RunAciRsa());
+                Assert.Contains("Not licensed.", LastLoggedError());
             }
         }
     }

@@ -7,7 +7,6 @@ using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using System.Xml.Linq;
-using Galtarix.ACIS.ACISInterface;
 using Galtarix.DorvolinDb;
 using Galtarix.RENLETEC.Configuration;
 using Galtarix.SAL.Server;
@@ -188,26 +187,17 @@ namespace Galtarix.Tests.Installation
             using (CentralSite oSite = new CentralSite())
             using (new SALicServerHost(m_oLicence))
             {
-                Guid oCentral = Guid.NewGuid();
-                oSite.Answer = delegate(ACIClientOperationsEnum e, object[] a, ref object[] r)
-                {
-                    if (e == ACIClientOperationsEnum.GET_FEATURE_ACTIVATION)
-                        r = new object[] { (int)a[1] + 1 };
-                    return e == ACIClientOperationsEnum.GET_CENTRAL_SITE_INFO ? new ACIRemoteInfo("Central", oCentral, 1, "CS", "10.0", 1, 1, "en-US")
-                         : e == ACIClientOperationsEnum.GET_FEATURE_ACTIVATION ? (object)"ACTIVATION" : null;
-                };
                 WriteIni("[Main]\nSilent=True\nRemoteSite=True\n[DBUtil]\nSiteID=7\n[RSA]\nRSAUrl=" + oSite.Url + "\n");
                 Assert.Equal(0, RunAppInit());
 
-                Assert.Equal(oCentral.ToString("B").ToUpperInvariant() + "|Central|" + oSite.Url,
+                Assert.Equal(Rows(OpenSystem(), "SELECT * FROM SiteInfo", "SiteGUID", "SiteName").Single() + "|" + oSite.Url,
                              Rows(OpenSystem(), "SELECT * FROM AcisCentralSite WHERE IsPrimary = 1", "SiteGUID", "SiteName", "SiteURL").Single());
-                // ACIRsa runs on its own: the central site's activation goes to the licence server, which refuses it.
+                // ACIRsa runs on its own: the central site asks the licence server for its activation, which is refused.
                 string strLog = Path.Combine(Server, "Logs", "ERR_" + DateTime.Now.ToString("yyMM") + ".txt");
-                for (DateTime dtmEnd = DateTime.Now.AddSeconds(30); !File.Exists(strLog) && DateTime.Now < dtmEnd; )
+                Func<string> fnLogged = () => File.Exists(strLog) ? File.ReadAllLines(strLog).FirstOrDefault(l => l.Contains("\tACIRsa\t")) : null;
+                for (DateTime dtmEnd = DateTime.Now.AddSeconds(30); fnLogged() == null && DateTime.Now < dtmEnd; )
                     Thread.Sleep(200);
-                Thread.Sleep(500);
-                Assert.Contains(ACIClientOperationsEnum.GET_FEATURE_ACTIVATION, oSite.Operations());
-                Assert.Contains("Not licensed.", File.ReadAllText(strLog));
+                Assert.Contains("Not licensed.", fnLogged());
             }
         }
 

@@ -6,6 +6,7 @@ using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using System.Xml.Linq;
+using Galtarix.ACIS.Remote;
 using Galtarix.ACService;
 using Galtarix.ACService.Installation;
 using Galtarix.ACService.Utility;
@@ -327,6 +328,8 @@ namespace Galtarix.Tests.Services
                 Assert.Equal(@"ACIS\ACI Service|http|" + m_oMachine.Get(ServiceKeyName, "HttpPort"), oEntry.Attribute("Key").Value + "|" + oEntry.Attribute("Protocol").Value + "|" + oEntry.Attribute("Port").Value);
                 int nService = ServiceProcess();
                 Assert.NotEqual(0, nService);
+                // The service has started the component: the central site answers at its port.
+                Assert.True(new ACINetworkClient().ValidateURL("http://localhost:" + m_oMachine.Get(ServiceKeyName, "HttpPort") + "/acis"));
 
                 Assert.Equal(0, Run("InstSvc", "/r"));
                 for (DateTime dtmEnd = DateTime.Now.AddSeconds(10); ServiceProcess() == 0 && DateTime.Now < dtmEnd; )

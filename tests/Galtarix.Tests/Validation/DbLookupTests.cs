@@ -1,9 +1,8 @@
 using System;
 using System.Data.Odbc;
 using System.IO;
-using Galtarix.ACIS.ACISInterface;
+using System.Net;
 using Galtarix.DBLookup;
-using Galtarix.IKdoLib;
 using Galtarix.Tests.AcisRemote;
 using Galtarix.Tests.Data;
 using Xunit;
@@ -106,24 +105,13 @@ namespace Galtarix.Tests.Validation
         [Fact]
         public void ARemoteLookupGoesToThePrimaryCentralSite()
         {
+            string strStorage = Storage("", "ConnectRemotely=\"1\"");
             using (CentralSite oSite = new CentralSite())
             {
-                object[] aoAsked = null;
-                oSite.Answer = delegate(ACIClientOperationsEnum eOperation, object[] aoArgs, ref object[] aoRefArgs)
-                {
-                    aoAsked = aoArgs;
-                    return "<Result />";
-                };
-                KdoDatabase oDb = new KdoDatabase();
-                oDb.Open();
-                oDb.Execute("INSERT INTO AcisCentralSite (SiteGUID, SiteName, SiteURL, IsPrimary) VALUES ('{1}', 'Central', '" + oSite.Url + "', 1)", false);
-                oDb.Close();
-
-                string strStorage = Storage("", "ConnectRemotely=\"1\"");
-                Assert.Equal("<Result />", Manager().Lookup(strStorage, "42"));
-                Assert.Equal(new object[] { strStorage, "42" }, aoAsked);
-                Assert.Equal(new[] { ACIClientOperationsEnum.LOOKUP }, oSite.Operations());
+                OpenSystem("INSERT INTO AcisCentralSite (SiteGUID, SiteName, SiteURL, IsPrimary) VALUES ('{1}', 'Central', '" + oSite.Url + "', 1)").Close();
+                Assert.Equal("Smith", Names(Manager().Lookup(strStorage, "42")));
             }
+            Assert.Throws<WebException>(() => Manager().Lookup(strStorage, "42"));
         }
     }
 }
