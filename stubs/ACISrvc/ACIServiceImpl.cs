@@ -49,11 +49,11 @@ namespace Galtarix.ACIS.ACIService
 
         public void Start()
         {
+            string strService = (string)new Config().GetACIService(null);
             m_oServer = new AciServer(m_oUtil);
             m_oInstall = new AciServerInstall(m_oServer);
             RemotingServices.Marshal(m_oServer, "IACIServer");
             RemotingServices.Marshal(m_oInstall, "IACIServerInstall");
-            string strService = (string)new Config().GetACIService(null);
             m_oWeb = new Forwarder(int.Parse(strService.Substring(strService.LastIndexOf(':') + 1)), m_oServer.Warning);
         }
 
