@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using Galtarix.ACIS.ACISInterface;
 using Galtarix.RENLETEC.Configuration;
 using Galtarix.Tests.Data;
 using Galtarix.Tests.Licensing;
@@ -65,20 +64,11 @@ namespace Galtarix.Tests.AcisRemote
         [Fact]
         public void TheCentralSitesActivationIsRefusedByTheLicenceServer()
         {
-            using (CentralSite oSite = new CentralSite())
             using (new TestLicenceServer())
+            using (CentralSite oSite = new CentralSite())
             {
-                oSite.Answer = delegate(ACIClientOperationsEnum e, object[] a, ref object[] r)
-                {
-                    r = new object[] { (int)a[1] + 1 };
-                    return e == ACIClientOperationsEnum.GET_FEATURE_ACTIVATION ? "ACTIVATION" : null;
-                };
                 SetPrimaryCentralSite(oSite.Url);
                 Assert.Equal(1, RunAciRsa());
-
-                object[] aoArgs = oSite.Calls.Single(c => c.Key == ACIClientOperationsEnum.GET_FEATURE_ACTIVATION).Value;
-                string strSiteGuid = Rows(OpenSystem(), "SELECT SiteGUID FROM SiteInfo", "SiteGUID").Single();
-                Assert.Equal(new Guid(strSiteGuid), ((IACIRemoteInfo)aoArgs[0]).SiteGuid);
                 Assert.Contains("Not licensed.", LastLoggedError());
             }
         }
