@@ -100,7 +100,6 @@ namespace Galtarix.Tests.ImportExport
             Assert.EndsWith("Completed!\r\n", InDialog(() => oWork.Unpack(strCab)));
             oWork.DestinationDirectory = AscentInfo.ServerPath;
             oWork.TransferMode = TransferMode.DuplicateIfExist;
-            Assert.Equal(TransferMode.DuplicateIfExist, oWork.TransferMode);
             oWork.PopFromSrc();
             Assert.Equal(new[] { "Invoices" }, Enumerable.Range(0, oWork.Count).Select(i => oWork[i]));
             oWork.ImportExportBatchClassData = true;

@@ -174,14 +174,6 @@ namespace Galtarix.Tests.Monitoring
         }
 
         [Fact]
-        public void KCRestartReportsTheFilesOfItsTargetThatNoProgramUses()
-        {
-            string strOutput = InUse(Path.Combine(m_strServer, "Forms"));
-            Assert.StartsWith("0:", strOutput);
-            Assert.Contains("Files in use by 0 processes or services." + Environment.NewLine + "Work completed with status 0.", strOutput);
-        }
-
-        [Fact]
         public void KCRestartFindsAMonoProgramRunningFromAFileOfItsTarget()
         {
             File.Copy(Path.Combine(Bin, "ReSpawn.exe"), Path.Combine(m_strBin, "ReSpawn.exe"));

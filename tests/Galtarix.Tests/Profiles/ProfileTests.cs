@@ -1,8 +1,5 @@
 using System;
-using System.Collections.Generic;
 using System.IO;
-using System.Reflection;
-using System.Windows.Forms;
 using Galtarix.ACIS.KcnsCmdLineUtil;
 using Galtarix.PFCapture;
 using Galtarix.PrivateProfileData;
@@ -157,46 +154,6 @@ namespace Galtarix.Tests.Profiles
             Assert.True(c.Global.IsLoggedIn());
             c.Global.DecrementReferenceCount();
             Assert.False(c.Global.IsLoggedIn());
-        }
-
-        [Fact]
-        public void LoginDialogAsksUntilValidOrCancel()
-        {
-            using (Dialogs oDialogs = new Dialogs())
-            {
-                Assert.True(LoginWithDialog("bad", "pw"));
-                Assert.Single(oDialogs.Messages);
-                Assert.False(LoginWithDialog());
-            }
-        }
-
-        /// <summary>Answers the login dialog with each password in turn, then cancels it.</summary>
-        private bool LoginWithDialog(params string[] strPasswords)
-        {
-            Queue<string> oPasswords = new Queue<string>(strPasswords);
-            using (ProfileCapture oCapture = new ProfileCapture { SharedUserProfileModel = false })
-            using (Timer oTimer = new Timer { Interval = 100 })
-            {
-                oTimer.Tick += delegate
-                {
-                    Form frmLogin = Application.OpenForms["LoginForm"];
-                    if (frmLogin == null || !frmLogin.Visible || Application.OpenForms.Count > 1)
-                        return;
-                    if (oPasswords.Count == 0)
-                    {
-                        Dialogs.Find<Button>(frmLogin, "btnCancel").PerformClick();
-                        return;
-                    }
-                    Dialogs.Find<TextBox>(frmLogin, "txtUserID").Text = m_strUser;
-                    Dialogs.Find<TextBox>(frmLogin, "txtPassword").Text = oPasswords.Dequeue();
-                    Dialogs.Find<Button>(frmLogin, "btnOK").PerformClick();
-                };
-                oTimer.Start();
-                oCapture.InitProfileCapture();
-                bool bRet = oCapture.ValidateUser(true, "", "");
-                Assert.Equal(!bRet, oCapture.CanceledByUser);
-                return bRet;
-            }
         }
 
         [Fact]

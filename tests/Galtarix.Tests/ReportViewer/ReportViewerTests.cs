@@ -130,20 +130,34 @@ namespace Galtarix.Tests.ReportViewer
 
     public class ReportViewerStartTests : ReportViewerTest
     {
-        private static bool Validate(ReportViewerForm frm, string strUser, string strPassword)
+        /// <summary>Answers the login dialog with each password in turn, then cancels it.</summary>
+        private static bool Validate(ReportViewerForm frm, string strUser, params string[] astrPasswords)
         {
-            When<Form>(f =>
+            Queue<string> oPasswords = new Queue<string>(astrPasswords);
+            using (Timer oTimer = new Timer { Interval = 100 })
             {
-                Dialogs.Find<TextBox>(f, "txtUserID").Text = strUser;
-                Dialogs.Find<TextBox>(f, "txtPassword").Text = strPassword;
-                Dialogs.Find<Button>(f, "btnOK").PerformClick();
-            }, "LoginForm");
-            using (ProfileCapture oProfiles = new ProfileCapture())
-                return (bool)Call(typeof(ReportViewerMain), "ValidateUser", oProfiles, frm);
+                oTimer.Tick += delegate
+                {
+                    Form f = Application.OpenForms["LoginForm"];
+                    if (f == null || !f.Visible || Application.OpenForms.Count > 1)
+                        return;
+                    if (oPasswords.Count == 0)
+                    {
+                        Dialogs.Find<Button>(f, "btnCancel").PerformClick();
+                        return;
+                    }
+                    Dialogs.Find<TextBox>(f, "txtUserID").Text = strUser;
+                    Dialogs.Find<TextBox>(f, "txtPassword").Text = oPasswords.Dequeue();
+                    Dialogs.Find<Button>(f, "btnOK").PerformClick();
+                };
+                oTimer.Start();
+                using (ProfileCapture oProfiles = new ProfileCapture())
+                    return (bool)Call(typeof(ReportViewerMain), "ValidateUser", oProfiles, frm);
+            }
         }
 
         [Fact]
-        public void Login_NeedsTheReportViewerRight_AndTheAdministrationRightMakesAnAdministrator()
+        public void Login_AsksUntilValidOrCancel_NeedsTheReportViewerRight_AndTheAdministrationRightMakesAnAdministrator()
         {
             Boxes = new Dialogs();
             using (ProfileData oAdmin = new ProfileData())
@@ -155,9 +169,12 @@ namespace Galtarix.Tests.ReportViewer
                 Assert.False(Validate(frm, "viewer", "pw"));
                 Assert.Equal("You do not have the right to run the Report Viewer.", Boxes.Messages.Last());
 
+                // A wrong password is told and asked again; Cancel ends the login.
                 oAdmin.AddProfileRight(nUser, (int)TableType.tbPROFILE, "6");
-                Assert.True(Validate(frm, "viewer", "pw"));
+                Assert.True(Validate(frm, "viewer", "wrong", "pw"));
+                Assert.Equal("The user ID or password is not valid.", Boxes.Messages.Last());
                 Assert.False(frm.HasAdminRights);
+                Assert.False(Validate(frm, "viewer"));
 
                 Assert.True(Validate(frm, "Admin", ""));
                 Assert.True(frm.HasAdminRights);

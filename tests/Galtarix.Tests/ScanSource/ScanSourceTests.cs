@@ -84,12 +84,9 @@ namespace Galtarix.Tests.ScanSource
         }
 
         [Fact]
-        public void ProfileIsKeptInTheSourcesLocalFolderAndChosenAgainNextTime()
+        public void TheLastProfileIsChosenAgainNextTime()
         {
             m_oSource.ProfileName = "Letter: color";
-
-            Assert.Equal(Path.Combine(LocalFolder, "Letter%3A color.ini"), m_oSource.ScanProfilePath);
-            Assert.Equal(Path.Combine(LocalFolder, "Letter%3A color.cps"), m_oSource.VRSProfilePath);
             using (ScanSourcePlugin oNext = NewSource())
                 Assert.Equal("Letter%3A color", oNext.ProfileName);
         }

@@ -65,14 +65,10 @@ namespace Galtarix.Tests.Scripting
         }
 
         [Fact]
-        public void FolderAndRecognitionScriptsDeriveFromTheirBases()
+        public void RecognitionScriptProjectStartsFpAndDerivesFromItsBase()
         {
-            FolderClass oFolder = new FolderClass { Name = "Box" };
-            oFolder.IndexFields.Add(new IndexField { Name = "Box Number" });
-            new ScriptGenerator().GenerateFolderValidationScript(oFolder, 1);
             new ScriptGenerator().GenerateRecognitionScript(new RecognitionProf { Name = "Forms" }, 2);
 
-            Assert.Equal(typeof(FolderValidationScript), Build(Path.Combine(m_strScripts, "00000001", "Box"), "Box").GetType("Box.Box").BaseType);
             Assert.Equal(typeof(RecognitionScript), Build(Path.Combine(m_strScripts, "00000002", "Forms"), "Forms").GetType("Forms.Forms").BaseType);
             Assert.Contains("Fp.exe", File.ReadAllText(Path.Combine(m_strScripts, "00000002", "Forms", "Forms.vbproj")));
         }

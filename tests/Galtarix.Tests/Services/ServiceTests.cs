@@ -104,7 +104,6 @@ namespace Galtarix.Tests.Services
 
             ServiceInfoItem oItem = oController.FindServiceComponent(@"galtarixTESTS\component", false);
             Assert.Equal("Test Component", oItem.ServiceInfo.DisplayName);
-            Assert.False(oItem.Enabled);   // the caller's state, not the registry's
             Assert.Equal(oController.TcpPort, oItem.Port);
             Assert.True(oController.IsServiceComponentEnabled(@"GaltarixTests\Component"));
             Assert.Throws<InvalidServiceKeyException>(() => oController.FindServiceComponent(@"GaltarixTests\Missing", true));

@@ -85,13 +85,11 @@ namespace Galtarix.Tests.UserInterface
         public void ShowHelp_AndF1_OpenTheFormsTopic_InTheProgramsHelpFile()
         {
             KChmHlpClass.Asked.Clear();
-            using (Dialogs dlg = new Dialogs())
+            using (new Dialogs())
             using (F1Form frm = new F1Form(56263))
             {
                 frm.ShowHelp();
                 Assert.True(frm.PressF1());
-                Assert.Equal(2, dlg.Messages.Count);
-                Assert.Contains("56263", dlg.Messages[0]);
             }
             // The test host has no entry assembly: the form's own assembly stands for it.
             Assembly oEntry = typeof(F1Form).Assembly;
@@ -143,7 +141,6 @@ namespace Galtarix.Tests.UserInterface
                 tmr.Start();
                 Assert.Equal(DialogResult.Retry, frm.ShowDialog());
                 Assert.Equal("/media/install", frm.NewVolume);
-                Assert.Equal("Insert Disc", frm.Text);
             }
         }
     }

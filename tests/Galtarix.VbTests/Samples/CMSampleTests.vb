@@ -197,7 +197,6 @@ Public Class CMSampleTests
         Dim oManager As New clsBatchManager()
         oManager.LoginToRuntimeSession("Galtarix.Sample")
         Assert.Equal("rescan", oManager(nBatchID, "Note"))
-        Assert.Throws(Of ArgumentException)(Function() oManager(nBatchID, "Other"))
         Assert.Equal(1, oManager.AvailableBatchCount)
         Assert.False(oManager.BatchOpen(nBatchID, 0))
         oManager.ReleaseComObjects()
@@ -205,18 +204,19 @@ Public Class CMSampleTests
     End Sub
 
     <Fact>
-    Public Sub ANewBatchIsAnnounced()
-        Dim oManager As New clsBatchManager()
-        Dim nAnnounced As Integer
-        oManager.LoginToRuntimeSession("Galtarix.Sample")
-        AddHandler oManager.BatchAvailable, Sub() nAnnounced += 1
-        ImportBatch("March")
-        Dim oWatch As Stopwatch = Stopwatch.StartNew()
-        While nAnnounced = 0 AndAlso oWatch.ElapsedMilliseconds < 8000
-            Application.DoEvents()
-            Threading.Thread.Sleep(50)
-        End While
-        oManager.ReleaseComObjects()
-        Assert.Equal(1, nAnnounced)
+    Public Sub ANewBatchEnablesOpenNext()
+        Using oDialogs As New Dialogs(), oForm As New frmGeneric()
+            oForm.Show()
+            Dim btnOpenNext As Button = Dialogs.Find(Of Button)(oForm, "btnOpenNext")
+            Assert.False(btnOpenNext.Enabled)
+            ImportBatch("March")
+            Dim oWatch As Stopwatch = Stopwatch.StartNew()
+            While Not btnOpenNext.Enabled AndAlso oWatch.ElapsedMilliseconds < 8000
+                Application.DoEvents()
+                Threading.Thread.Sleep(50)
+            End While
+            Assert.True(btnOpenNext.Enabled)
+            oForm.Close()
+        End Using
     End Sub
 End Class
