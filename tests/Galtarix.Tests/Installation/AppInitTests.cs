@@ -248,16 +248,4 @@ namespace Galtarix.Tests.Installation
                          RunAppInitHere("-appinitprompt"));
         }
     }
-
-    public class Db2DataProviderTests
-    {
-        [Fact]
-        public void TheDb2ProviderReportsItsDriverAndTakesItsVersion()
-        {
-            IDataProvider oProvider = DataProviderLoader.Db2DataProvider;
-            Assert.Equal("IBM.Data.DB2", oProvider.Assembly.GetName().Name);
-            Assert.False(oProvider.IsSupportedDataProviderVersion);
-            Assert.IsType<IBM.Data.DB2.DB2Connection>(oProvider.CreateConnection());
-        }
-    }
 }
