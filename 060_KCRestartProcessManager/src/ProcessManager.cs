@@ -851,9 +851,10 @@ namespace KCRestartProcessManager
             if (Directory.Exists(strTargetFolder))
             {
                 // The extensions in any case, as on Windows (Directory.GetFiles matches case here).
-                string[] strFiles = Array.FindAll(Directory.GetFiles(strTargetFolder), s => s.EndsWith(".OCX", StringComparison.OrdinalIgnoreCase));
-                string[] strFiles2 = Array.FindAll(Directory.GetFiles(strTargetFolder), s => s.EndsWith(".DLL", StringComparison.OrdinalIgnoreCase));
-                string[] strFiles3 = Array.FindAll(Directory.GetFiles(strTargetFolder), s => s.EndsWith(".EXE", StringComparison.OrdinalIgnoreCase));
+                string[] strAll = Directory.GetFiles(strTargetFolder);
+                string[] strFiles = Array.FindAll(strAll, s => s.EndsWith(".OCX", StringComparison.OrdinalIgnoreCase));
+                string[] strFiles2 = Array.FindAll(strAll, s => s.EndsWith(".DLL", StringComparison.OrdinalIgnoreCase));
+                string[] strFiles3 = Array.FindAll(strAll, s => s.EndsWith(".EXE", StringComparison.OrdinalIgnoreCase));
                 if (strFiles3 != null)
                 {
                     m_oTargetFiles.AddRange(strFiles3);

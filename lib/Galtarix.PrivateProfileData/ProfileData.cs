@@ -199,7 +199,7 @@ namespace Galtarix.PrivateProfileData
         /// <summary>Sets the default group by name; sName comes back as the group's stored name.</summary>
         public void SetDefaultGroup(int lTbType, ref string sName)
         {
-            GroupInfo oGroup = First(Groups("IsGroup = 1 AND Name = @n", "@n", sName ?? ""));
+            GroupInfo oGroup = GroupNamed(sName);
             if (oGroup == null)
                 throw new ArgumentException("No group is named " + sName + ".", "sName");
             int lKey = oGroup.PrimaryKey;
@@ -245,6 +245,7 @@ namespace Galtarix.PrivateProfileData
         public UserInfo GetUserInfo(int lKey) { return First(Users("IsGroup = 0 AND ProfileKey = @k", "@k", lKey)); }
         public UserInfo GetUserInfoByID(string strUserID) { return First(Users("IsGroup = 0 AND UserID = @id", "@id", strUserID ?? "")); }
         public GroupInfo GetGroupInfo(int lKey) { return First(Groups("IsGroup = 1 AND ProfileKey = @k", "@k", lKey)); }
+        private GroupInfo GroupNamed(string sName) { return First(Groups("IsGroup = 1 AND Name = @n", "@n", sName ?? "")); }
 
         /// <summary>Adds a user; the password is kept as a salted hash. An empty user ID, or one taken in any letter case, is refused.</summary>
         public UserInfo AddUser(string strUserID, string sPwd, string sName, string sDesc, bool bLinked, int lDomainID, string strSID, bool bTemp)
@@ -257,7 +258,7 @@ namespace Galtarix.PrivateProfileData
 
         public GroupInfo AddGroup(string sName, string sDesc, bool bLinked, int lDomainID, string strSID)
         {
-            if (First(Groups("IsGroup = 1 AND Name = @n", "@n", sName ?? "")) != null)
+            if (GroupNamed(sName) != null)
                 throw new ArgumentException("A group is already named " + sName + ".", "sName");
             return GetGroupInfo(m_oDb.Insert("INSERT INTO Profile (IsGroup, Name, Description, Linked, DomainID, SID) VALUES (1, @n, @d, @l, @dom, @sid)",
                 "@n", sName, "@d", sDesc, "@l", bLinked, "@dom", lDomainID, "@sid", strSID));
