@@ -3,7 +3,7 @@
  * ServiceController stand-in in stubs/ServiceControl and by the ACSvc host's installer). A service
  * of this machine is a program that mono-service runs. The service database is the folder
  * "services" beside the machine registry (MONO_REGISTRY_PATH, ./start: var/services): one folder
- * per service, with one file per setting (DisplayName, ImagePath, ObjectName, Description).
+ * per service, with one file per setting (DisplayName, ImagePath, ObjectName, Description, StartType).
  * A running service's mono-service keeps its process id in the file "lock" of that folder.
  * Strings are the platform's (UTF-8), as Mono passes and reads them for Ansi and Auto.
  */
@@ -145,12 +145,14 @@ void *CreateService(void *manager_handle, const char *name, const char *display_
     write_setting(service, "DisplayName", display_name ? display_name : name);
     write_setting(service, "ImagePath", binary_path);
     write_setting(service, "ObjectName", start_name ? start_name : "LocalSystem");
+    snprintf(path, sizeof path, "%d", start_type);
+    write_setting(service, "StartType", path);
     return service;
 }
 
 int DeleteService(SERVICE *service)
 {
-    static const char *files[] = { "DisplayName", "ImagePath", "ObjectName", "Description" };
+    static const char *files[] = { "DisplayName", "ImagePath", "ObjectName", "Description", "StartType" };
     char path[1024];
     size_t i;
     for (i = 0; i < sizeof files / sizeof files[0]; i++) {
@@ -171,7 +173,7 @@ int CloseServiceHandle(SERVICE *handle)
 
 int QueryServiceConfigW(SERVICE *service, QUERY_SERVICE_CONFIG *config, int size, int *needed)
 {
-    char binary_path[1024], start_name[256], display_name[256];
+    char binary_path[1024], start_name[256], display_name[256], start_type[16];
     char *end = (char *)config + size;
     read_setting(service, "ImagePath", binary_path, sizeof binary_path);
     read_setting(service, "ObjectName", start_name, sizeof start_name);
@@ -183,7 +185,7 @@ int QueryServiceConfigW(SERVICE *service, QUERY_SERVICE_CONFIG *config, int size
     }
     memset(config, 0, sizeof *config);
     config->type = SERVICE_WIN32_OWN_PROCESS;
-    config->start_type = 2; /* automatic */
+    config->start_type = read_setting(service, "StartType", start_type, sizeof start_type) ? atoi(start_type) : 2; /* automatic */
     config->error_control = 1;
     config->binary_path = place(&end, (char *)(config + 1), binary_path);
     config->start_name = place(&end, (char *)(config + 1), start_name);

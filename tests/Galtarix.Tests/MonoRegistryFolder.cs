@@ -18,9 +18,9 @@ namespace Galtarix.Tests
             Folder = strFolder;
         }
 
-        private string ValuesFile(string strKey)
+        private string ValuesFile(string strKey, string strHive = "LocalMachine")
         {
-            return Path.Combine(Folder, "LocalMachine", strKey.Replace('\\', '/').ToLowerInvariant(), "values.xml");
+            return Path.Combine(Folder, strHive, strKey.Replace('\\', '/').ToLowerInvariant(), "values.xml");
         }
 
         /// <summary>Sets a value (a number as a DWORD, anything else as a string) in place of one of that name.</summary>
@@ -34,9 +34,9 @@ namespace Galtarix.Tests
             File.WriteAllText(strFile, oValues.ToString());
         }
 
-        public string Get(string strKey, string strName)
+        public string Get(string strKey, string strName, string strHive = "LocalMachine")
         {
-            return XElement.Load(ValuesFile(strKey)).Elements().Single(v => (string)v.Attribute("name") == strName).Value;
+            return XElement.Load(ValuesFile(strKey, strHive)).Elements().Single(v => (string)v.Attribute("name") == strName).Value;
         }
 
         /// <summary>The key's values as "name=value", in order of name.</summary>

@@ -357,7 +357,7 @@ namespace Galtarix.Tests.Services
         }
 
         [Fact]
-        public void SiteMonitorInstallsUnattendedWithTheMissingLicenceLogged()
+        public void SiteMonitorInstallsUnattended_EnteringItsServiceWithTheAccountGiven_AndTheMissingLicenceLogged()
         {
             using (TestLicenceServer oServer = new TestLicenceServer(false))
             {
@@ -365,6 +365,54 @@ namespace Galtarix.Tests.Services
                 Assert.Equal(0, Run("InstallUtil", "/unattended", @"/username=CORP\svc", "/password=pw", Path.Combine(Bin, "Galtarix.Capture.SiteMonitorService.exe")));
             }
             Assert.StartsWith("No Enterprise license is available for Galtarix Capture Site Monitor Service.", m_strOutput);
+            // Its ServiceInstaller has entered the service, with the account given.
+            string strService = Path.Combine(Server, "services", "GaltarixSiteMonitor");
+            Assert.Equal(new[] { "Galtarix Capture Site Monitor Service", @"CORP\svc", "2", Path.Combine(Bin, "Galtarix.Capture.SiteMonitorService.exe") },
+                new[] { "DisplayName", "ObjectName", "StartType", "ImagePath" }.Select(f => File.ReadAllText(Path.Combine(strService, f))));
+            Assert.Equal(0, Run("InstallUtil", "/u", Path.Combine(Bin, "Galtarix.Capture.SiteMonitorService.exe")));
+            Assert.False(Directory.Exists(strService));
+        }
+
+        [Fact]
+        public void ACRegAsmEntersTheComClassesWithTheirCodeBase_AndUnregisterRemovesThem()
+        {
+            string strCab = Path.Combine(Bin, "CabLibCom.dll"), strClsid = @"CLSID\{2993AE8B-E684-446B-A1C3-519C8F69A0E8}";
+            Assert.Equal(0, Run("Galtarix.RENLETEC.ACRegAsm", strCab));
+            Assert.Equal("{2993AE8B-E684-446B-A1C3-519C8F69A0E8}", m_oMachine.Get(@"CabLibCom.Cab\CLSID", "", "ClassesRoot"));
+            Assert.Equal("CabLibCom.Cab", m_oMachine.Get(strClsid + @"\ProgId", "", "ClassesRoot"));
+            Assert.Equal(new Uri(strCab).AbsoluteUri, m_oMachine.Get(strClsid + @"\InprocServer32", "CodeBase", "ClassesRoot"));
+
+            Assert.Equal(0, Run("Galtarix.RENLETEC.ACRegAsm", strCab, "/unregister"));
+            Assert.False(Directory.Exists(Path.Combine(m_oMachine.Folder, "ClassesRoot", "cablibcom.cab")));
+            Assert.False(Directory.Exists(Path.Combine(m_oMachine.Folder, "ClassesRoot", "clsid", "{2993ae8b-e684-446b-a1c3-519c8f69a0e8}")));
+        }
+
+        /// <summary>Whether gacutil lists the assembly in its GAC.</summary>
+        private static bool InGac(string strName)
+        {
+            ProcessStartInfo oStart = new ProcessStartInfo("gacutil", "-l " + strName) { UseShellExecute = false, RedirectStandardOutput = true };
+            using (Process oProcess = Process.Start(oStart))
+                return oProcess.StandardOutput.ReadToEnd().Contains(strName + ", Version=");
+        }
+
+        [Fact]
+        public void ACRegAsmInstallsAStrongNamedAssemblyIntoTheGacAndRemovesIt_AndLeavesGacutilsRefusalInStatus()
+        {
+            Assert.False(InGac("PdfSharp.Snippets"));
+            try
+            {
+                Assert.Equal(0, Run("Galtarix.RENLETEC.ACRegAsm", Path.Combine(Bin, "PdfSharp.Snippets.dll"), "/gacutil"));
+                Assert.True(InGac("PdfSharp.Snippets"));
+                Assert.Equal(0, Run("Galtarix.RENLETEC.ACRegAsm", Path.Combine(Bin, "PdfSharp.Snippets.dll"), "/unregister", "/gacutil"));
+                Assert.False(InGac("PdfSharp.Snippets"));
+            }
+            finally
+            {
+                Process.Start("gacutil", "-u PdfSharp.Snippets").WaitForExit();   // the machine's GAC as it was
+            }
+
+            Assert.Equal(0, Run("Galtarix.RENLETEC.ACRegAsm", Path.Combine(Bin, "CabLibCom.dll"), "/gacutil"));
+            Assert.Contains("without a strong name", m_oMachine.Get(@"Software\Galtarix Image Products\Ascent Capture\3.0\Installation\RegAsm", "Status"));
         }
     }
 
