@@ -4,9 +4,8 @@
 // service utilities' (006) validation at http://localhost:<HttpPort>/ACService with the errors and
 // warnings of the enabled components, and starts those that are services (IService), with its log
 // for them (ServiceUtil), on its HTTP channel. Its installer (run by InstallUtil) enters the service
-// in the service control manager, as the service installers do on Windows.
+// in the service control manager through a ServiceInstaller, as on Windows.
 using System;
-using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Configuration.Install;
@@ -14,7 +13,6 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.InteropServices;
 using System.Runtime.Remoting;
 using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Http;
@@ -132,55 +130,11 @@ namespace Galtarix.ACService.Host
     [RunInstaller(true)]
     public class CaptureServiceInstaller : Installer
     {
-        [DllImport("advapi32.dll", SetLastError = true)]
-        private static extern IntPtr OpenSCManager(string lpMachineName, string lpDatabaseName, int dwDesiredAccess);
-
-        [DllImport("advapi32.dll", SetLastError = true)]
-        private static extern IntPtr CreateService(IntPtr hSCManager, string lpServiceName, string lpDisplayName, int dwDesiredAccess, int dwServiceType,
-            int dwStartType, int dwErrorControl, string lpBinaryPathName, string lpLoadOrderGroup, IntPtr lpdwTagId, string lpDependencies, string lpServiceStartName, string lpPassword);
-
-        [DllImport("advapi32.dll", SetLastError = true)]
-        private static extern IntPtr OpenService(IntPtr hSCManager, string lpServiceName, int dwDesiredAccess);
-
-        [DllImport("advapi32.dll", SetLastError = true)]
-        private static extern bool DeleteService(IntPtr hService);
-
-        [DllImport("advapi32.dll")]
-        private static extern bool CloseServiceHandle(IntPtr hSCObject);
-
-        private const int SC_MANAGER_CREATE_SERVICE = 2, SERVICE_ALL_ACCESS = 0xF01FF, DELETE = 0x10000;
-        private const int SERVICE_WIN32_OWN_PROCESS = 0x10, SERVICE_AUTO_START = 2, SERVICE_ERROR_NORMAL = 1;
-
-        public override void Install(IDictionary stateSaver)
+        public CaptureServiceInstaller()
         {
-            base.Install(stateSaver);
-            // The service runs as LocalSystem (no account) until the service utilities set one.
-            Manage(h => CreateService(h, CaptureService.Name, CaptureService.Name, SERVICE_ALL_ACCESS, SERVICE_WIN32_OWN_PROCESS, SERVICE_AUTO_START,
-                SERVICE_ERROR_NORMAL, typeof(CaptureService).Assembly.Location, null, IntPtr.Zero, null, null, null));
-        }
-
-        public override void Uninstall(IDictionary savedState)
-        {
-            base.Uninstall(savedState);
-            Manage(h =>
-            {
-                IntPtr hService = OpenService(h, CaptureService.Name, DELETE);
-                if (hService != IntPtr.Zero && !DeleteService(hService))
-                    hService = IntPtr.Zero;
-                return hService;
-            });
-        }
-
-        private static void Manage(Func<IntPtr, IntPtr> fnCall)
-        {
-            IntPtr hManager = OpenSCManager(null, null, SC_MANAGER_CREATE_SERVICE);
-            IntPtr hService = fnCall(hManager);
-            Win32Exception oError = hService == IntPtr.Zero ? new Win32Exception() : null;
-            if (hService != IntPtr.Zero)
-                CloseServiceHandle(hService);
-            CloseServiceHandle(hManager);
-            if (oError != null)
-                throw oError;
+            // The service runs as LocalSystem until the service utilities set an account.
+            Installers.Add(new ServiceProcessInstaller { Account = ServiceAccount.LocalSystem });
+            Installers.Add(new ServiceInstaller { ServiceName = CaptureService.Name, DisplayName = CaptureService.Name, StartType = ServiceStartMode.Automatic });
         }
     }
 }

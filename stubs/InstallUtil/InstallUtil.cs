@@ -165,7 +165,8 @@ namespace Galtarix.InstallUtil
                         throw new Win32Exception();
                     oState["entered"] = true;
                     SERVICE_DESCRIPTION oDescription = new SERVICE_DESCRIPTION { lpDescription = oInstaller.Description };
-                    ChangeServiceConfig2(hService, SERVICE_CONFIG_DESCRIPTION, ref oDescription);
+                    if (!string.IsNullOrEmpty(oDescription.lpDescription))
+                        ChangeServiceConfig2(hService, SERVICE_CONFIG_DESCRIPTION, ref oDescription);
                     Console.WriteLine("Service {0} entered.", oInstaller.ServiceName);
                 }
                 else

@@ -1,6 +1,6 @@
 /*
  * Stands in for the service control manager of advapi32.dll (used by 006's WindowsService, by the
- * ServiceController stand-in in stubs/ServiceControl and by the ACSvc host's installer). A service
+ * ServiceController stand-in in stubs/ServiceControl and by the InstallUtil stand-in). A service
  * of this machine is a program that mono-service runs. The service database is the folder
  * "services" beside the machine registry (MONO_REGISTRY_PATH, ./start: var/services): one folder
  * per service, with one file per setting (DisplayName, ImagePath, ObjectName, Description, StartType).
