@@ -74,6 +74,9 @@ Public Class CapPdfTests
             frm.SetValidateFocus()
             Assert.Same(Dialogs.Find(Of TextBox)(frm, "txtWatchedFolder"), frm.ActiveControl)
             Assert.ThrowsAny(Of Exception)(Sub() frm.Apply(rd, True))
+            ' Mono's Err keeps a raised error, for the next Catch on this thread too, until a Catch of
+            ' Visual Basic ends: clear it, as the setup host's Catch does.
+            Err.Clear()
         End Using
         Assert.False(rd.CustomProperties.ContainsKey("PDF NumericOnly"))
     End Sub

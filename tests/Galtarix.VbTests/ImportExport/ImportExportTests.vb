@@ -226,5 +226,6 @@ Public Class ImportExportTests
             Assert.StartsWith("There is no database", Assert.ThrowsAny(Of Exception)(Sub() oWork.PopFromSrc()).Message)
         End Using
         oDb.Close()
+        Err.Clear()   ' the errors raised stay in Mono's Err for the next Catch on this thread (see CapPdfTests)
     End Sub
 End Class
