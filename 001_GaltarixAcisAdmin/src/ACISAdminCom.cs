@@ -12,8 +12,8 @@ using Galtarix.ACIS.ACISConfiguration;
 namespace Galtarix.Acis.Admin
 {
 	/// <summary>
-	/// COM entry point. Every Show method except ShowCentralSiteManagerDialog ends by disposing the
-	/// profile manager, so each call works on a fresh one.
+	/// COM entry point. Every Show method except ShowCentralSiteManagerDialog disposes the profile
+	/// manager when it ends, or when its non-modal form closes, so each call works on a fresh one.
 	/// </summary>
 	[Guid("83742874-89FA-4f3b-B981-D46B1F1C256E"), ComVisible(true), ClassInterface(ClassInterfaceType.None), ProgId("ACIAdm.ACISAdminCom")]
 	public class ACISAdminCom : IACISAdminCom
@@ -42,20 +42,21 @@ namespace Galtarix.Acis.Admin
 				// Admin extensions are initialised before the form is built, because the form
 				// receives this profile manager.
 				ProfileManager.InitAdminExtensions();
-				using ( ACISSiteForm oFrm = new ACISSiteForm(ProfileManager) )
+				ACISSiteForm oFrm = new ACISSiteForm(ProfileManager);
+				if (bShowModal)
 				{
-					if (bShowModal)
+					using ( oFrm )
 					{
 						nRet = (int) oFrm.ShowDialog();
-					}
-					else
-					{
-						oFrm.Show();
-					}
 
-					// Services are notified only when the form reports a change; the value is read
-					// before the using block disposes the form.
-					ChangeNotified(oFrm.ChangeNotified);
+						// Services are notified only when the form reports a change; the value is read
+						// before the using block disposes the form.
+						ChangeNotified(oFrm.ChangeNotified);
+					}
+				}
+				else
+				{
+					ShowModeless(oFrm, () => oFrm.ChangeNotified);
 				}
 			}
 			finally
@@ -75,18 +76,19 @@ namespace Galtarix.Acis.Admin
 			{
 				ProfileManager.InitAdminExtensions();
 
-				using ( ACISProfileForm frmProf = new ACISProfileForm(ProfileManager) )
+				ACISProfileForm frmProf = new ACISProfileForm(ProfileManager);
+				if (bShowModal)
 				{
-					if (bShowModal)
+					using ( frmProf )
 					{
 						nRet = (int) frmProf.ShowDialog();
-					}
-					else
-					{
-						frmProf.Show();
-					}
 
-					ChangeNotified(frmProf.ChangeNotified);
+						ChangeNotified(frmProf.ChangeNotified);
+					}
+				}
+				else
+				{
+					ShowModeless(frmProf, () => frmProf.ChangeNotified);
 				}
 			}
 			finally
@@ -126,16 +128,17 @@ namespace Galtarix.Acis.Admin
 				}
 				else
 				{
-					using(ACISRemotePollingSettingsForm oRemoteForm = new ACISRemotePollingSettingsForm())
+					ACISRemotePollingSettingsForm oRemoteForm = new ACISRemotePollingSettingsForm();
+					if (bShowModal)
 					{
-						if (bShowModal)
+						using(oRemoteForm)
 						{
 							nRet = (int) oRemoteForm.ShowDialog();
 						}
-						else
-						{
-							oRemoteForm.Show();
-						}
+					}
+					else
+					{
+						ShowModeless(oRemoteForm, () => false);
 					}
 				}
 			}
@@ -166,16 +169,17 @@ namespace Galtarix.Acis.Admin
 
 			try
 			{
-				using(ACISBatchProcessingPollingSettingsForm oBatchStatusSettingsForm = new ACISBatchProcessingPollingSettingsForm())
+				ACISBatchProcessingPollingSettingsForm oBatchStatusSettingsForm = new ACISBatchProcessingPollingSettingsForm();
+				if (bShowModal)
 				{
-					if (bShowModal)
+					using(oBatchStatusSettingsForm)
 					{
 						nRet = (int) oBatchStatusSettingsForm.ShowDialog();
 					}
-					else
-					{
-						oBatchStatusSettingsForm.Show();
-					}
+				}
+				else
+				{
+					ShowModeless(oBatchStatusSettingsForm, () => false);
 				}
 			}
 			finally
@@ -193,18 +197,19 @@ namespace Galtarix.Acis.Admin
 			try
 			{
 				ProfileManager.InitAdminExtensions();
-				using ( ACISCentralSiteProfileForm oFrm = new ACISCentralSiteProfileForm(ProfileManager)) 
+				ACISCentralSiteProfileForm oFrm = new ACISCentralSiteProfileForm(ProfileManager);
+				if (bShowModal)
 				{
-					if (bShowModal)
+					using ( oFrm )
 					{
 						nRet = (int) oFrm.ShowDialog();
-					}
-					else
-					{
-						oFrm.Show();
-					}
 
-					ChangeNotified(oFrm.ChangeNotified);
+						ChangeNotified(oFrm.ChangeNotified);
+					}
+				}
+				else
+				{
+					ShowModeless(oFrm, () => oFrm.ChangeNotified);
 				}
 			}
 			finally
@@ -213,6 +218,25 @@ namespace Galtarix.Acis.Admin
 			}
 
 			return nRet;
+		}
+
+		/// <summary>
+		/// A non-modal form keeps the current profile manager until it closes; then services are
+		/// told of a change the form reports, and the manager is disposed. The form disposes itself.
+		/// </summary>
+		private void ShowModeless(Form oFrm, Func<bool> fnChangeNotified)
+		{
+			IAcisProfileManager oFormProfileManager = m_oProfileManager;
+			oFrm.FormClosed += delegate(object sender, FormClosedEventArgs e)
+			{
+				IAcisProfileManager oPrevious = m_oProfileManager;
+				m_oProfileManager = oFormProfileManager;
+				ChangeNotified(fnChangeNotified());
+				Cleanup();
+				m_oProfileManager = oPrevious;
+			};
+			oFrm.Show();
+			m_oProfileManager = null;
 		}
 
 		/// <summary>

@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using Galtarix.Acis.Admin;
@@ -171,6 +172,16 @@ namespace Galtarix.Tests.AcisAdmin
             Assert.Contains("\"Validation Station\" licenses to assign the profile \"Branch\"", Boxes.Messages[0]);
             Assert.Contains("these profiles route modules to them: Branch", Boxes.Messages[1]);
             Assert.Equal("Boston|1;Denver|2", Query("SELECT SiteName, ProfileID FROM AcisRemoteSite ORDER BY SiteName", "SiteName", "ProfileID"));
+        }
+
+        [Fact]
+        public void ANonModalDialogStaysOpenUntilItIsClosed()
+        {
+            Admin.ShowSiteManagerDialog(false);
+            ACISSiteForm oForm = Application.OpenForms.OfType<ACISSiteForm>().Single();
+            Assert.True(oForm.Visible);
+            oForm.Close();
+            Assert.True(oForm.IsDisposed);
         }
     }
 
