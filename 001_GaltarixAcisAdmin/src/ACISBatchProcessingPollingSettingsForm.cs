@@ -130,12 +130,12 @@ namespace Galtarix.Acis.Admin
 
 				if ((0 < nMinutes) && (0 == nRemainder)) {
 					// Exact number of minutes, just use minutes for more significant units
-					ctlBatchStatusSetting.Value = nMinutes;
+					ctlBatchStatusSetting.Value = Math.Min(nMinutes, ctlBatchStatusSetting.Maximum);
 					cboTimeUnit.SelectedIndex = 1;
 				} else {
 					// Not an exact number of minutes, set using seconds units
 					//  and 10 as the default value
-					ctlBatchStatusSetting.Value = (nInteractivePollingInterval <= 0) ? cm_nDefultPolling : nInteractivePollingInterval;
+					ctlBatchStatusSetting.Value = (nInteractivePollingInterval <= 0) ? cm_nDefultPolling : Math.Min(nInteractivePollingInterval, ctlBatchStatusSetting.Maximum);
 					cboTimeUnit.SelectedIndex = 0;
 				}
 			}
