@@ -59,6 +59,7 @@ namespace Galtarix.Acis.Admin
         private void ACISCentralSiteModuleAssignmentForm_Load(object sender, System.EventArgs e)
         {
             optOverrideRouting.Checked = m_oBatchClass.IsOverriden();
+			optRoutingOption_CheckedChanged(this, System.EventArgs.Empty);
 			chkRetainImages.Checked = m_oBatchClass.RetainImages;
 
 			switch(m_oBatchClass.RescanLocation)
