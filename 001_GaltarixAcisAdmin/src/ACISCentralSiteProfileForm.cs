@@ -165,6 +165,7 @@ namespace Galtarix.Acis.Admin
 					// still closes and the unsaved edits are lost.
 					m_oProfileManager.Refresh();
 					m_oProfileManager.UpdateProfile(m_oCurrentProfile, false);
+					NeedToNotifyServices = true;
 				}
 				catch(AcisConfigException oEx)
 				{
