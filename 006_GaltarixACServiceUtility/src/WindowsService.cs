@@ -19,6 +19,9 @@ namespace Galtarix.ACService.Utility
 	{
 		private string	m_strServiceName;
 
+		[DllImport("advapi32.dll", EntryPoint = "QueryServiceConfigW", SetLastError = true)]
+		private static extern bool QueryServiceConfig(IntPtr hService, IntPtr lpServiceConfig, int cbBufSize, out int pcbBytesNeeded);
+
 		public WindowsService(string strServiceName)
 		{
 			m_strServiceName = strServiceName;
@@ -124,8 +127,12 @@ namespace Galtarix.ACService.Utility
 			{
 				Win32InteropServices.QUERY_SERVICE_CONFIG opService = new Win32InteropServices.QUERY_SERVICE_CONFIG();
 				int size = 0;
-				if (Win32InteropServices.QueryServiceConfig(ptrService, out opService, Marshal.SizeOf(opService),out size))
+				QueryServiceConfig(ptrService, IntPtr.Zero, 0, out size);
+				int nBufSize = Math.Max(size, Marshal.SizeOf(opService));
+				IntPtr ptrConfig = Marshal.AllocHGlobal(nBufSize);
+				if (QueryServiceConfig(ptrService, ptrConfig, nBufSize, out size))
 				{
+					opService = (Win32InteropServices.QUERY_SERVICE_CONFIG)Marshal.PtrToStructure(ptrConfig, typeof(Win32InteropServices.QUERY_SERVICE_CONFIG));
 					strUserName = Marshal.PtrToStringAuto ( opService.lpServiceStartName );
 					if ( strUserName != "LocalSystem" )
 					{
@@ -152,6 +159,7 @@ namespace Galtarix.ACService.Utility
 					}
 				}
 
+				Marshal.FreeHGlobal(ptrConfig);
 				Win32InteropServices.CloseServiceHandle(ptrService);
 				Win32InteropServices.CloseServiceHandle(ptrManager);
 				return true;
