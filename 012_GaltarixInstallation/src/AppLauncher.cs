@@ -83,6 +83,7 @@ namespace Galtarix.Installation
          m_bWaitForExit = bWaitForExit;
          m_eWindowStyle = eWindowStyle;
           m_strWorkingDirectory = strWorkingDirectory;
+          m_bThreadExited = false;
 
           // With the dialog, the worker thread is started by the Load handler that Show raises, so
           // the window is visible before the program runs.
