@@ -277,7 +277,7 @@ namespace Galtarix.DBLookup
 							case "System.Single":
 							case "System.Double":
 								{
-									double	dbl = oReader.GetDouble(i);
+									double	dbl = Convert.ToDouble(oReader.GetValue(i), CultureInfo.InvariantCulture);
 									oRowNode.ElementText = string.Format(oCultInfo.NumberFormat, cm_strNumFormat, dbl);
 									break;
 								}
