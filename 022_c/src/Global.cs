@@ -11,26 +11,29 @@ namespace c
 
 
         /// <summary>
-        /// Lazy creation here takes no lock.
+        /// Lazy creation here runs under the shared mutex.
         /// </summary>
         public static ProfileData GetSharedProfile()
         {
-            if (null == profileData)
+            sm_pMutex.WaitOne();
+            try
             {
-                profileData = new ProfileData();
-                profileData.InitProfileData();
+                if (null == profileData)
+                {
+                    profileData = new ProfileData();
+                    profileData.InitProfileData();
+                }
+
+                return profileData;
             }
-            
-            return profileData;
+            finally
+            {
+                sm_pMutex.ReleaseMutex();
+            }
         }
         public static bool IsLoggedIn()
         {
-            if (null == profileData)
-            {
-                profileData = new ProfileData();
-                profileData.InitProfileData();
-            }
-            return profileData.IsCurrentlyLoggedin;
+            return GetSharedProfile().IsCurrentlyLoggedin;
         }
         public static bool IsLoggedInIncrementReferenceCount()
         {
