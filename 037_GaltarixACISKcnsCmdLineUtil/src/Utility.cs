@@ -22,7 +22,7 @@ namespace Galtarix.ACIS.KcnsCmdLineUtil
 
             using(ProfileCapture pcObject = new ProfileCapture())
             {
-                if (!bSkipLogon)
+                if (bSkipLogon)
                     pcObject.SharedUserProfileModel = false;
 
                 pcObject.InitProfileCapture();
