@@ -141,10 +141,12 @@ namespace Galtarix.ACDeployUtil
 
                     string strStatIDPath = Path.Combine(m_strServerPath, cm_strStatID);
 
-                    // Throws if the folder does not exist, so the server path must already contain
-                    // a StationID folder.
-                    Directory.Delete(strStatIDPath,
-                        recursive: true);
+                    // Any existing StationID folder is removed before it is created again.
+                    if (Directory.Exists(strStatIDPath))
+                    {
+                        Directory.Delete(strStatIDPath,
+                            recursive: true);
+                    }
 
                     Directory.CreateDirectory(strStatIDPath);
 
@@ -254,10 +256,8 @@ namespace Galtarix.ACDeployUtil
                                     {
                                         installFixNotNeeded = false;
                                         valuedata = compRegKey.GetValue(value).ToString();
-                                        // Replace is case-sensitive, even though the StartsWith
-                                        // check ignores case, so a value that differs only in case
-                                        // passes the check and is written back unchanged.
-                                        string newValData = valuedata.Replace(oldServerPath, strNewServerPath);
+                                        // The matched prefix is replaced whatever its letter case.
+                                        string newValData = strNewServerPath + valuedata.Substring(oldServerPath.Length);
                                         compRegKey.SetValue(value, newValData);
                                     }
                                 }

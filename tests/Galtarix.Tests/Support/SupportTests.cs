@@ -210,6 +210,7 @@ namespace Galtarix.Tests.Support
             Machine.Set(ProductKey, "ServerPath", @"\\OLDHOST\CaptureSV");
             Machine.Set(cm_strComponents, "C1", @"\\OLDHOST\CaptureSV\Config\ACConfig.xml");
             Machine.Set(cm_strComponents, "C2", @"C:\Program Files\Galtarix\Bin\absdb.dll");
+            Machine.Set(cm_strComponents, "C3", @"\\oldhost\capturesv\Bin\absdb.dll");
             Machine.Set(cm_strLicenceKey, "SharedLicenseServerFileUnc", @"\\OLDHOST\Licenses\lic.dat");
             string strNew = Path.Combine(Server, "new");
             Directory.CreateDirectory(Path.Combine(strNew, "StationID"));
@@ -221,6 +222,7 @@ namespace Galtarix.Tests.Support
             Assert.Equal(0, Run("Galtarix.ACDeployUtil", "/serverpath:" + strNew, "/stationid:ST9", "/sitename:Paris", "/siteid:7"));
             Assert.Equal(strNew + @"\Config\ACConfig.xml", Machine.Get(cm_strComponents, "C1"));
             Assert.Equal(@"C:\Program Files\Galtarix\Bin\absdb.dll", Machine.Get(cm_strComponents, "C2"));
+            Assert.Equal(strNew + @"\Bin\absdb.dll", Machine.Get(cm_strComponents, "C3"));
             Assert.Equal(strNew, Machine.Get(ProductKey, "ServerPath"));
             Assert.Equal(strNew, Machine.Get(cm_strServerKey, "ServerPath"));
             Assert.Equal("ST9", Machine.Get(ProductKey, "StationID"));
@@ -232,6 +234,12 @@ namespace Galtarix.Tests.Support
             Assert.Contains("Server path:  " + strNew, Output);
             Assert.Contains("Site name:    Paris", Output);
             Assert.Contains("Site ID:      7", Output);
+
+            // A server path without a StationID folder gets one.
+            string strFirst = Path.Combine(Server, "first");
+            Directory.CreateDirectory(strFirst);
+            Assert.Equal(0, Run("Galtarix.ACDeployUtil", "/serverpath:" + strFirst, "/stationid:ST1"));
+            Assert.Equal(new[] { "ST1" }, Directory.GetFiles(Path.Combine(strFirst, "StationID")).Select(Path.GetFileName));
         }
 
         [Fact]
