@@ -216,6 +216,7 @@ namespace Galtarix.AscentCapture.ReportViewer
 		/// <param name="strExportFile">Export file path.</param>
 		public void ExportToDisk(ExportFormatType eType, string strExportFile)
 		{
+			GenerateReport();
 			// Spreadsheet formats get their own options; every other format goes through the plain
 			// ExportToDisk.
 			if (eType == ExportFormatType.Excel || eType == ExportFormatType.ExcelRecord)
