@@ -1322,7 +1322,7 @@ namespace Galtarix.SAL.Server
 			try
 			{
 				formatter.Serialize(stream, o);
-				string temp = Encoding.UTF8.GetString(stream.GetBuffer());
+				string temp = Encoding.UTF8.GetString(stream.GetBuffer(), 0, (int)stream.Length);
 				// These three replacements bring every spelling of the common assembly's SOAP
 				// namespace to one form, with fixed attribute order and key token. This lets the
 				// receiving side resolve the assembly.
