@@ -825,7 +825,7 @@ namespace ROOT.GALTARIX.CAPTURE.GaltarixCapture {
                 // array must accept WorkflowAgentNotification values.
                 privColObj.CopyTo(array, index);
                 int nCtr;
-                for (nCtr = 0; (nCtr < array.Length); nCtr = (nCtr + 1)) {
+                for (nCtr = index; (nCtr < (index + privColObj.Count)); nCtr = (nCtr + 1)) {
                     array.SetValue(new WorkflowAgentNotification(((System.Management.ManagementObject)(array.GetValue(nCtr)))), nCtr);
                 }
             }
