@@ -170,8 +170,11 @@ namespace SnmpExtensionAgent
             {
                 extensionAgentKey = Registry.LocalMachine.OpenSubKey(snmpRegistryPath, true);
                 agentNumber = (string)savedState["agentNumber"];
-                extensionAgentKey.DeleteValue(agentNumber);
-                extensionAgentKey.Close();
+                if (extensionAgentKey != null)
+                {
+                    extensionAgentKey.DeleteValue(agentNumber);
+                    extensionAgentKey.Close();
+                }
 
                 // Delete the extension dll filepath in the registry.
                 ascentInfo = new AscentInfo();

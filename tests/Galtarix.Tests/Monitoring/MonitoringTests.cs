@@ -82,6 +82,16 @@ namespace Galtarix.Tests.Monitoring
             Assert.Equal(0, InstallUtil("/u"));
             Assert.Equal(new[] { "1=a", "2=b", "4=c" }, m_oMachine.Values(AgentsKey));
             Assert.DoesNotContain("Pathname", string.Join(" ", m_oMachine.Values(ProductKey)));
+
+            // With the SNMP service removed since, uninstall still removes the path.
+            using (TestLicenceServer oServer = new TestLicenceServer(false))
+            {
+                m_oMachine.Set(@"SOFTWARE\Galtarix\SALicClient", "ServerPort", oServer.Port.ToString());
+                Assert.Equal(0, InstallUtil("/unattended"));
+            }
+            Directory.Delete(Path.Combine(m_oMachine.Folder, "LocalMachine", AgentsKey.Replace('\\', '/').ToLowerInvariant()), true);
+            Assert.Equal(0, InstallUtil("/u"));
+            Assert.DoesNotContain("Pathname", string.Join(" ", m_oMachine.Values(ProductKey)));
         }
     }
 }
