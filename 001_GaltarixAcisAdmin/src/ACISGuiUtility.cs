@@ -57,29 +57,28 @@ namespace Galtarix.Acis.Admin
             DorvolinException error = null;
             // A single space joins the two parts for the log when silent; a blank line separates
             // them in the message box.
-            string str = bSilent ? " " : "\n\n";
-            int resourceId = nCode;
-            int num2 = 0;
-            string message = oRes.GetString("IDS_" + resourceId);
+            string strSeparator = bSilent ? " " : "\n\n";
+            int nInnerErr = 0;
+            string message = oRes.GetString("IDS_" + nCode);
             if (oException is DorvolinException)
             {
                 error = (DorvolinException) oException;
-                num2 = error.Error;
+                nInnerErr = error.Error;
             }
             else
             {
                 error = new DorvolinException("ACISADM", oException);
-                num2 = error.Error;
+                nInnerErr = error.Error;
             }
-            string text = message + str + error.Message;
+            string strText = message + strSeparator + error.Message;
             if (!bSilent)
             {
-                MessageBox.Show(oOwner, text, DorvolinResourceManager.ReplaceProductTokens("{ProductName} Administration"), MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                MessageBox.Show(oOwner, strText, DorvolinResourceManager.ReplaceProductTokens("{ProductName} Administration"), MessageBoxButtons.OK, MessageBoxIcon.Hand);
             }
             // The COM error text of an AcisConfigException goes only into the logged details,
             // never into the message box.
             string comError = (oException is AcisConfigException) ? (Environment.NewLine + ((AcisConfigException) oException).COMError) : string.Empty;
-            LogError(resourceId, num2, strErrLoc, message, error.Message + comError, error.StackTrace);
+            LogError(nCode, nInnerErr, strErrLoc, message, error.Message + comError, error.StackTrace);
         }
 
         /// <summary>
@@ -90,16 +89,16 @@ namespace Galtarix.Acis.Admin
         {
             if (lvw != null)
             {
-                bool flag = false;
+                bool bHasFocusOrSelection = false;
                 foreach (ListViewItem item in lvw.Items)
                 {
                     if (item.Focused || item.Selected)
                     {
-                        flag = true;
+                        bHasFocusOrSelection = true;
                         break;
                     }
                 }
-                if (!flag && (lvw.Items.Count > 0))
+                if (!bHasFocusOrSelection && (lvw.Items.Count > 0))
                 {
                     lvw.Items[0].Selected = true;
                     lvw.Items[0].Focused = true;
