@@ -933,7 +933,7 @@ namespace Galtarix.ACService.Utility
       public static extern bool ChangeServiceConfig2( IntPtr hService, int dwInfoLevel, [MarshalAs( UnmanagedType.Struct )]ref SERVICE_DESCRIPTION lpInfo );
 
       [DllImport( "advapi32.dll", EntryPoint = "QueryServiceConfigW", SetLastError = true )]
-      public static extern bool QueryServiceConfig( IntPtr hService, out QUERY_SERVICE_CONFIG pServiceConfig, int cbBufSize, out int pcbBytesNeeded );
+      public static extern bool QueryServiceConfig( IntPtr hService, IntPtr lpServiceConfig, int cbBufSize, out int pcbBytesNeeded );
 
       [DllImport( "advapi32.dll", EntryPoint = "QueryServiceConfig2W", SetLastError = true )]
       public static extern bool QueryServiceConfig2( IntPtr hService, int dwInfoLevel, [MarshalAs( UnmanagedType.Struct )]out SERVICE_DESCRIPTION lpInfo, int cbBufSize, out int pcbBytesNeeded );

@@ -19,9 +19,6 @@ namespace Galtarix.ACService.Utility
 	{
 		private string	m_strServiceName;
 
-		[DllImport("advapi32.dll", EntryPoint = "QueryServiceConfigW", SetLastError = true)]
-		private static extern bool QueryServiceConfig(IntPtr hService, IntPtr lpServiceConfig, int cbBufSize, out int pcbBytesNeeded);
-
 		public WindowsService(string strServiceName)
 		{
 			m_strServiceName = strServiceName;
@@ -127,10 +124,10 @@ namespace Galtarix.ACService.Utility
 			{
 				Win32InteropServices.QUERY_SERVICE_CONFIG opService = new Win32InteropServices.QUERY_SERVICE_CONFIG();
 				int size = 0;
-				QueryServiceConfig(ptrService, IntPtr.Zero, 0, out size);
+				Win32InteropServices.QueryServiceConfig(ptrService, IntPtr.Zero, 0, out size);
 				int nBufSize = Math.Max(size, Marshal.SizeOf(opService));
 				IntPtr ptrConfig = Marshal.AllocHGlobal(nBufSize);
-				if (QueryServiceConfig(ptrService, ptrConfig, nBufSize, out size))
+				if (Win32InteropServices.QueryServiceConfig(ptrService, ptrConfig, nBufSize, out size))
 				{
 					opService = (Win32InteropServices.QUERY_SERVICE_CONFIG)Marshal.PtrToStructure(ptrConfig, typeof(Win32InteropServices.QUERY_SERVICE_CONFIG));
 					strUserName = Marshal.PtrToStringAuto ( opService.lpServiceStartName );
