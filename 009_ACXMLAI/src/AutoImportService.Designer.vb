@@ -7,6 +7,10 @@ Partial Class AutoImportService
         If disposing AndAlso Not m_oAscView Is Nothing Then
             m_oAscView.Dispose()
         End If
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
     End Sub
 
     'Required by the Component Designer
