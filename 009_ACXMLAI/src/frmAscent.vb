@@ -115,10 +115,14 @@ Friend Class frmAscent
     Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
         MyBase.OnFormClosing(e)
 
-        My.Settings.Left = Me.Left
-        My.Settings.Top = Me.Top
-        My.Settings.Width = Me.Width
-        My.Settings.Height = Me.Height
+        Dim bounds As Rectangle = Me.Bounds
+        If Me.WindowState <> FormWindowState.Normal Then
+            bounds = Me.RestoreBounds
+        End If
+        My.Settings.Left = bounds.Left
+        My.Settings.Top = bounds.Top
+        My.Settings.Width = bounds.Width
+        My.Settings.Height = bounds.Height
         My.Settings.WindowState = Me.WindowState
 
         ' While a batch runs the close is refused. RequestCancel stops the import and issues Close
@@ -309,6 +313,7 @@ Friend Class frmAscent
     End Sub
 
     Private Sub FinalCleanup()
+        m_oTimer.Dispose()
         DisposeLimitedResources()
         Utilities.CleanupSecurityBoost()
     End Sub
