@@ -378,7 +378,7 @@ Module Application
         m_strStationID = AscentInfo.StationID
         m_strAscentLocalPath = AscentInfo.LocalPath
 
-        If m_strServerPath = "" Or m_strExePath = "" Or m_strStationID = "" Then
+        If m_strServerPath = "\" Or m_strExePath = "\" Or m_strStationID = "" Then
             Throw New InvalidOperationException(My.Resources.strRegistryError)
         End If
     End Sub
