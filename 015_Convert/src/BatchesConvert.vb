@@ -256,7 +256,7 @@ Class BatchesConvert
             ' replaces its ByRef argument with the destination database, so this close and release
             ' act on the destination. After a failure, ConvertDB has already closed and released
             ' the destination and oKdoDb is still the source.
-            If m_oOldBatchDatabaseFactory.IsCloseDatabaseAfterConvert() Then
+            If bRetVal OrElse m_oOldBatchDatabaseFactory.IsCloseDatabaseAfterConvert() Then
                 oKdoDb.Close()
             End If
             If Marshal.IsComObject(oKdoDb) Then Marshal.ReleaseComObject(oKdoDb)
@@ -342,6 +342,7 @@ Class BatchesConvert
                     Try
                         ' Only the first BatchDef row for this published definition is updated.
                         If Not oRs.EOF Then
+                            oRs.Edit()
                             oRs.FieldValue(cm_strCentralSiteImageDir) = strImgDirCopy
                             oRs.Update()
                         End If
@@ -356,6 +357,7 @@ Class BatchesConvert
             If m_oOldBatchDatabaseFactory.IsCloseDatabaseAfterConvert() Then
                 oSourceDb.Close()
             End If
+            If Marshal.IsComObject(oSourceDb) Then Marshal.ReleaseComObject(oSourceDb)
             ' This hands the destination back through the ByRef argument, and the caller's close
             ' and release then apply to it.
             oSourceDb = oDestination
@@ -520,7 +522,7 @@ Class BatchesConvert
     ''' This removes the new-system files for one batch ID.
     ''' </summary>
     Private Sub CleanupBatchFiles(ByVal lBatchID As Integer)
-        Dim oBatchDB As New Galtarix.IKdoLib.KdoDatabase
+        Dim oBatchDB As Galtarix.IKdoLib.KdoDatabase = Nothing
         
         Try
             oBatchDB = New Galtarix.IKdoLib.KdoDatabase
