@@ -12,7 +12,7 @@ Public Class clsCAPIni
 	Private Shared Function WritePrivateProfileString(ByVal lpApplicationName As IntPtr, ByVal lpKeyName As IntPtr, ByVal lpString As IntPtr, ByVal lpFileName As String) As Integer
 	End Function
 	<DllImport("kernel32", EntryPoint:="GetPrivateProfileSection", CharSet:=CharSet.Unicode)> _
-	Private Shared Function GetPrivateProfileSection(ByVal lpAppName As String, ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+	Private Shared Function GetPrivateProfileSection(ByVal lpAppName As String, <Out()> ByVal lpReturnedString() As Char, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 	End Function
 	Private Const MAX_BUFFER_SIZE As Short = 1024
 	
@@ -21,16 +21,15 @@ Public Class clsCAPIni
 		'strSection     - Name of section
 		'strFile        - Full pathname of INI file
 		
-        Dim strBuf As New StringBuilder(MAX_BUFFER_SIZE)
+        Dim chrBuf(MAX_BUFFER_SIZE - 1) As Char
 
         ' Flush first so the read sees the file's current contents, not a cached copy from an
         ' earlier read.
         CAPIniCacheClear(strFile)
-        ' The return value is ignored, and the buffer holds 1024 characters, so a longer section
-        ' comes back cut short.
-        GetPrivateProfileSection(strSection, strBuf, strBuf.Capacity, strFile)
+        ' The buffer holds 1024 characters, so a longer section comes back cut short.
+        Dim lngLen As Integer = GetPrivateProfileSection(strSection, chrBuf, chrBuf.Length, strFile)
 
-        Return strBuf.ToString()
+        Return New String(chrBuf, 0, lngLen)
 	End Function
 	
 	Public Function CAPIniIntegerGet(ByVal strSection As String, ByVal strKey As String, ByVal strFile As String, ByVal lDefault As Integer) As Integer
