@@ -13,12 +13,13 @@ Friend Class frmSelect
         Me.Hide()
     End Sub
 
-    Protected Overrides Sub OnActivated(ByVal e As System.EventArgs)
-        MyBase.OnActivated(e)
-        ' Activated also fires each time the dialog regains focus, so any tick already set is
-        ' cleared then too.
-        m_bStats = False
-        chkSkipOption.Checked = False
+    Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
+        MyBase.OnVisibleChanged(e)
+        ' Reset once each time the dialog is shown, not each time it regains focus.
+        If Me.Visible Then
+            m_bStats = False
+            chkSkipOption.Checked = False
+        End If
     End Sub
 
     Public ReadOnly Property Stats() As Boolean
