@@ -20,7 +20,7 @@ Public Class CollectionAdapter
 			a = Nothing
 		End If
 
-		collection.Add(Item, CStr(Key), b, a)
+		collection.Add(Item, If(TypeOf Key Is System.Reflection.Missing, Nothing, CStr(Key)), b, a)
 	End Sub
 
 	Public Function Count() As Integer Implements Galtarix.VBA.Interop._Collection.Count
