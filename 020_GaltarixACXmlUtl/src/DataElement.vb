@@ -103,7 +103,9 @@ Public Class DataElement
 			Dim coll As New System.Collections.Generic.List(Of IDataElement)
 			Dim oNodeList As XmlNodeList = m_oXmlElement.ChildNodes
 
-			For Each typedNode As XmlElement In oNodeList
+			For Each oNode As XmlNode In oNodeList
+				If Not TypeOf oNode Is XmlElement Then Continue For
+				Dim typedNode As XmlElement = CType(oNode, XmlElement)
 				Dim newDE As New DataElement
 				newDE.Init(m_oXmlDoc, typedNode)
 				coll.Add(newDE)
@@ -118,7 +120,9 @@ Public Class DataElement
 			Dim coll As New CollectionAdapter
 			Dim oNodeList As XmlNodeList = m_oXmlElement.ChildNodes
 
-			For Each typedNode As XmlElement In oNodeList
+			For Each oNode As XmlNode In oNodeList
+				If Not TypeOf oNode Is XmlElement Then Continue For
+				Dim typedNode As XmlElement = CType(oNode, XmlElement)
 				Dim newDE As New DataElement
 				newDE.Init(m_oXmlDoc, typedNode)
 				coll.Add(newDE)
@@ -212,8 +216,15 @@ Public Class DataElement
 	End Function
 
 	Function FindChildElementByAttribute(ByVal strElementName As String, ByVal strAttributeName As String, ByVal strValue As String) As IDataElement Implements IDataElement.FindChildElementByAttribute
-		Dim strXPath As String = strElementName & "[@" & strAttributeName & "=""" & strValue & """]"
+		Dim strXPath As String = strElementName & "[@" & strAttributeName & "=" & XPathLiteral(strValue) & "]"
 		Return FindChildElementByName(strXPath)
+	End Function
+
+	Private Shared Function XPathLiteral(ByVal strValue As String) As String
+		If strValue Is Nothing Then strValue = String.Empty
+		If Not strValue.Contains("""") Then Return """" & strValue & """"
+		If Not strValue.Contains("'") Then Return "'" & strValue & "'"
+		Return "concat(""" & strValue.Replace("""", """, '""', """) & """)"
 	End Function
 
 	Function FindChildElementsByName(ByVal strElementName As String) As System.Collections.Generic.List(Of DataElement)
