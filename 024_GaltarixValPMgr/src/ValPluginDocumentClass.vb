@@ -152,7 +152,7 @@ Friend Class ValPluginDocumentClass
             ' If the collection doesn't have an index field
             ' affinity, or if it does and the index fields match,
             ' then we're OK
-            If String.IsNullOrEmpty(strIndexField) Or (strIndexField = oController.IndexField) Then
+            If (lEvent And oPluginData.RuntimeEventsCaught) <> kVBFalse AndAlso (String.IsNullOrEmpty(strIndexField) Or (strIndexField = oController.IndexField)) Then
                 Return True
             End If
 

@@ -147,6 +147,9 @@ Public Class ValPMgrTests
             Assert.True(oController.CatchesRuntimeEvent(DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventPostField))
             oController.IndexField = "Other"
             Assert.False(oController.CatchesRuntimeEvent(DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventPostField))
+            ' Names catches another event on this field, Numbers this event on another field.
+            oController.IndexField = "Name"
+            Assert.False(oController.CatchesRuntimeEvent(DorvolinValPluginRuntimeEvent.DorvolinValPlugRuntimeEventPostField))
             Assert.Empty(TestRuntimePlugin.Calls)
         End Using
     End Sub
