@@ -124,6 +124,7 @@ Public Class Axis
         ' that value instead.
         If dMinValue = dMaxValue Then
             Minimum = 0
+            If dMinValue > 0 Then dMinValue = 0
         Else
             Minimum = dMinValue
         End If
@@ -154,8 +155,9 @@ Public Class Axis
 
         ' For a range such as 0.005, the digits after "." give a length of 3, so the search starts
         ' at 10^-3 and steps up towards 10^0. For a range of 250 it starts at 10^2 and steps down.
-        If Math.Abs(Me.Range) < 1 And CStr(Me.Range).IndexOf(".") > 0 Then
-            nNumberOfDigits = CStr(Me.Range).Substring(CStr(Me.Range).IndexOf(".") + 1).Length * -1
+        Dim strRange As String = Me.Range.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        If Math.Abs(Me.Range) < 1 And strRange.IndexOf(".") > 0 Then
+            nNumberOfDigits = strRange.Substring(strRange.IndexOf(".") + 1).Length * -1
             nNumberOfDigitsStep = 1
         End If
 
@@ -433,6 +435,7 @@ Partial Public Class LineGraph
         oFormat.Alignment = StringAlignment.Center
 
         e.Graphics.DrawString(YTitle, Font, Brushes.Black, m_rectYTitle, oFormat)
+        oFormat.Dispose()
         ' Points and legends below are in control coordinates, so the title transform must be
         ' cleared first.
         e.Graphics.ResetTransform()
@@ -490,7 +493,12 @@ Partial Public Class LineGraph
         ReDim arrMsrRect(1)
         arrMsrRect = oGraphics.MeasureCharacterRanges(strText, Font, rectText, oFormat)
 
-        Return arrMsrRect(0).GetBounds(oGraphics)
+        Dim rectResult As RectangleF = arrMsrRect(0).GetBounds(oGraphics)
+        For Each oRegion As Region In arrMsrRect
+            oRegion.Dispose()
+        Next
+
+        Return rectResult
     End Function
 
     Private Function MeasureString(ByVal strText As String) As SizeF
@@ -594,6 +602,8 @@ Partial Public Class LineGraph
             oGraphics.DrawLine(Pens.Black, fX, m_rectGraph.Bottom, fX, m_rectGraph.Bottom + cm_nTickLength)
             oGraphics.DrawString(arrXAxisValues(nIdx), Font, Brushes.Black, rectLabel, m_oCenteredFormat)
         Next
+
+        oFormat.Dispose()
     End Sub
 
     Private Sub DrawYAxis(ByVal oGraphics As Graphics)
