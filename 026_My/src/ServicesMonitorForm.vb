@@ -130,12 +130,17 @@ Public Class ServicesMonitorForm
             lstServices.CheckBoxes = True
         Else
 
+            Dim bFound As Boolean = False
             For Each cFoundItem As ListViewItem In cFoundItems
-                oAscentService = DirectCast((cFoundItem), ServiceItem)
-                If oAscentService.IsSame(strName, strHost) Then
+                If DirectCast((cFoundItem), ServiceItem).IsSame(strName, strHost) Then
+                    oAscentService = DirectCast((cFoundItem), ServiceItem)
+                    bFound = True
                     Exit For
                 End If
             Next
+            If Not bFound Then
+                lstServices.Items.Add(oAscentService)
+            End If
         End If
 
         Debug.WriteLine(strName & " " & nBatchesCompleted & " (" & nUpTimeTicks & " ticks)")
@@ -166,6 +171,7 @@ Public Class ServicesMonitorForm
             If Not oKey Is Nothing Then
                 strConfigFile = IO.Path.Combine(CStr(oKey.GetValue("ServerPath")), "Config")
                 strConfigFile = IO.Path.Combine(strConfigFile, "ACConfig.xml")
+                oKey.Close()
             End If
         End If
 
@@ -211,12 +217,19 @@ Public Class ServicesMonitorForm
             ' returns and causes UpdateServices to be called again
             timerUpdateServices.Enabled = False
 
-            UpdateServices()
-
-            ' After the first poll the timer fires every second so the elapsed-time label ticks;
-            ' the 60-second check above still decides when hosts are polled.
-            timerUpdateServices.Interval = 1000
-            timerUpdateServices.Enabled = True
+            Try
+                UpdateServices()
+            Finally
+                ' After the first poll the timer fires every second so the elapsed-time label ticks;
+                ' the 60-second check above still decides when hosts are polled.
+                If Not (m_bDisposed) Then
+                    timerUpdateServices.Interval = 1000
+                    timerUpdateServices.Enabled = True
+                End If
+            End Try
+            If m_bDisposed Then
+                Return
+            End If
         End If
 
         tsFromLastUpdate = DateTime.Now - m_dtmLastUpdate
@@ -230,6 +243,7 @@ Public Class ServicesMonitorForm
         If m_lUpdateCount = 0 And m_strHosts.Count = 0 Then
             MessageBox.Show(Me, "Monitoring has not been installed." & Environment.NewLine & "Run Install_Monitoring.cmd on stations with services you want to monitor.", Me.Text)
             Me.Close()
+            Return
         End If
 
         m_dtmLastUpdate = DateTime.Now
