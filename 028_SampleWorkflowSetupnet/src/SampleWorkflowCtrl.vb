@@ -17,7 +17,7 @@ Partial Public Class SampleWorkflowCtrl
 #Region "Module functions"
     Private m_oApp As AdminApplication
     ''' <summary>
-    ''' One dialog is created with the control and reused, so it must get the application before it
+    ''' A fresh dialog is created each time it is opened, so it must get the application before it
     ''' is shown.
     ''' </summary>
     Private m_oWorkflowAgentSetup As WorkflowAgentSetup = New WorkflowAgentSetup()
@@ -49,6 +49,9 @@ Partial Public Class SampleWorkflowCtrl
             ' never cancelled.
             Case 15
                 If vArgument = "NET Workflow Agent Test Menu" Then
+                    m_oWorkflowAgentSetup.Dispose()
+                    m_oWorkflowAgentSetup = New WorkflowAgentSetup()
+                    m_oWorkflowAgentSetup.SetApp(m_oApp)
                     m_oWorkflowAgentSetup.ShowDialog(Me)
                 End If
         End Select
