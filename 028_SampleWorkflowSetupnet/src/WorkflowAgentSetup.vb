@@ -99,7 +99,7 @@ Partial Friend Class WorkflowAgentSetup
                 SliderConfidence.Value = CInt(Math.Abs(lConfidence))
                 ' The sign picks the option and the absolute value sets the slider, so "-80" shows
                 ' 80% with the slider disabled.
-                If lConfidence >= 0 Then
+                If Not strConfidence.TrimStart().StartsWith("-", System.StringComparison.Ordinal) Then
                     lblConfidence.Enabled = True
                     SliderConfidence.Enabled = True
                     OptSkipManual.Checked = True

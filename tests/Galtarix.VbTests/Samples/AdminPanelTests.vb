@@ -64,7 +64,8 @@ Public Class AdminPanelTests
     Public Sub TheDialogShowsTheStoredChoiceAndCancelKeepsIt()
         Dim oApp As AdminApplication = Invoices()
         oApp.ActiveBatchClass.CustomStorageString(Setting) = "-70"
-        Fire(Workflow(oApp), 15, WorkflowMenu,
+        Dim oCtrl As Object = Workflow(oApp)
+        Fire(oCtrl, 15, WorkflowMenu,
             Sub(f)
                 Assert.True(Dialogs.Find(Of RadioButton)(f, "OptManuallyValidate").Checked)
                 Assert.Equal(70, Dialogs.Find(Of TrackBar)(f, "SliderConfidence").Value)
@@ -80,6 +81,15 @@ Public Class AdminPanelTests
                 Assert.True(Dialogs.Find(Of RadioButton)(f, "OptSkipManual").Checked)
                 Assert.Equal("60%", Dialogs.Find(Of Label)(f, "lblConfidence").Text)
                 Assert.True(Dialogs.Find(Of TrackBar)(f, "SliderConfidence").Enabled)
+                Dialogs.Find(Of Button)(f, "cmdCancel").PerformClick()
+            End Sub)
+
+        ' Always validate at 0 %, shown again by the control whose dialog was cancelled above.
+        oApp.ActiveBatchClass.CustomStorageString(Setting) = "-0"
+        Fire(oCtrl, 15, WorkflowMenu,
+            Sub(f)
+                Assert.True(Dialogs.Find(Of RadioButton)(f, "OptManuallyValidate").Checked)
+                Assert.Equal(0, Dialogs.Find(Of TrackBar)(f, "SliderConfidence").Value)
                 Dialogs.Find(Of Button)(f, "cmdCancel").PerformClick()
             End Sub)
     End Sub
