@@ -27,7 +27,7 @@ Public Class CollectionAdapter
         If TypeOf vBefore Is System.Reflection.Missing Then vBefore = Nothing
         If TypeOf vAfter Is System.Reflection.Missing Then vAfter = Nothing
 
-        collection.Add(Item, CStr(Key), vBefore, vAfter)
+        collection.Add(Item, If(TypeOf Key Is System.Reflection.Missing, Nothing, CStr(Key)), vBefore, vAfter)
 
     End Sub
 
