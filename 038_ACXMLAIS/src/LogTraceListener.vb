@@ -446,7 +446,7 @@ Public Class LogTraceListener
         ' Accepts / or -, an optional colon, then either a quoted value, which may contain
         ' spaces, or text up to the next space. Example: /l:"C:\My Logs\a.txt" yields C:\My
         ' Logs\a.txt. Matching ignores case.
-        strPattern = String.Format("[/-]{0}:?(""(?<parameter>.*?)""|(?<parameter>[^ ]*))", strOption)
+        strPattern = String.Format("(?<!\S)[/-]{0}:?(""(?<parameter>.*?)""|(?<parameter>[^ ]*))", strOption)
         Dim oRegex As Regex
         oRegex = New Regex(strPattern, RegexOptions.IgnoreCase)
         Dim oMatch As Match
