@@ -20,7 +20,7 @@ Friend Class DbValConnection : Implements IDisposable
 
     Private Const cm_lAccessPwdLen As Integer = 14
 
-    Private Shared csm_strConnectionString As String
+    Private m_strConnectionString As String
     Private m_eType As modEnums.DorvolinDbType = DorvolinDbType.DorvolinDbTypeAccess
     Private m_strName As String
     Private m_strWorkgroup As String
@@ -135,7 +135,7 @@ Friend Class DbValConnection : Implements IDisposable
             ' Example: name "orders.mdb" and user "Admin" give
             ' "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=orders.mdb;Mode=Read;User
             ' ID=Admin".
-            csm_strConnectionString = String.Format("Provider=Microsoft.Jet.OLEDB.4.0;" &
+            m_strConnectionString = String.Format("Provider=Microsoft.Jet.OLEDB.4.0;" &
             "Data Source={0};" &
             "Mode=Read;" &
             "User ID={1}", m_strName, m_strUserName)
@@ -143,27 +143,27 @@ Friend Class DbValConnection : Implements IDisposable
             ' Workgroup and password are appended only when non-empty, so empty values leave
             ' the keys out rather than sending blank ones.
             If Not String.IsNullOrEmpty(m_strWorkgroup) Then
-                csm_strConnectionString = csm_strConnectionString & ";Jet OLEDB:System Database=" & m_strWorkgroup
+                m_strConnectionString = m_strConnectionString & ";Jet OLEDB:System Database=" & m_strWorkgroup
             End If
             If Not String.IsNullOrEmpty(m_strPassword) Then
-                csm_strConnectionString = csm_strConnectionString & ";Password=" & m_strPassword
+                m_strConnectionString = m_strConnectionString & ";Password=" & m_strPassword
             End If
         Else ' Reserved for ODBC type databases (SQLServer, Oracle, etc.)
             dbFactory = System.Data.Odbc.OdbcFactory.Instance
 
             ' Example: DSN "Sales", user "u", password "p" give "DSN=Sales;uid=u;pwd=p".
-            csm_strConnectionString = "DSN=" & m_strName
+            m_strConnectionString = "DSN=" & m_strName
             If Not String.IsNullOrEmpty(m_strUserName) Then
-                csm_strConnectionString = csm_strConnectionString & ";uid=" & m_strUserName
+                m_strConnectionString = m_strConnectionString & ";uid=" & m_strUserName
             End If
             If Not String.IsNullOrEmpty(m_strPassword) Then
-                csm_strConnectionString = csm_strConnectionString & ";pwd=" & m_strPassword
+                m_strConnectionString = m_strConnectionString & ";pwd=" & m_strPassword
             End If
         End If
 
         ' The connection is only created here, not opened.
         dbConnection = dbFactory.CreateConnection()
-        dbConnection.ConnectionString = csm_strConnectionString
+        dbConnection.ConnectionString = m_strConnectionString
     End Sub
 
     Public Sub LoadTables(ByRef oTableCollection As Dictionary(Of String, DbValTable))
@@ -286,7 +286,7 @@ Friend Class DbValConnection : Implements IDisposable
         Try
             ' Reuses the connection string the constructor built, which here is always the DSN
             ' form.
-            dbADOConnection.ConnectionString = csm_strConnectionString
+            dbADOConnection.ConnectionString = m_strConnectionString
             dbADOConnection.Open()
             bConnectionOpen = True
 
