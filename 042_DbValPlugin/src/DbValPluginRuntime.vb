@@ -68,9 +68,11 @@ Try_Handler:
         Catch e As Exception
             'copied from pl 5 dll (had additional exception mgmt there)
             Dim ee = New DbvError(m_oRuntimeData.Name, e.Message, True)
+            Dim eeResult = ee.ShowDialog
+            ee.Dispose()
             ' There is no retry limit; the loop lasts until the user picks something other than
             ' Retry.
-            If Windows.Forms.DialogResult.Retry = ee.ShowDialog Then
+            If Windows.Forms.DialogResult.Retry = eeResult Then
                 GoTo Try_Handler
             End If
           
@@ -266,14 +268,18 @@ Try_Handler:
             Case DorvolinDbValMultipleMatch.DorvolinDbValMultipleMatchChoose
                 Dim frmChoose As DbvMulti
                 frmChoose = New DbvMulti
-                ' Cancel returns False and leaves every index field as it was.
-                If DialogResult.OK = frmChoose.ShowForm(m_oValidation.Name, dataTable) Then
-                    FillIndexFields(frmChoose.SelectedRow)
-                    Return True
-                Else
-                    Dim tmpOps As String = My.Resources.Resources.strUserCancel
-                    Return False
-                End If
+                Try
+                    ' Cancel returns False and leaves every index field as it was.
+                    If DialogResult.OK = frmChoose.ShowForm(m_oValidation.Name, dataTable) Then
+                        FillIndexFields(frmChoose.SelectedRow)
+                        Return True
+                    Else
+                        Dim tmpOps As String = My.Resources.Resources.strUserCancel
+                        Return False
+                    End If
+                Finally
+                    frmChoose.Dispose()
+                End Try
 
             Case DorvolinDbValMultipleMatch.DorvolinDbValMultipleMatchRemainOnField
                 m_oRuntimeData.ErrorMessage = String.Format(My.Resources.Resources.strMultipleMatch, m_oValidation.LookupTable.MatchColumn)
@@ -388,15 +394,15 @@ Try_Handler:
                         Dim nValue As Double
                         nValue = 0
                         ' Invariant parsing is tried first, then the current culture. "1,234.5"
-                        ' gives 1234.5, printed with the current UI culture's separators.
+                        ' gives 1234.5, printed with the current culture's separators.
                         If Double.TryParse(columnSubElement.ElementText, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture.NumberFormat, nValue) Then
                             ' The same text goes into the row and into the XML, so both stay
                             ' consistent.
-                            row(strName) = nValue.ToString(Globalization.CultureInfo.CurrentUICulture.NumberFormat)
-                            columnSubElement.ElementText = nValue.ToString(Globalization.CultureInfo.CurrentUICulture.NumberFormat)
+                            row(strName) = nValue.ToString(Globalization.CultureInfo.CurrentCulture.NumberFormat)
+                            columnSubElement.ElementText = nValue.ToString(Globalization.CultureInfo.CurrentCulture.NumberFormat)
                         ElseIf Double.TryParse(columnSubElement.ElementText, nValue) Then
-                            row(strName) = nValue.ToString(Globalization.CultureInfo.CurrentUICulture.NumberFormat)
-                            columnSubElement.ElementText = nValue.ToString(Globalization.CultureInfo.CurrentUICulture.NumberFormat)
+                            row(strName) = nValue.ToString(Globalization.CultureInfo.CurrentCulture.NumberFormat)
+                            columnSubElement.ElementText = nValue.ToString(Globalization.CultureInfo.CurrentCulture.NumberFormat)
                         Else
                             ' Text that fails both parses is kept as is and not written back to
                             ' the XML.
