@@ -509,6 +509,7 @@ Friend Class DbValidation
       If (m_eMode = DorvolinDbValMode.DorvolinDbValModeRuntime) Then
         m_oLookupTable = New DbValTable
         m_oLookupTable.Name = strTableName
+        m_oLookupTable.Owner = oTableElement.GetStringAttribute(m_strXmlTableOwner)
       Else
         ' During setup we will be populating existing table
         If Not m_oTables.TryGetValue(strTableName, m_oLookupTable) Then
@@ -530,6 +531,8 @@ Friend Class DbValidation
             If (m_eMode = DorvolinDbValMode.DorvolinDbValModeRuntime) Then
               oNewColumn = New DbValColumn
               oNewColumn.Name = strColumnName
+              oNewColumn.IsNumeric = .GetBooleanAttribute(m_strXmlIsNumeric, False)
+              oNewColumn.IsDate = .GetBooleanAttribute(m_strXmlIsDate, False)
               ' Add throws ArgumentException on a repeated column name. The inner handler does not
               ' catch it, so the whole load fails and the lookup table is cleared.
               m_oLookupTable.Columns.Add(strColumnName, oNewColumn)
