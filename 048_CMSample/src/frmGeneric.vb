@@ -55,7 +55,7 @@ Friend Class frmGeneric
             Dim lIndex As Integer
             lIndex = cmbState.SelectedIndex
             If lIndex < 0 Then ' if nothing called, set to top of combobox
-                lIndex = cmbState.Top
+                lIndex = 0
             End If
             ' close document if document is open
 
