@@ -21,9 +21,11 @@ Public Class CustomStatusStripRenderer
     ''' of the rectangle are used.
     ''' </summary>
     Private Sub Draw3DBorder(ByVal g As Graphics, ByVal rect As Rectangle)
-        g.DrawLine(New Pen(borderColor1), rect.X, rect.Y, rect.X + rect.Width, rect.Y)
-        g.DrawLine(New Pen(borderColor2), rect.X, rect.Y + 1, rect.X + rect.Width, rect.Y + 1)
-        g.DrawLine(New Pen(borderColor3), rect.X, rect.Y + 2, rect.X + rect.Width, rect.Y + 2)
+        Using p1 As New Pen(borderColor1), p2 As New Pen(borderColor2), p3 As New Pen(borderColor3)
+            g.DrawLine(p1, rect.X, rect.Y, rect.X + rect.Width, rect.Y)
+            g.DrawLine(p2, rect.X, rect.Y + 1, rect.X + rect.Width, rect.Y + 1)
+            g.DrawLine(p3, rect.X, rect.Y + 2, rect.X + rect.Width, rect.Y + 2)
+        End Using
     End Sub
 
     Protected Overrides Sub OnRenderToolStripBorder(ByVal e As System.Windows.Forms.ToolStripRenderEventArgs)
