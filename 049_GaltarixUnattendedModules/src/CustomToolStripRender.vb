@@ -17,7 +17,9 @@ Public Class CustomToolStripRender
         Dim stripSeparator = DirectCast(e.Item, ToolStripSeparator)
         ' Fills the whole current clip region, not just the separator bounds, before the base line
         ' is drawn.
-        e.Graphics.FillRegion(New SolidBrush(stripSeparator.BackColor), e.Graphics.Clip)
+        Using separatorBrush As New SolidBrush(stripSeparator.BackColor)
+            e.Graphics.FillRegion(separatorBrush, e.Graphics.Clip)
+        End Using
         MyBase.OnRenderSeparator(e)
     End Sub
 
@@ -25,7 +27,9 @@ Public Class CustomToolStripRender
         ' Every item rendered here must be a ToolStripMenuItem; any other item type throws on this
         ' cast.
         Dim menuItem As ToolStripMenuItem = DirectCast(e.Item, ToolStripMenuItem)
-        e.Graphics.FillRectangle(New SolidBrush(menuItem.BackColor), e.Graphics.VisibleClipBounds)
+        Using menuItemBrush As New SolidBrush(menuItem.BackColor)
+            e.Graphics.FillRectangle(menuItemBrush, e.Graphics.VisibleClipBounds)
+        End Using
         MyBase.OnRenderMenuItemBackground(e)
     End Sub
 End Class
