@@ -56,9 +56,22 @@ Public Class ListLogTraceListener
                         sLogFileName,
                         True,
                         Encoding.Unicode)
+                logFileWriter.AutoFlush = True
             End If
         End Set
     End Property
+
+    Public Overrides Sub Close()
+        Batch = Nothing
+        MyBase.Close()
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            Batch = Nothing
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
 
     Public Overrides Sub Write(ByVal message As String)
         ' A fragment starting with "DefaultSource" is dropped only when it would begin a line, so
