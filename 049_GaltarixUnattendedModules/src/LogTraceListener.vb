@@ -18,12 +18,13 @@ Public NotInheritable Class LogTraceListener
         ' When logs would go to the per-user data folder, they go to a Logs folder under the
         ' LocalPath registry value instead. The constructor throws if that key is missing.
         If LogFileLocation.LocalUserApplicationDirectory = Me.Location Then
-            Me.CustomLocation = String.Format(
-                    "{0}\Logs",
-                    Registry.LocalMachine.OpenSubKey(
-                            "SOFTWARE\Galtarix Image Products\Ascent Capture\3.0").
-                            GetValue("LocalPath")
-            )
+            Using key As RegistryKey = Registry.LocalMachine.OpenSubKey(
+                            "SOFTWARE\Galtarix Image Products\Ascent Capture\3.0")
+                Me.CustomLocation = String.Format(
+                        "{0}\Logs",
+                        key.GetValue("LocalPath")
+                )
+            End Using
         End If
 
         ' A two-digit year and month suffix gives each month its own log file.
