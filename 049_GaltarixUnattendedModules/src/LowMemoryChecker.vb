@@ -131,14 +131,14 @@ MEMLIMIT:
         Dim nDelay As Short
         Dim proc_name As String
         Dim mhandle As Integer
-        Dim CFN, nSize As Short
+        Dim CFN As Integer, nSize As Short
 
         ' If the read fails, sDelay stays Nothing, which is not numeric, so the 120 second default
         ' applies.
         On Error GoTo DELAY
         sDelay = AppRegistry("RespawnDelay")
 DELAY:
-        ' From here on, any error jumps to the end and no restart process is started.
+        ' From here on, any error jumps to the end, is logged, and no restart process is started.
         On Error GoTo RESPAWN
         If IsNumeric(sDelay) Then
             nDelay = CType(sDelay, Short)
@@ -168,8 +168,10 @@ DELAY:
                     Command()
         End If
         ' ReSpawn runs hidden, and this call does not wait for it.
-        CFN = CShort(Shell(proc_name, AppWinStyle.Hide, False))
+        CFN = Shell(proc_name, AppWinStyle.Hide, False)
+        Exit Sub
 RESPAWN:
+        My.Application.Log.WriteEntry(Err.Description, System.Diagnostics.TraceEventType.Error)
     End Sub
 
     Private Function CalculatePercentage(ByVal lNumerator As Long, ByVal lDenominator As Long) As Long
