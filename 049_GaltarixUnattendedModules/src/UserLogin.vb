@@ -46,10 +46,10 @@ Public Class UserLogin
     Public Sub New()
         Dim newMatch As Match
         ' Use the command line syntax to extract the userid and password.
-        newMatch = Regex.Match(Command(), "[/-]u:""?(?<userid>\b(\w+|\s*)+\b)""?", RegexOptions.IgnoreCase)
+        newMatch = Regex.Match(Command(), "[/-]u:(?:""(?<userid>[^""]*)""|(?<userid>\S+))", RegexOptions.IgnoreCase)
         m_strUserID = newMatch.Groups("userid").Value
         ' The password is parsed the same way, with /p: or -p:.
-        newMatch = Regex.Match(Command(), "[/-]p:""?(?<password>\b(\w+|\s*)+\b)""?", RegexOptions.IgnoreCase)
+        newMatch = Regex.Match(Command(), "[/-]p:(?:""(?<password>[^""]*)""|(?<password>\S+))", RegexOptions.IgnoreCase)
         m_strUserPwd = newMatch.Groups("password").Value
     End Sub
 #End Region

@@ -35,6 +35,14 @@ Public Class FormsProcessingTests
         Assert.Contains("Batch closed", m_oSite.Output)
     End Sub
 
+    <Fact>
+    Public Sub APasswordWithPunctuationLogsIn()
+        Assert.Equal(0, m_oSite.Run("PrPFDataHost", "Admin", "", "adduser", "Clerk", "pa$$-w0rd!", "Clerk"))
+        Assert.Equal(0, m_oSite.Run("PrPFDataHost", "Admin", "", "grant", m_oSite.Output.Trim(), "1", "3"))
+        Assert.Equal(0, m_oSite.Run("Galtarix.FPView.Host", "-u:Clerk", "-p:pa$$-w0rd!", "/b:1"))
+        Assert.Contains("Batch closed", m_oSite.Output)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         m_oSite.Dispose()
     End Sub
