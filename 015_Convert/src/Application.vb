@@ -490,11 +490,11 @@ Module Application
         Dim currVersion As String = CStr(AscentInfo.GetRegistrySetting(ACIS_CONVERSION, "", False))
         ' Any non-empty registry value counts as an ACIS upgrade. Otherwise the remote-site
         ' setting decides.
-        Dim flag As Boolean = Not currVersion = ""
-        If Not flag Then
-            flag = RemoteSite()
+        Dim bAcisUpgrade As Boolean = Not currVersion = ""
+        If Not bAcisUpgrade Then
+            bAcisUpgrade = RemoteSite()
         End If
-        Return flag
+        Return bAcisUpgrade
     End Function
 
     Private Function RemoteSite() As Boolean
