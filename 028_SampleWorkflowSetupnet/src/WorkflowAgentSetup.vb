@@ -26,20 +26,13 @@ Partial Friend Class WorkflowAgentSetup
 	End Sub
 	
 	Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        Dim str As String
-        Dim cs As String
-
 		' The stored string holds both choices. "-N" means always validate and keeps slider value
 		' N; a plain "N" means skip validation at N percent or more. For example, 80 is saved as
 		' "-80" or "80".
 		If OptManuallyValidate.Checked Then
-            str = strCUSTOM_STORAGE_NAME
-            cs = "-" & SliderConfidence.Value
-            m_oApp.ActiveBatchClass.CustomStorageString(str) = cs
+            m_oApp.ActiveBatchClass.CustomStorageString(strCUSTOM_STORAGE_NAME) = "-" & SliderConfidence.Value
         Else
-            cs = strCUSTOM_STORAGE_NAME
-            str = CStr(SliderConfidence.Value)
-            m_oApp.ActiveBatchClass.CustomStorageString(cs) = str
+            m_oApp.ActiveBatchClass.CustomStorageString(strCUSTOM_STORAGE_NAME) = CStr(SliderConfidence.Value)
 		End If
         Me.Hide()
     End Sub
