@@ -103,9 +103,7 @@ Public Class DataElement
 			Dim coll As New System.Collections.Generic.List(Of IDataElement)
 			Dim oNodeList As XmlNodeList = m_oXmlElement.ChildNodes
 
-			For Each oNode As XmlNode In oNodeList
-				If Not TypeOf oNode Is XmlElement Then Continue For
-				Dim typedNode As XmlElement = CType(oNode, XmlElement)
+			For Each typedNode As XmlElement In oNodeList.OfType(Of XmlElement)()
 				Dim newDE As New DataElement
 				newDE.Init(m_oXmlDoc, typedNode)
 				coll.Add(newDE)
@@ -120,9 +118,7 @@ Public Class DataElement
 			Dim coll As New CollectionAdapter
 			Dim oNodeList As XmlNodeList = m_oXmlElement.ChildNodes
 
-			For Each oNode As XmlNode In oNodeList
-				If Not TypeOf oNode Is XmlElement Then Continue For
-				Dim typedNode As XmlElement = CType(oNode, XmlElement)
+			For Each typedNode As XmlElement In oNodeList.OfType(Of XmlElement)()
 				Dim newDE As New DataElement
 				newDE.Init(m_oXmlDoc, typedNode)
 				coll.Add(newDE)
