@@ -578,13 +578,9 @@ Partial Public Class LineGraph
 
     Private Sub DrawXAxis(ByVal oGraphics As Graphics)
         Dim arrXAxisValues As List(Of String) = m_xAxis.GetLabels
-        Dim oFormat As New StringFormat
         Dim rectLabel As Rectangle
         Dim fRangeMultiplier As Single = m_rectGraph.Width
         Dim fX As Single
-
-        oFormat.LineAlignment = StringAlignment.Far
-        oFormat.Alignment = StringAlignment.Center
 
         ' With zero divisions there is one label, and the whole width is used as its slot.
         If m_xAxis.Divisions <> 0 Then fRangeMultiplier = m_rectGraph.Width / m_xAxis.Divisions
@@ -602,8 +598,6 @@ Partial Public Class LineGraph
             oGraphics.DrawLine(Pens.Black, fX, m_rectGraph.Bottom, fX, m_rectGraph.Bottom + cm_nTickLength)
             oGraphics.DrawString(arrXAxisValues(nIdx), Font, Brushes.Black, rectLabel, m_oCenteredFormat)
         Next
-
-        oFormat.Dispose()
     End Sub
 
     Private Sub DrawYAxis(ByVal oGraphics As Graphics)
