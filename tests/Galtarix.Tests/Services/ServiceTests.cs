@@ -335,6 +335,8 @@ namespace Galtarix.Tests.Services
                     System.Threading.Thread.Sleep(100);   // the service starts in the background
                 Assert.NotEqual(0, ServiceProcess());
                 Assert.NotEqual(nService, ServiceProcess());
+                for (DateTime dtmEnd = DateTime.Now.AddSeconds(10); Directory.Exists("/proc/" + nService) && DateTime.Now < dtmEnd; )
+                    System.Threading.Thread.Sleep(100);   // the stopped service's process may still be ending
 
                 // KCRestart finds the service's process by the program file it runs.
                 string strErrorLog = Path.Combine(Server, "inuse.txt");
