@@ -131,9 +131,9 @@ Public Class ServicesMonitorForm
         Else
 
             Dim bFound As Boolean = False
-            For Each cFoundItem As ListViewItem In cFoundItems
-                If DirectCast((cFoundItem), ServiceItem).IsSame(strName, strHost) Then
-                    oAscentService = DirectCast((cFoundItem), ServiceItem)
+            For Each cFoundItem As ServiceItem In cFoundItems
+                If cFoundItem.IsSame(strName, strHost) Then
+                    oAscentService = cFoundItem
                     bFound = True
                     Exit For
                 End If
