@@ -374,11 +374,8 @@ Class BatchesConvert
 
                 If Marshal.IsComObject(oDestination) Then Marshal.ReleaseComObject(oDestination)
             End If
-            ' This rollback discards every uncommitted change in the system database, not only
-            ' this batch's, and the exception is then rethrown to ConvertBatch.
-            If m_oKdoDbACSystem.IsInTransaction Then
-                m_oKdoDbACSystem.RollbackTransaction()
-            End If
+            ' The system transaction stays open for the batches converted before this one; the
+            ' exception is rethrown to ConvertBatch.
             Throw
         End Try
 
