@@ -184,6 +184,7 @@ Public Class Snmp
     Public Sub Close()
         If m_hSession <> IntPtr.Zero Then
             SnmpMgrClose(m_hSession)
+            m_hSession = IntPtr.Zero
         End If
     End Sub
 
@@ -238,7 +239,7 @@ Public Class Snmp
             pVarBindList = AllocBindList(strNextObjectIds)
         End If
         ' Only names still inside their root are added here, so finished columns drop out of the
-        ' next batch.
+        ' next batch, as their roots drop out of strObjectIds.
         strNextObjectIds = New List(Of String)
 
         Try
@@ -298,6 +299,7 @@ Public Class Snmp
     End Function
     Private Function GetResults(variableBindings As SnmpVarBindList, strObjectIds As List(Of String)) As List(Of KeyValuePair(Of String, Object))
         Dim outList As New List(Of KeyValuePair(Of String, Object))
+        Dim nRoot As Integer = 0
         For i As Integer = 0 To variableBindings.len - 1
             Dim pNext As New IntPtr(variableBindings.list.ToInt64() + i * Marshal.SizeOf(GetType(SnmpVarBind)))
             Dim varBind As SnmpVarBind = CType(Marshal.PtrToStructure(pNext, GetType(SnmpVarBind)), SnmpVarBind)
@@ -305,15 +307,17 @@ Public Class Snmp
             Dim bNewOid As Boolean
             bNewOid = True
 
-            ' With root OIDs given, reply i is checked against root i. Rows that have walked past
-            ' their root are dropped, so the output can be shorter than the bind list.
+            ' With root OIDs given, each reply is checked against its own root. Rows that have walked
+            ' past their root are dropped, so the output can be shorter than the bind list, and so
+            ' is their root: the roots stay in step with the names of the next batch.
             If (strObjectIds IsNot Nothing) Then
-                oOid = GetObjectIdFromString(strObjectIds(i))
+                oOid = GetObjectIdFromString(strObjectIds(nRoot))
                 Try
                     bNewOid = 0 = SnmpUtilOidNCmp(varBind.name, oOid, oOid.idLength)
                 Finally
                     SnmpUtilOidFree(oOid)
                 End Try
+                If bNewOid Then nRoot += 1 Else strObjectIds.RemoveAt(nRoot)
             End If
 
             If bNewOid Then
@@ -327,7 +331,7 @@ Public Class Snmp
                         ' A zero-length string yields String.Empty instead of a byte array, so
                         ' callers must handle both types. IPADDRESS arrives as raw bytes too.
                         If (varBind.value.asnValue.str.length > 0) Then
-                            Dim buffer(CInt(varBind.value.asnValue.str.length)) As Byte
+                            Dim buffer(CInt(varBind.value.asnValue.str.length) - 1) As Byte
                             For j As Integer = 0 To varBind.value.asnValue.str.length - 1
                                 buffer(j) = Marshal.ReadByte(varBind.value.asnValue.str.stream, j)
                             Next

@@ -125,6 +125,25 @@ Public Class ServicesMonitorTests
         Assert.True(oComparer.Compare(oA, oB) < 0)
     End Sub
 
+    <Fact>
+    Public Sub SnmpReadsAnOctetStringWholeAndWalksColumnsOfDifferentLengthsToTheirEnds()
+        Using oSnmp As New Snmp
+            oSnmp.Open("127.0.0.1", "public")
+            Assert.Equal(System.Text.Encoding.ASCII.GetBytes("station1"), CType(oSnmp.GetValue(".1.3.6.1.2.1.1.5.0"), Byte()))
+
+            ' The index map column has one row, the log's message column three.
+            Dim astrRoots As New List(Of String) From {Capture & ".2.1.10", Capture & ".3.1.3"}
+            Dim astrNext As List(Of String) = Nothing
+            Dim astrNames As New List(Of String)
+            Do
+                Dim oValues As List(Of KeyValuePair(Of String, Object)) = oSnmp.GetNextValues(astrRoots, astrNext)
+                If oValues.Count = 0 Then Exit Do
+                astrNames.AddRange(oValues.Select(Function(p) p.Key))
+            Loop
+            Assert.Equal({Capture & ".2.1.10.100.1", Capture & ".3.1.3.1.1", Capture & ".3.1.3.1.2", Capture & ".3.1.3.1.3"}, astrNames)
+        End Using
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not m_oAgent.HasExited Then m_oAgent.Kill()
         m_oAgent.Dispose()
