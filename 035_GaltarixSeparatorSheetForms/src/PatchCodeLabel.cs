@@ -172,10 +172,10 @@ namespace Galtarix.SeparatorSheet.Forms
             {
                 if (Orientation.Vertical == Orientation)
                 {
-                    // In vertical orientation x and y are swapped before translating. Because Draw
-                    // switches to hundredths of an inch, the appended offset is measured in those
-                    // units.
-                    e.Graphics.TranslateTransform(y, x, System.Drawing.Drawing2D.MatrixOrder.Append);
+                    // Draw does not rotate a vertical label, so x and y are not swapped for it.
+                    // Because Draw switches to hundredths of an inch, the appended offset is
+                    // measured in those units.
+                    e.Graphics.TranslateTransform(x, y, System.Drawing.Drawing2D.MatrixOrder.Append);
                 }
                 else
                 {
