@@ -372,7 +372,11 @@ Friend Class DbValConnection : Implements IDisposable
             ' list.
             oTable.Columns.Clear()
 
-            Using oColumns As DataTable = dbConnection.GetSchema("COLUMNS", oRestrictions)
+            ' DATA_TYPE is the provider's type code: ODBC's SQL type, which the data types name as
+            ' SQLType, or the OLE DB type, their ProviderDbType. Its .NET type comes from there.
+            Using oColumns As DataTable = dbConnection.GetSchema("COLUMNS", oRestrictions),
+                  oDataTypes As DataTable = dbConnection.GetSchema("DataTypes")
+                Dim strTypeCode As String = If(oDataTypes.Columns.Contains("SQLType"), "SQLType", "ProviderDbType")
                 For Each r As DataRow In oColumns.Rows
                     Dim oColumn As String = CStr(r.Item("COLUMN_NAME"))
 
@@ -380,8 +384,10 @@ Friend Class DbValConnection : Implements IDisposable
                     If Len(oColumn) > 0 AndAlso Not oTable.Columns.ContainsKey(oColumn) Then
                         Dim oDbValColumn As New DbValColumn
                         oDbValColumn.Name = oColumn
-                        oDbValColumn.IsNumeric = IsNumeric(r.Item("DATA_TYPE"))
-                        oDbValColumn.IsDate = IsDate(r.Item("DATA_TYPE"))
+                        Dim oTypes() As DataRow = oDataTypes.Select(strTypeCode & " = " & CStr(r.Item("DATA_TYPE")))
+                        Dim oDataType As Object = If(oTypes.Length > 0, oTypes(0).Item("DataType"), DBNull.Value)
+                        oDbValColumn.IsNumeric = IsNumeric(oDataType)
+                        oDbValColumn.IsDate = IsDate(oDataType)
 
                         oTable.Columns.Add(oDbValColumn.Name, oDbValColumn)
                     End If
@@ -399,10 +405,8 @@ Friend Class DbValConnection : Implements IDisposable
     Public Function IsNumeric(ByVal dataType As Object) As Boolean
         Select Case dataType.ToString
             Case GetType(Byte).ToString(),
-                 GetType(Byte()).ToString(),
                  GetType(Decimal).ToString(),
                  GetType(Double).ToString(),
-                 GetType(ExternalException).ToString(),
                  GetType(Int16).ToString(),
                  GetType(Int32).ToString(),
                  GetType(Int64).ToString(),
@@ -418,8 +422,8 @@ Friend Class DbValConnection : Implements IDisposable
     End Function
 
     Public Function IsDate(ByVal dataType As Object) As Boolean
-        ' True only when the value itself is a DateTime instance.
-        Return TypeOf dataType Is DateTime
+        ' True only for the .NET type name "System.DateTime".
+        Return dataType.ToString = GetType(DateTime).ToString()
     End Function
 
     ''' <summary>

@@ -199,7 +199,8 @@ Public Class DbValPluginTests
 
         Assert.Equal("49", Sql("SELECT RuntimeEventsCaught FROM ValidationPlugInAssoc"))
         Dim strStorage As String = Sql("SELECT CustomStorageString FROM ValidationPlugInAssoc")
-        Assert.Contains("<Table Name=""Customer"" Owner=""""><Columns><Column Name=""Number"" Match=""1"" /><Column Name=""Name"" IndexField=""Name"" />" &
+        ' The match column's type is stored with it: Number is an INTEGER column.
+        Assert.Contains("<Table Name=""Customer"" Owner=""""><Columns><Column Name=""Number"" Match=""1"" IsNumeric=""1"" /><Column Name=""Name"" IndexField=""Name"" />" &
                         "<Column Name=""City"" IndexField=""City"" /></Columns></Table>", strStorage)
         Using oController As ValPluginRuntimeController = Runtime("42")
             oController.IndexField = ""
