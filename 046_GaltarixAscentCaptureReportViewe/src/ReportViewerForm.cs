@@ -977,11 +977,11 @@ namespace Galtarix.AscentCapture.ReportViewer
             try
             {
                 // The count is reset so that while the report reloads, EnableDisableControls
-                // treats it as not loaded.
-                m_nLastPageNumber = 0;
-                m_oACReport.Refresh();
+                // treats it as not loaded. A cancelled date prompt leaves the report as shown.
                 if (PromptDateRange(m_oACReport))
                 {
+                    m_nLastPageNumber = 0;
+                    m_oACReport.Refresh();
                     ShowReport();
                 }
             }
@@ -1657,6 +1657,10 @@ namespace Galtarix.AscentCapture.ReportViewer
 				}
 			}
 			catch (System.FormatException)
+			{
+				bInvalid = true;
+			}
+			catch (System.OverflowException)
 			{
 				bInvalid = true;
 			}

@@ -271,6 +271,17 @@ namespace Galtarix.Tests.ReportViewer
                 Assert.Contains("Recent  Invoices", PageText(frm));
                 Assert.DoesNotContain("Ancient", PageText(frm));
                 Assert.True(Menu(frm, "menuFileExport").Enabled);
+
+                // Refresh, once the page count is final, asks for the range again; cancelled, the
+                // report stays as shown, with its commands when the viewer next updates them.
+                DateTime dtEnd = DateTime.Now.AddSeconds(20);
+                while (Field<Timer>(frm, "tmrReportPending").Enabled && DateTime.Now < dtEnd)
+                    Application.DoEvents();
+                When<ReportParametersForm>(f => Dialogs.Find<Button>(f, "cmdCancel").PerformClick());
+                Menu(frm, "menuViewRefresh").PerformClick();
+                Call(frm, "EnableDisableControls");
+                Assert.Contains("Recent  Invoices", PageText(frm));
+                Assert.True(Menu(frm, "menuFileExport").Enabled);
                 Assert.Empty(Boxes.Messages);
             }
         }
@@ -362,6 +373,10 @@ namespace Galtarix.Tests.ReportViewer
                 cbo.Text = "10%";
                 Call(frm, "cboZoom_KeyPress", cbo, new KeyPressEventArgs('\r'));
                 Assert.Equal("25%", cbo.Text);
+                // A number too large for the zoom is no zoom, as text is not: back to the page width.
+                cbo.Text = "9999999999%";
+                Call(frm, "cboZoom_KeyPress", cbo, new KeyPressEventArgs('\r'));
+                Assert.Equal("Page Width", cbo.Text);
                 Assert.Empty(Boxes.Messages);
             }
         }
