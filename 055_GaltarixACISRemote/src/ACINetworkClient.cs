@@ -1592,6 +1592,7 @@ namespace Galtarix.ACIS.Remote
 					if (httpStatus != null)
 					{
 						m_nLastHttpError = (int)httpStatus.StatusCode;
+						httpStatus.Close();
 					}
 					log.Log(e);
 					throw;
@@ -1664,6 +1665,7 @@ namespace Galtarix.ACIS.Remote
 					if (httpStatus != null)
 					{
 						m_nLastHttpError = (int)httpStatus.StatusCode;
+						httpStatus.Close();
 					}
 					log.Log(e);
 					throw;					
@@ -2207,6 +2209,8 @@ namespace Galtarix.ACIS.Remote
 					{
 						HttpStatusCode statusCode = httpStatus.StatusCode;
 						m_nLastHttpError = (int) statusCode;
+						// Closing frees the connection; the status stays readable for the callers.
+						httpStatus.Close();
 					}
 					log.Log(e);
 					throw;
