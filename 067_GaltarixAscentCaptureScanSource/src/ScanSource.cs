@@ -742,12 +742,12 @@ namespace Galtarix.AscentCapture.ScanSource
                 {
                     using( RegistryKey rkUserVRSSettings = Registry.CurrentUser.OpenSubKey( @"Software\Galtarix\Condor\1.0\Settings" ) )
                     {
-                        strVRSProfName = (string)rkUserVRSSettings.GetValue( "Active profile name", "" );
+                        strVRSProfName = ( rkUserVRSSettings == null ) ? "" : (string)rkUserVRSSettings.GetValue( "Active profile name", "" );
                     }
 
                     using( RegistryKey rkMachineVRSSettings = Registry.LocalMachine.OpenSubKey( @"Software\Galtarix\Condor" ) )
                     {
-                        strVRSFolder = (string)rkMachineVRSSettings.GetValue( "Path", "" );
+                        strVRSFolder = ( rkMachineVRSSettings == null ) ? "" : (string)rkMachineVRSSettings.GetValue( "Path", "" );
                     }
                 }
 
@@ -822,7 +822,7 @@ namespace Galtarix.AscentCapture.ScanSource
                 // return value is still true.
                 if( false == bSetWorked )
                 {
-                    using( RegistryKey rkUserVRSSettings = Registry.CurrentUser.OpenSubKey( @"Software\Galtarix\Condor\1.0\Settings", true ) )
+                    using( RegistryKey rkUserVRSSettings = Registry.CurrentUser.CreateSubKey( @"Software\Galtarix\Condor\1.0\Settings" ) )
                     {
                         rkUserVRSSettings.SetValue( "Active profile name", this.ProfileName );
                     }

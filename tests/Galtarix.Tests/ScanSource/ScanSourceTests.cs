@@ -6,6 +6,7 @@ using System.Xml.Serialization;
 using Galtarix.AscentCapture.ScanSource;
 using Galtarix.RENLETEC.Configuration;
 using Galtarix.VrsInfo;
+using Microsoft.Win32;
 using Xunit;
 using ScanSourcePlugin = Galtarix.AscentCapture.ScanSource.ScanSource;
 
@@ -102,6 +103,21 @@ namespace Galtarix.Tests.ScanSource
             Assert.True(m_oSource.VRSProfileNeedsToBeLoaded());
             Assert.True(m_oSource.SetVRSProfile());
             Assert.False(m_oSource.VRSProfileNeedsToBeLoaded());
+        }
+
+        [Fact]
+        public void WithoutTheDriverAndItsSettingsTheProfileNeedsLoadingAndIsWrittenToThem()
+        {
+            Registry.CurrentUser.DeleteSubKeyTree(@"Software\Galtarix\Condor", false);
+            Registry.LocalMachine.DeleteSubKeyTree(@"Software\Galtarix\Condor", false);
+            using (ScanSourcePlugin oSource = new ScanSourcePlugin { SourceName = m_strSource })
+            {
+                oSource.ProfileName = oSource.GetDefaultProfile();
+                Assert.True(oSource.VRSProfileNeedsToBeLoaded());
+                Assert.True(oSource.SetVRSProfile());
+                using (RegistryKey oKey = Registry.CurrentUser.OpenSubKey(@"Software\Galtarix\Condor\1.0\Settings"))
+                    Assert.Equal(oSource.ProfileName, oKey.GetValue("Active profile name"));
+            }
         }
 
         [Fact]
